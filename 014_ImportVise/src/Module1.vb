@@ -1,0 +1,10 @@
+''' <summary>
+''' Values shared with this dialog: read on load, replaced on OK.
+''' </summary>
+Module Module1
+    Public Standard_Jaw_Y_Offset_def As String
+    Public Alternative_Jaw_Y_Offset_def As String
+    Public Is_Autocentering_def, Allow_Reverse_def As Boolean
+    Public Vise_Center_Offset_def As String
+    Public Remove_Solids_def As Boolean
+End Module

@@ -1,0 +1,12 @@
+using System.Runtime.InteropServices;
+#pragma warning disable 1591
+
+namespace FeatureCAM {
+    /// <summary>
+    /// Disconnect carries only the reason flag, with no application reference.
+    /// </summary>
+    [TypeLibType(0x10c0)]
+    [ComVisible(false)]
+    [ComConversionLoss]
+    public delegate void _IFMDllAddInEvents_OnDisConnectEventHandler([In]tagFMAddInFlags flags);
+}
