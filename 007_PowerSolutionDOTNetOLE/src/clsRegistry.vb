@@ -26,7 +26,7 @@ Public Class clsRegistry
     ''' <summary>
     ''' Reads under HKEY_LOCAL_MACHINE, so the value is shared by all users of the machine.
     ''' </summary>
-    Public Shared Function ReadDcamRegistry(ByVal SubKey As String, ByVal ValueName As String) As Object
+    Public Shared Function ReadMelvetroRegistry(ByVal SubKey As String, ByVal ValueName As String) As Object
         Return ReadRegistry(Registry.LocalMachine, "SOFTWARE\Veltelio\" & SubKey, ValueName)
     End Function
 
