@@ -5,7 +5,6 @@ using RestSharp.Serialization.Json;
 using System.Windows.Forms;
 using Operation = DalvoVel.Operation;
 using DalvoVel;
-using Point = Feature.Point;
 using System.Drawing;
 using Microsoft.CSharp.RuntimeBinder;
 using System.Runtime.CompilerServices;

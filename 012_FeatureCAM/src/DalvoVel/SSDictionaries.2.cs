@@ -145,6 +145,8 @@ namespace DalvoVel
 
                                 if (operMapDiameterOffsetReg != -1)
                                     diameterOffsetRegister = operMapDiameterOffsetReg;
+                                if (operMapLengthOffsetReg != -1)
+                                    lengthOffsetRegister = operMapLengthOffsetReg;
                                 if (operMapLength2ndOffsetReg != -1)
                                     length2ndOffsetRegister = operMapLength2ndOffsetReg;
                                 break;
@@ -153,8 +155,7 @@ namespace DalvoVel
                         // These keys are written only when the map has an operation list;
                         // otherwise the computed registers are not stored.
                         SSUtil.SetDictValue(operationMappings, "{operation.diameter_offset_register}", diameterOffsetRegister.ToString());
-                        // This key receives the second length register value.
-                        SSUtil.SetDictValue(operationMappings, "{operation.length_offset_register}", length2ndOffsetRegister.ToString());
+                        SSUtil.SetDictValue(operationMappings, "{operation.length_offset_register}", lengthOffsetRegister.ToString());
                         SSUtil.SetDictValue(operationMappings, "{operation.2nd_length_offset_register}", length2ndOffsetRegister.ToString());
                     }
                 }

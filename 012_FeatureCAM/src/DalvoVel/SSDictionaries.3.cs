@@ -2,7 +2,7 @@ using System;
 
 namespace DalvoVel
 {
-	internal class SSDictionaries
+	internal partial class SSDictionaries
 	{
 		/// <summary>
 		/// Exact type matches only, so float, long or decimal values return false; null and

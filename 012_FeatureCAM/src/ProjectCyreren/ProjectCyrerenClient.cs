@@ -11,13 +11,14 @@ namespace ProjectCyreren
 {
   public class ProjectCyrerenClient
   {
-    private const string base_url = "https://developer.api.autodesk.com/factoryproduction/v1";
-    private const string member_url = "https://developer.api.autodesk.com/factoryproduction/v1/member";
-    private const string job_url = "https://developer.api.autodesk.com/factoryproduction/v1/jobinstructions";
-    private const string batch_task_url = "https://developer.api.autodesk.com/factoryproduction/v1/batch/taskinstructions";
-    private const string task_url = "https://developer.api.autodesk.com/factoryproduction/v1/taskinstructions";
-    private const string wks_url = "https://developer.api.autodesk.com/factoryproduction/v1/workstations";
-    private const string upload_url = "https://developer.api.autodesk.com/factoryproduction/v1/uploadserver";
+    // The service's base address: the setting FP_BASE_URL where it is set, else the service's own.
+    private static string base_url => Environment.GetEnvironmentVariable("FP_BASE_URL") ?? "https://developer.api.autodesk.com/factoryproduction/v1";
+    private static string member_url => base_url + "/member";
+    private static string job_url => base_url + "/jobinstructions";
+    private static string batch_task_url => base_url + "/batch/taskinstructions";
+    private static string task_url => base_url + "/taskinstructions";
+    private static string wks_url => base_url + "/workstations";
+    private static string upload_url => base_url + "/uploadserver";
     private static JavaScriptSerializer json = new JavaScriptSerializer();
 
     public static string tenant_ID = "";
