@@ -157,6 +157,9 @@ namespace FeatureCAM
 			set;
 		}
 
+		[DispId(9)]
+		void BoundingBox([Out][Optional] out double minX, [Out][Optional] out double minY, [Out][Optional] out double minZ, [Out][Optional] out double maxX, [Out][Optional] out double maxY, [Out][Optional] out double maxZ, [In][Optional][DefaultParameterValue(tagFMCoordinateSpace.eCS_World)] tagFMCoordinateSpace coordinate_system, [In][Optional][MarshalAs(UnmanagedType.Struct)] object specified_ucs_or_setup);
+
 		FMOperations Operations
 		{
 			[DispId(1002)]
@@ -169,7 +172,7 @@ namespace FeatureCAM
 		/// out when the attribute needs no sub-key.
 		/// </summary>
 		[IndexerName("Attribute")]
-		object this[[In] tagFMAttributeId attr_id, [In][Optional][MarshalAs(UnmanagedType.Struct)] object sub_id]
+		dynamic this[[In] tagFMAttributeId attr_id, [In][Optional][MarshalAs(UnmanagedType.Struct)] object sub_id]
 		{
 			[DispId(1006)]
 			[return: MarshalAs(UnmanagedType.Struct)]

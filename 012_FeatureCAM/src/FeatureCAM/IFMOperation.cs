@@ -56,13 +56,17 @@ namespace FeatureCAM
 		/// </summary>
 		[DispId(9)]
 		[IndexerName("Attribute")]
-		object this[[In()] tagFMAttributeId attr_id, [In()][Optional()][MarshalAs(UnmanagedType.Struct)] object sub_id]
+		dynamic this[[In()] tagFMAttributeId attr_id, [In()][Optional()][MarshalAs(UnmanagedType.Struct)] object sub_id]
 		{
 			[MethodImpl(MethodImplOptions.InternalCall)]
 			[DispId(9)]
 			[return: MarshalAs(UnmanagedType.Struct)]
 			get;
 		}
+
+		[DispId(10)]
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		void SetAttribute([In()] tagFMAttributeId attr_id, [Optional()][In()][MarshalAs(UnmanagedType.Struct)] object sub_id, [Optional()][In()][MarshalAs(UnmanagedType.Struct)] object newVal, [Optional()][In()] bool reset, [Optional()][In()][MarshalAs(UnmanagedType.Struct)] object invalidate_toolpaths);
 
 		/// <summary>
 		/// Both results come back through out parameters in one call, the feature type first and

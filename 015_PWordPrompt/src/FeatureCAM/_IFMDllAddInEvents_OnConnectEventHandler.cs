@@ -5,7 +5,6 @@ namespace FeatureCAM {
     /// <summary>
     /// Application arrives as an IDispatch object, together with the reason for connecting.
     /// </summary>
-    [TypeLibType(0x10c0)]
     [ComVisible(false)]
     [ComConversionLoss]
     public delegate void _IFMDllAddInEvents_OnConnectEventHandler([In][MarshalAs(UnmanagedType.IDispatch)] object Application, [In]tagFMAddInFlags flags);

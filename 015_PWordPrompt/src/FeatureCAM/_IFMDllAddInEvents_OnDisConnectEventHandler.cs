@@ -5,7 +5,6 @@ namespace FeatureCAM {
     /// <summary>
     /// Disconnect carries only the reason flag, with no application reference.
     /// </summary>
-    [TypeLibType(0x10c0)]
     [ComVisible(false)]
     [ComConversionLoss]
     public delegate void _IFMDllAddInEvents_OnDisConnectEventHandler([In]tagFMAddInFlags flags);
