@@ -84,3 +84,19 @@ namespace FeatureCAM
     public interface FMPostOptionsTurn { }
     public interface FMPostOptionsWire { }
 }
+
+namespace FeatureCAM
+{
+    /// <summary>
+    /// The declaration files mark their types [TypeIdentifier], as embedded (no-PIA) copies. Here they
+    /// are built once into a referenced assembly, where the compiler would take types so marked for
+    /// embedded copies and hide them; inside namespace FeatureCAM the name binds to this inert
+    /// attribute instead.
+    /// </summary>
+    [System.AttributeUsage(System.AttributeTargets.Interface | System.AttributeTargets.Enum | System.AttributeTargets.Delegate | System.AttributeTargets.Struct)]
+    internal sealed class TypeIdentifierAttribute : System.Attribute
+    {
+        public TypeIdentifierAttribute() { }
+        public TypeIdentifierAttribute(string scope, string identifier) { }
+    }
+}

@@ -64,10 +64,9 @@ namespace AssemblyManager
 
 			try
 			{
-				// Takes the text after the last backslash and strips ".DLL" only as an uppercase
-				// match after ToUpper, so "C:\x\Foo.dll" gives "FOO". Paths using forward slashes
-				// keep their folders.
-				string assemblyName = assemblyFilename.Substring(assemblyFilename.LastIndexOf(@"\") + 1).ToUpper().Replace(".DLL", "");
+				// Takes the text after the last backslash (or slash) and strips ".DLL" only as an
+				// uppercase match after ToUpper, so "C:\x\Foo.dll" gives "FOO".
+				string assemblyName = assemblyFilename.Substring(assemblyFilename.LastIndexOfAny(new[] { '\\', '/' }) + 1).ToUpper().Replace(".DLL", "");
 				string uAssemblyFilename = assemblyFilename.ToUpper();
 				foreach (var assembly in AppDomain.CurrentDomain.GetAssemblies())
 				{
@@ -124,13 +123,23 @@ namespace AssemblyManager
 						// exactly "Application" or "Addin". A writable instance property with that
 						// name makes the call throw.
 						if (prop.Name == "Application" && prop.GetSetMethod(true).IsStatic)
-							prop.SetValue(null, (FeatureCAM.Application)Marshal.GetActiveObject("FeatureCAM.Application"), null);
+							prop.SetValue(null, (FeatureCAM.Application)GetActiveObject("FeatureCAM.Application"), null);
 
 						if (prop.Name == "Addin" && prop.GetSetMethod(true).IsStatic)
-							prop.SetValue(null, (FeatureCAM.FMDllAddIn)Marshal.GetActiveObject("FeatureCAM.FMDllAddIn"), null);
+							prop.SetValue(null, (FeatureCAM.FMDllAddIn)GetActiveObject("FeatureCAM.FMDllAddIn"), null);
 					}
 				}
 			}
+		}
+
+		/// <summary>
+		/// Where there is no running-object table (Mono), the host registers its running objects
+		/// in the domain's data under their ProgIds.
+		/// </summary>
+		private static object GetActiveObject(string progId)
+		{
+			try { return Marshal.GetActiveObject(progId); }
+			catch (NotImplementedException) { return AppDomain.CurrentDomain.GetData(progId); }
 		}
 
 		public void Unload(string assemblyFilename)
@@ -279,8 +288,8 @@ namespace AssemblyManager
 		{
 			try
 			{
-				// Any exception, such as a null or non-COM property value, stops releasing the
-				// remaining plug-ins and returns false.
+				// Any exception, such as a null property value, stops releasing the remaining
+				// plug-ins and returns false. A managed host object is only cleared.
 				foreach (var plugin in loadDict.Keys)
 				{
 					var assembly = GetLoadedAssemblyByPath(plugin);
@@ -294,7 +303,8 @@ namespace AssemblyManager
 								// the static or writable check used in Init.
 								if (prop.Name == "Application" || prop.Name == "Addin")
 								{
-									Marshal.FinalReleaseComObject(prop.GetValue(null, null));
+									var value = prop.GetValue(null, null);
+									if (Marshal.IsComObject(value)) Marshal.FinalReleaseComObject(value);
 									prop.SetValue(null, null, null);
 								}
 							}

@@ -108,7 +108,7 @@ namespace PWordPrompt
                 {
                     file = System.IO.File.OpenText(ofD.FileName);
 
-                    FileInfo newFile = new FileInfo(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "Temp\\FMPostWordPrompt\\RecentConfig.txt");
+                    FileInfo newFile = new FileInfo(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + @"\FMPostWordPrompt\RecentConfig.txt");
                     newFile.Directory.Create();
                     // Stores the chosen path so it can be found as the most recent configuration.
                     File.WriteAllText(newFile.FullName, ofD.FileName);
@@ -896,7 +896,7 @@ namespace PWordPrompt
             string Spath = app.path;
             // Drops the last path component of app.path, then appends the help file's location
             // relative to that folder.
-            index = Spath.LastIndexOf('\\');
+            index = Spath.LastIndexOfAny(new[] { '\\', '/' });
             Spath = Spath.Substring(0, index);
             Spath = Spath + @"\addins\PWordPrompt\PWordPromptHelp.chm";
             Help.ShowHelp(this, Spath);
