@@ -138,6 +138,9 @@ namespace FeatureCAM
 			[return: MarshalAs(UnmanagedType.Interface)]
 			get;
 		}
+
+		[DispId(1079)]
+		void DrawToolToBMPFile([In, MarshalAs(UnmanagedType.BStr)] string bmp_name, [In] int bmp_width, [In] int bmp_height, [In, MarshalAs(UnmanagedType.Interface)] IFMTool Tool, [In] int options = 0);
 	}
 	[ComImport, Guid("BF2C6371-4783-4B6E-95BE-BB01FDABB5F9"), TypeIdentifier]
 	public interface IFMFeature : IFMModel
@@ -185,6 +188,9 @@ namespace FeatureCAM
 		/// </summary>
 		[DispId(1008)]
 		void GetFeatureType(out tagFMFeatureType pFeatureType);
+
+		[SpecialName, DispId(1014)]
+		dynamic get_UserAttribute([In, MarshalAs(UnmanagedType.BStr)] string attr_id);
 	}
 	[ComImport, Guid("D9CC2C77-4C39-4194-9237-F67C8C4AC848"), DefaultMember("Name"), TypeIdentifier]
 	public interface IFMPoint : IFMModel
@@ -293,6 +299,7 @@ namespace FeatureCAM
 		[DispId(1022)]
 		void ExportToSTL([In][MarshalAs(UnmanagedType.BStr)] string stl_file_name, [Out][Optional][MarshalAs(UnmanagedType.BStr)] out string err_msg);
 
+		void GetDimensions(out tagFMStockType type, out double x_or_diameter, out double y, out double z_length, out double z_start, out double taper, out tagFMAxisType axis, out int key, out string key_code);
 	}
 	[TypeIdentifier("a36fb69c-863c-4a65-84e2-221867b0d191", "FeatureCAM.tagFMAddInFlags")]
 	public enum tagFMAddInFlags

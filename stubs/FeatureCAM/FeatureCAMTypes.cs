@@ -37,6 +37,8 @@ namespace FeatureCAM
     public interface FMDocument : IFMDocument
     {
         FMOperations SelectedOperations { get; }
+        FMPartDocumentation PartDocumentation { get; }
+        FMWindow ActiveWindow { get; }
         /// <summary>Document (machining) attribute; null when not set.</summary>
         [System.Runtime.CompilerServices.IndexerName("Attribute")]
         dynamic this[tagFMAttributeId attr_id, object sub_id = null] { get; }
@@ -69,10 +71,10 @@ namespace FeatureCAM
     public interface FMStock : IFMStock { }
     public interface FMPoint : IFMPoint { }
     public interface FMSolids { }
-    public interface FMToolMaps { }
+    public interface FMToolMaps : IFMToolMaps { }
     public interface FMToolCribs { }
     public interface FMToolCrib { }
-    public interface IFMTool { string Name { get; } }
+    public interface IFMTool { string Name { get; } tagFMCoolantType CoolantOverride { get; } }
     public interface IFMGeom { }
     public interface FMGCurve : IFMGCurve { }
     public interface FMGeoms : IEnumerable

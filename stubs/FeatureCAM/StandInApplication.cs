@@ -65,15 +65,17 @@ namespace FeatureCAM
     /// <summary>Attributes keyed by (attribute, sub-id); a reset removes the value.</summary>
     public class StandInAttributes : Dictionary<(tagFMAttributeId, string), object>
     {
-        public object Get(tagFMAttributeId attr_id, object sub_id) => TryGetValue((attr_id, Convert.ToString(sub_id)), out var v) ? v : null;
+        // A sub-id left out through an [Optional] parameter arrives as Missing: the same as none.
+        private static string SubKey(object sub_id) => sub_id is System.Reflection.Missing ? "" : Convert.ToString(sub_id);
+        public object Get(tagFMAttributeId attr_id, object sub_id) => TryGetValue((attr_id, SubKey(sub_id)), out var v) ? v : null;
         public void Set(tagFMAttributeId attr_id, object sub_id, object newVal, bool reset)
         {
-            if (reset) Remove((attr_id, Convert.ToString(sub_id)));
-            else this[(attr_id, Convert.ToString(sub_id))] = newVal;
+            if (reset) Remove((attr_id, SubKey(sub_id)));
+            else this[(attr_id, SubKey(sub_id))] = newVal;
         }
     }
 
-    public class StandInDocument : FMDocument
+    public partial class StandInDocument : FMDocument
     {
         public readonly StandInOperations AllOperations = new StandInOperations();
         public readonly StandInOperations Selection = new StandInOperations();
@@ -98,7 +100,6 @@ namespace FeatureCAM
         public string path => throw new NotImplementedException();
         public FMToolCribs ToolCribs => throw new NotImplementedException();
         public string PartName { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
-        public FMToolMaps ToolMaps => throw new NotImplementedException();
         public FMToolCrib get_ActiveToolCrib() => throw new NotImplementedException();
         public void set_ActiveToolCrib(string RHS) => throw new NotImplementedException();
         public void SimToolpath(bool Show = true) => throw new NotImplementedException();
@@ -107,14 +108,11 @@ namespace FeatureCAM
         public string NameWithoutExtension => throw new NotImplementedException();
         public FMFeatures Features => throw new NotImplementedException();
         public FMSolids Solids => throw new NotImplementedException();
-        public FMSetups Setups => throw new NotImplementedException();
         public FMPoint AddPoint(double X, double Y, double Z) => throw new NotImplementedException();
-        public FMSetup ActiveSetup => throw new NotImplementedException();
-        public FMStock Stock => throw new NotImplementedException();
     }
 
     /// <summary>An operation: its own attributes, falling back to the document's.</summary>
-    public class StandInOperation : FMOperation
+    public partial class StandInOperation : FMOperation
     {
         private readonly StandInDocument doc;
         public readonly StandInAttributes Attributes = new StandInAttributes();
@@ -124,12 +122,5 @@ namespace FeatureCAM
         public dynamic this[tagFMAttributeId attr_id, object sub_id = null] => Attributes.Get(attr_id, sub_id) ?? doc.Attributes.Get(attr_id, sub_id);
         public void SetAttribute(tagFMAttributeId attr_id, object sub_id, object newVal, bool reset, object invalidate_toolpaths) => Attributes.Set(attr_id, sub_id, newVal, reset);
 
-        public IFMTool Tool => throw new NotImplementedException();
-        public double Feed => throw new NotImplementedException();
-        public double Speed => throw new NotImplementedException();
-        public void GetOperationType(out tagFMAttributeFeatureType pFeatureType, out tagFMAttributeOperationType pOperationType) => throw new NotImplementedException();
-        public string DepthText => throw new NotImplementedException();
-        public string MachTimeString => throw new NotImplementedException();
-        public double Depth => throw new NotImplementedException();
     }
 }

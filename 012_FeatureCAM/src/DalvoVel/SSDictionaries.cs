@@ -51,7 +51,7 @@ namespace DalvoVel
                     FMToolMaps tMaps = SSUtil.fc.ActiveDocument.ToolMaps;
 
                     //operation number
-                    SSUtil.SetDictValue(opVars, "{operation.number}", (opIndex + 1).ToString());
+                    SSUtil.SetDictValue(opVars, "{operation.number}", opIndex.ToString());
 
                     //get operation name
                     SSUtil.SetDictValue(opVars, "{operation.name}", GetOperationName(fOp));

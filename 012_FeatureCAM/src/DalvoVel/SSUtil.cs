@@ -4,6 +4,8 @@ using System.Diagnostics;
 using System.IO;
 using FeatureCAM;
 
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("FusionProduction.Tests")]
+
 namespace DalvoVel
 {
     /// <summary>

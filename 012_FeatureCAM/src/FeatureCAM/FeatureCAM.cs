@@ -82,6 +82,11 @@ namespace FeatureCAM {
         eAT_3DSpiral = 262144,
         
         /// <summary>
+        /// Named by part 012's callers; its value is this stand-in's own, one of the skipped bits.
+        /// </summary>
+        eAT_MillChamfer = 524288,
+        
+        /// <summary>
         /// Bits 19 through 24 are skipped; values jump from 262144 to 33554432.
         /// </summary>
         eAT_SteepShallow = 33554432,
@@ -219,6 +224,11 @@ namespace FeatureCAM {
     [TypeIdentifier("a36fb69c-863c-4a65-84e2-221867b0d191", "FeatureCAM.tagFMFeatureType")]
     public enum tagFMFeatureType {
         eFT_Turn_Bore = 0,
+        
+        /// <summary>
+        /// Named by part 012's callers; taken here as the turn/bore feature.
+        /// </summary>
+        eFT_Turn = eFT_Turn_Bore,
         
         eFT_FaceTurn = 1,
         

@@ -1,5 +1,5 @@
 // Host example: plays the CAM host's part for an add-in and no more. It creates the stand-in
-// application (a document with two operations, the first selected), makes it the running
+// application (a document with two operations, the first selected, and the sample setups), makes it the running
 // application, creates 001's AssemblyManager, loads the add-in DLL, connects it and runs the
 // button named on the command line.
 //   mono FeatureCAMHost.exe <add-in.dll> [<button>]
@@ -21,6 +21,7 @@ namespace FeatureCAMHost
             var app = new StandInApplication();
             app.Document.AddOperation("Operation 1", true);
             app.Document.AddOperation("Operation 2");
+            app.Document.AddSampleSetups();
             app.MakeRunning();
 
             string addin = Path.GetFullPath(args[0]);
@@ -42,6 +43,9 @@ namespace FeatureCAMHost
                     return 1;
                 }
                 manager.CallFunction(addin, args[1]);
+                // A modeless window the button opened keeps the host running until it is closed.
+                if (System.Windows.Forms.Application.OpenForms.Count > 0)
+                    System.Windows.Forms.Application.Run(System.Windows.Forms.Application.OpenForms[0]);
                 foreach (var attr in app.Document.Attributes)
                     Console.WriteLine("document " + attr.Key + " = " + attr.Value);
                 foreach (StandInOperation op in app.Document.AllOperations)
