@@ -70,6 +70,8 @@ namespace AssemblyManager
 				string uAssemblyFilename = assemblyFilename.ToUpper();
 				foreach (var assembly in AppDomain.CurrentDomain.GetAssemblies())
 				{
+					// A dynamic assembly (as the runtime binder of "dynamic" makes) has no location.
+					if (assembly.IsDynamic) continue;
 					string curLocation = assembly.Location.ToUpper();
 					// A plug-in with the same simple name but a different path is refused because
 					// the first copy stays in the domain until restart. The same path is allowed
@@ -270,7 +272,7 @@ namespace AssemblyManager
 			foreach (var assembly in AppDomain.CurrentDomain.GetAssemblies())
 			{
 				// Case-insensitive path comparison, unlike the keys in loadDict.
-				if (assembly.Location.ToUpper() == assemblyFilename.ToUpper())
+				if (!assembly.IsDynamic && assembly.Location.ToUpper() == assemblyFilename.ToUpper())
 					return assembly;
 			}
 

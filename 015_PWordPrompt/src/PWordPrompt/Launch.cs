@@ -123,9 +123,9 @@ namespace PWordPrompt
             if (openFileDialog1.ShowDialog() == DialogResult.OK)
             {
                 // The old dialog is closed and released before the new one opens. CloseForm also
-                // clears prompt when FormClosed fires.
+                // clears prompt when FormClosed fires, which Mono does inside Close.
                 prompt.Close();
-                prompt.Dispose();
+                prompt?.Dispose();
                 prompt = null;
                 openNewPrompt(openFileDialog1.FileName);
 
