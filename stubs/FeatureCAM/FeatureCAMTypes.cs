@@ -41,6 +41,9 @@ namespace FeatureCAM
         [System.Runtime.CompilerServices.IndexerName("Attribute")]
         dynamic this[tagFMAttributeId attr_id, object sub_id = null] { get; }
         void SetAttribute(tagFMAttributeId attr_id, object sub_id = null, object newVal = null, bool reset = false, object invalidate_toolpaths = null);
+        FMCurves curves { get; }
+        FMCurvePtList CreateCurvePtList();
+        void Activate();
     }
     public interface FMCmdBars
     {
@@ -62,6 +65,25 @@ namespace FeatureCAM
     {
         int Count { get; }
         FMFeature Item(object index);
+        FMPointListPattern AddPointListPattern(FMFeature feature);
+    }
+    public enum tagFMPointListSortType { ePLST_ShortestPath = 1 }
+    public interface FMPointListPattern
+    {
+        void AddPointsFromCurve(FMCurve curve);
+        void SortPoints(tagFMPointListSortType sort_type);
+    }
+    public interface FMCurve : IFMCurve
+    {
+        void BoundingBox(out double minX, out double minY, out double minZ, out double maxX, out double maxY, out double maxZ,
+            tagFMCoordinateSpace coordinate_system = tagFMCoordinateSpace.eCS_World, object specified_ucs_or_setup = null);
+    }
+    public interface FMCurves : IEnumerable { }
+    public interface FMCurvePtList
+    {
+        void AddPt(double x, double y, double z);
+        void AddArc(double x, double y, double z, double center_x, double center_y, double center_z, bool ccw);
+        FMCurve AddCurveFromPtList(bool closed);
     }
     public interface FMSetup : IFMSetup { }
     public interface FMSetups : IFMSetups { }

@@ -9,13 +9,16 @@ using System.IO;
 
 namespace FeatureCAM
 {
+    [System.Runtime.InteropServices.ProgId("FeatureCAM.Application")]
     public class StandInApplication : Application
     {
         public readonly StandInDocument Document = new StandInDocument();
         public readonly StandInCmdBars Bars = new StandInCmdBars();
         public readonly List<string> AnalyticsCalls = new List<string>();
 
-        public StandInApplication(string hostPath = null)
+        public StandInApplication() : this(null) { }
+
+        public StandInApplication(string hostPath)
         {
             path = hostPath ?? Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FeatureCAM.exe");
         }
@@ -105,9 +108,14 @@ namespace FeatureCAM
         public bool Metric => throw new NotImplementedException();
         public void SaveNC2(string directory, object use_base_file_name, string file_name, object current_setup_only, tagFMSaveNCFileType file_types, object create_sub_folder, out string err_msg, out int nc_file_cnt, out object nc_file_names, out int doc_file_cnt, out object doc_file_names, out int macro_file_cnt, out object macro_file_names) => throw new NotImplementedException();
         public string NameWithoutExtension => throw new NotImplementedException();
-        public FMFeatures Features => throw new NotImplementedException();
+        public FMFeatures Features { get; } = new StandInFeatures();
         public FMSolids Solids => throw new NotImplementedException();
-        public FMSetups Setups => throw new NotImplementedException();
+        public FMSetups Setups { get; } = new StandInSetups();
+        public readonly StandInCurves Curves = new StandInCurves();
+        public FMCurves curves => Curves;
+        public FMCurvePtList CreateCurvePtList() => new StandInCurvePtList(Curves);
+        public int Activations;
+        public void Activate() => Activations++;
         public FMPoint AddPoint(double X, double Y, double Z) => throw new NotImplementedException();
         public FMSetup ActiveSetup => throw new NotImplementedException();
         public FMStock Stock => throw new NotImplementedException();

@@ -8,7 +8,7 @@ Friend Module RunningObjects
 
     Friend Function GetObject(Optional ByVal PathName As String = Nothing, Optional ByVal [Class] As String = Nothing) As Object
         If PathName IsNot Nothing Then Return Interaction.GetObject(PathName, [Class])
-        Dim key As String = "Running " & [Class].ToUpperInvariant()
+        Dim key As String = [Class]
         Dim session As Object = AppDomain.CurrentDomain.GetData(key)
         If session Is Nothing Then
             session = Interaction.CreateObject([Class])
