@@ -111,9 +111,9 @@ namespace FeatureCAM
         public FMFeatures Features { get; } = new StandInFeatures();
         public FMSolids Solids => throw new NotImplementedException();
         public FMSetups Setups { get; } = new StandInSetups();
-        public readonly StandInCurves Curves = new StandInCurves();
-        public FMCurves curves => Curves;
-        public FMCurvePtList CreateCurvePtList() => new StandInCurvePtList(Curves);
+        public readonly StandInCurves AllCurves = new StandInCurves();
+        public FMCurves curves => AllCurves;
+        public FMCurvePtList CreateCurvePtList() => new StandInCurvePtList(AllCurves);
         public int Activations;
         public void Activate() => Activations++;
         public FMPoint AddPoint(double X, double Y, double Z) => throw new NotImplementedException();
