@@ -22,6 +22,19 @@ Public Class Module1Tests
     End Function
 
     <Fact>
+    Public Sub StartFormConnectsToBothHostsAndItsButtonsRunTheJobs()
+        NewPowerSHAPEModel("NESTINGEX SHEET 100 100")
+        clsPowerSHAPEOLE.CloseOLEConnections()
+        Dim start As Form1 = Global.WindowsApplication1.My.MyProject.Forms.Form1
+        start.Show()
+        start.Btn_Connect.PerformClick()
+        Assert.Equal("PowerSHAPE: connected" & vbCrLf & "FeatureCAM: Part1", start.Lbl_Result.Text)
+        start.Btn_Nesting.PerformClick()
+        Assert.Equal("Sheet usage: 0%", start.Lbl_Result.Text)
+        start.Hide()
+    End Sub
+
+    <Fact>
     Public Sub NestingResultGivesTheSheetUsage()
         NewPowerSHAPEModel("CREATE CURVE 'Part_1'", "0 0 0", "100 0 0", "100 50 0", "0 50 0", "0 0 0", "ACCEPT",
                            "NESTINGEX SHEET 200 100", "NESTINGEX PART 'Part_1'")
