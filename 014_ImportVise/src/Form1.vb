@@ -22,7 +22,9 @@ Partial Public Class Form1
         Try
             Return GetObject(, ProgId)
         Catch
-            Return Nothing
+            ' No running-object table here: a stand-in host registers under its ProgId in the
+            ' domain's data (as 001 looks for it).
+            Return AppDomain.CurrentDomain.GetData(ProgId)
         End Try
     End Function
 
@@ -115,11 +117,12 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Places the chosen vise (and the parallels) against the stock of the chosen host. The vise
-    ''' model (Vises\name.stl beside the program: X along the jaws, Y=0 at the first jaw's face or
-    ''' the centre of a self-centering vise, Z=0 at the top of the jaws) is turned so its jaws run
-    ''' along the part, moved to the part's left end, centre or right end plus the X offset, to the
-    ''' jaw offset from the part's side (or centre) and to the held amount above the part's bottom,
-    ''' written to the temp folder and imported. Parallels (L along the jaws, W wide, T high) stand
+    ''' model (Vises\name.stl beside the program: X along the jaws, Z=0 at the top of the jaws, the
+    ''' first jaw's face at Y = the jaw offset, Y=0 the centre of a self-centering vise) is turned so
+    ''' its jaws run along the part, moved to the part's left end, centre or right end plus the X
+    ''' offset, with the jaw's face on the part's side (the centre on the part's centre) and the
+    ''' top of the jaws the held amount above the part's bottom, written to the temp folder and
+    ''' imported. Alternative holding adds the vise centre offset to the alternative jaw offset. Parallels (L along the jaws, W wide, T high) stand
     ''' under the part against both jaws.
     ''' </summary>
     Private Sub Import_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Import.Click
@@ -158,9 +161,10 @@ Partial Public Class Form1
         If Part_Position.Text = "Left" Then OX = LX0 - A
         If Part_Position.Text = "Right" Then OX = LX1 - B
         OX = OX + Val(DecaX.Text)
-        Dim OY As Double = LY0 + Val(Standard_Jaw_Y_Offset_def)
-        If Alternative_Holding.Checked Then OY = LY0 + Val(Alternative_Jaw_Y_Offset_def) + Val(Vise_Center_Offset_def)
-        If Is_Autocentering_def Then OY = OY - LY0 + (LY0 + LY1) / 2
+        Dim Offset As Double = Val(Standard_Jaw_Y_Offset_def)
+        If Alternative_Holding.Checked Then Offset = Val(Alternative_Jaw_Y_Offset_def) + Val(Vise_Center_Offset_def)
+        Dim OY As Double = LY0 - Offset
+        If Is_Autocentering_def Then OY = (LY0 + LY1) / 2 - Offset
         Dim Files As New List(Of String)
         Files.Add(Place_Model(Model, Vises_Names.Text, 1, 1, 1, OX, OY, Z0 + Val(Z_Holding.Text), C, S))
         If Add_Para.Checked Then

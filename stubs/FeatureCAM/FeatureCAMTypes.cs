@@ -68,7 +68,7 @@ namespace FeatureCAM
     public interface FMOperToolMap : IFMOperToolMap { }
     public interface FMStock : IFMStock { }
     public interface FMPoint : IFMPoint { }
-    public interface FMSolids { }
+    public interface FMSolids { void Add(string file_name); }
     public interface FMToolMaps { }
     public interface FMToolCribs { }
     public interface FMToolCrib { }

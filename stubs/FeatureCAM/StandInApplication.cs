@@ -1,6 +1,7 @@
 // Stand-in of the running CAM host (there is no COM here): an application with one document that
 // holds operations, a selection of operations, document and per-operation attributes keyed by
-// (attribute, sub-id), and command bars that record the buttons. MakeRunning registers it (and the
+// (attribute, sub-id), the stock box, the solids imported from files, and command bars that record
+// the buttons. MakeRunning registers it (and the
 // add-in object) under their ProgIds in the domain's data, where 001 looks when the running-object
 // table is not to be had. Members no job calls throw NotImplementedException.
 using System;
@@ -78,6 +79,8 @@ namespace FeatureCAM
         public readonly StandInOperations AllOperations = new StandInOperations();
         public readonly StandInOperations Selection = new StandInOperations();
         public readonly StandInAttributes Attributes = new StandInAttributes();
+        public readonly StandInSolids SolidFiles = new StandInSolids();
+        public readonly StandInStock StockBox = new StandInStock();
         public int Invalidations;
 
         public StandInOperation AddOperation(string name, bool selected = false)
@@ -106,11 +109,33 @@ namespace FeatureCAM
         public void SaveNC2(string directory, object use_base_file_name, string file_name, object current_setup_only, tagFMSaveNCFileType file_types, object create_sub_folder, out string err_msg, out int nc_file_cnt, out object nc_file_names, out int doc_file_cnt, out object doc_file_names, out int macro_file_cnt, out object macro_file_names) => throw new NotImplementedException();
         public string NameWithoutExtension => throw new NotImplementedException();
         public FMFeatures Features => throw new NotImplementedException();
-        public FMSolids Solids => throw new NotImplementedException();
+        public FMSolids Solids => SolidFiles;
         public FMSetups Setups => throw new NotImplementedException();
         public FMPoint AddPoint(double X, double Y, double Z) => throw new NotImplementedException();
         public FMSetup ActiveSetup => throw new NotImplementedException();
-        public FMStock Stock => throw new NotImplementedException();
+        public FMStock Stock => StockBox;
+    }
+
+    /// <summary>Solids imported from files: the files, in order.</summary>
+    public class StandInSolids : List<string>, FMSolids { }
+
+    /// <summary>The stock as a box in world coordinates: min X, Y, Z, max X, Y, Z.</summary>
+    public class StandInStock : FMStock
+    {
+        public double[] Box = new double[6];
+        public void BoundingBox(out double minX, out double minY, out double minZ, out double maxX, out double maxY, out double maxZ, tagFMCoordinateSpace coordinate_system = tagFMCoordinateSpace.eCS_World, object specified_ucs_or_setup = null)
+        { minX = Box[0]; minY = Box[1]; minZ = Box[2]; maxX = Box[3]; maxY = Box[4]; maxZ = Box[5]; }
+
+        public string Name { get; set; } = "Stock";
+        public void Delete(bool invalidate_toolpaths = true) => throw new NotImplementedException();
+        public tagFMStockType Type => throw new NotImplementedException();
+        public void GetLocation(out double X, out double Y, out double Z) => throw new NotImplementedException();
+        public tagFMIndexType IndexType { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
+        public bool ToolDominant { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
+        public bool SingleProgram { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
+        public string TouchOffSetup { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
+        public bool SingleProgramWithProgramStop { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
+        public void ExportToSTL(string stl_file_name, out string err_msg) => throw new NotImplementedException();
     }
 
     /// <summary>An operation: its own attributes, falling back to the document's.</summary>

@@ -36,6 +36,36 @@ Public Class ImportViseTests
         Assert.True(F.Alternative_Holding.Enabled)
     End Sub
 
+    ' The extents of an STL file: min X, Y, Z, max X, Y, Z.
+    Private Function Bounds(ByVal Stl As String) As Double()
+        Dim B() As Double = {Double.MaxValue, Double.MaxValue, Double.MaxValue, Double.MinValue, Double.MinValue, Double.MinValue}
+        For Each Row In File.ReadAllLines(Stl).Select(Function(R) R.Split(" "c)).Where(Function(R) R(0) = "vertex")
+            For I = 0 To 2
+                B(I) = Math.Min(B(I), Val(Row(I + 1))) : B(I + 3) = Math.Max(B(I + 3), Val(Row(I + 1)))
+            Next
+        Next
+        Return B.Select(Function(V) Math.Round(V, 6)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub I2_Import_places_the_vise_and_parallels_against_FeatureCAMs_stock()
+        Dim App As New FeatureCAM.StandInApplication()
+        App.Document.StockBox.Box = {0, 0, 0, 4, 2, 1}
+        App.MakeRunning()
+        Try
+            Dim F = Main_Form()
+            F.Add_Para.Checked = True
+            F.Z_Holding.Text = "0.25"
+            F.Import.PerformClick()
+            Assert.Equal(3, App.Document.SolidFiles.Count)
+            Assert.Equal({-1, -2.5, -4.25, 5, 8.902, 0.25}, Bounds(App.Document.SolidFiles(0)))
+            Assert.Equal({-1, 0, -0.5, 5, 0.125, 0}, Bounds(App.Document.SolidFiles(1)))
+            Assert.Equal({-1, 1.875, -0.5, 5, 2, 0}, Bounds(App.Document.SolidFiles(2)))
+        Finally
+            AppDomain.CurrentDomain.SetData("FeatureCAM.Application", Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub I3_Parameters_OK_rewrites_only_the_chosen_vises_section()
         Dim F = Main_Form()
