@@ -3,6 +3,7 @@
 //   CREATE <TYPE> ['name']                  new entity (auto-named 1, 2, ...), made active
 //   ACTIVATE|DELETE <TYPE> 'name', RENAME <TYPE> 'old' 'new'
 //   EDIT <TYPE> 'name' LIMITS x0 y0 z0 x1 y1 z1      extents (EDIT BLOCK LIMITS ... for the block)
+//   IMPORT MODEL 'file.stl'                 new model named after an ASCII STL file, its extents from the vertices
 //   EDIT <TYPE> 'name' PARAMETER <group> <setting> <value>
 //   PRINT ENTITY <TYPE>, PRINT ENTITY PARAMETERS <TYPE> 'name', SIZE <TYPE> 'name', SIZE BLOCK, SIZE MODEL
 //   DIALOGS MESSAGE|ERROR ON|OFF, ECHO ON|OFF, GUI ON|OFF
@@ -96,6 +97,12 @@ namespace PowerSolutionStandIn
                         .Select(e => (e.Active ? "*" : " ") + " '" + e.Name + "'\r\n"));
                 case "SIZE":
                     return Size(type, name);
+                case "IMPORT":
+                    var pts = System.IO.File.ReadAllLines(name).Select(r => r.Trim().Split(' ')).Where(r => r[0] == "vertex")
+                        .Select(r => r.Skip(1).Select(s => double.Parse(s, CultureInfo.InvariantCulture)).ToArray()).ToList();
+                    Entities.Add(new Entity { Type = type, Name = System.IO.Path.GetFileNameWithoutExtension(name),
+                        Limits = Enumerable.Range(0, 6).Select(i => i < 3 ? pts.Min(p => p[i]) : pts.Max(p => p[i - 3])).ToArray() });
+                    return "";
                 case "DIALOGS":
                     bool on = w.Count > 2 && w[2].ToUpperInvariant() == "ON";
                     if (type == "MESSAGE") MessageDialogs = on;

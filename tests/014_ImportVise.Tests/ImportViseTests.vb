@@ -14,13 +14,27 @@ Public Class ImportViseTests
         My.Computer.FileSystem.CopyDirectory("Vises", Path.Combine(Here, "Vises"), True)
     End Sub
 
+    ' The host Form2's question is answered with when both hosts run.
+    Private Choice As String = "FeatureCAM"
+
     Private Function Main_Form() As Form1
+        AddHandler System.Windows.Forms.Application.Idle, AddressOf Answer_Form2
         MyProject.Forms.Form1.Show()
+        RemoveHandler System.Windows.Forms.Application.Idle, AddressOf Answer_Form2
         Return MyProject.Forms.Form1
     End Function
 
+    Private Sub Answer_Form2(ByVal sender As Object, ByVal e As EventArgs)
+        If Not MyProject.Forms.Form2.Visible Then Return
+        If Choice = "PowerMILL" Then MyProject.Forms.Form2.Pmill_Button.Checked = True
+        MyProject.Forms.Form2.Button1.PerformClick()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         MyProject.Forms.Form1 = Nothing
+        MyProject.Forms.Form2 = Nothing
+        Import_Into_FeatureCAM = False
+        Import_Into_PowerMILL = False
         File.Delete(Ini)
         Directory.Delete(Path.Combine(Here, "Vises"), True)
     End Sub
@@ -64,6 +78,19 @@ Public Class ImportViseTests
         Finally
             AppDomain.CurrentDomain.SetData("FeatureCAM.Application", Nothing)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub I2_Import_along_Y_places_the_vise_on_PowerMILLs_block()
+        Dim PowerMILL = RunningObjects.GetObject(, "PMILL.Document")
+        PowerMILL.DoCommand("EDIT BLOCK LIMITS 0 0 0 2 4 1")
+        Choice = "PowerMILL"
+        Dim F = Main_Form()
+        F.Align_Y_pos.Checked = True
+        F.Import.PerformClick()
+        Dim Size As String = ""
+        PowerMILL.DoCommandEx("SIZE MODEL 'Vise 6in'", Size)
+        Assert.Equal("Size of MODEL" & vbCrLf & "Min: -6.902 -1 -4.5" & vbCrLf & "Max: 4.5 5 0" & vbCrLf, Size)
     End Sub
 
     <Fact>
