@@ -22,9 +22,7 @@ Partial Public Class Form1
         Try
             Return GetObject(, ProgId)
         Catch
-            ' No running-object table here: a stand-in host registers under its ProgId in the
-            ' domain's data (as 001 looks for it).
-            Return AppDomain.CurrentDomain.GetData(ProgId)
+            Return Nothing
         End Try
     End Function
 
