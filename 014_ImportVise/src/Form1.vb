@@ -120,8 +120,8 @@ Partial Public Class Form1
     ''' its jaws run along the part, moved to the part's left end, centre or right end plus the X
     ''' offset, with the jaw's face on the part's side (the centre on the part's centre) and the
     ''' top of the jaws the held amount above the part's bottom, written to the temp folder and
-    ''' imported. Alternative holding adds the vise centre offset to the alternative jaw offset. Parallels (L along the jaws, W wide, T high) stand
-    ''' under the part against both jaws.
+    ''' imported. Alternative holding adds the vise centre offset to the alternative jaw offset.
+    ''' Parallels (L along the jaws, W wide, T high) stand under the part against both jaws.
     ''' </summary>
     Private Sub Import_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Import.Click
         Dim X0, Y0, Z0, X1, Y1, Z1 As Double
