@@ -23,7 +23,7 @@ namespace Inventor
     {
     }
 
-    public interface Document
+    public partial interface Document
     {
         string DisplayName { get; set; }
         string FullFileName { get; }

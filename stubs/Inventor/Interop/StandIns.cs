@@ -2,7 +2,7 @@
 // state the calls build. The host example and the tests create them in place of the running host.
 namespace Inventor
 {
-    public class StandInServer : InventorServer
+    public partial class StandInServer : InventorServer
     {
     }
 
@@ -16,7 +16,7 @@ namespace Inventor
         public InventorServer InventorServer { get; private set; }
     }
 
-    public class StandInDocument : Document
+    public partial class StandInDocument : Document
     {
         public StandInDocument(string fullFileName)
         {
