@@ -30,7 +30,8 @@ namespace Autodesk.iLogic.Plugin
         public void Deactivate()
         {
             iLogicCentral.Deactivate();
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(m_inventorServer);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(m_inventorServer))
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(m_inventorServer);
             m_inventorServer = null;
             GC.Collect();
             GC.WaitForPendingFinalizers();

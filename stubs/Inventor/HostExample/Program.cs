@@ -1,0 +1,33 @@
+// Host example: plays the 3D CAD server host. It creates 003's add-in, activates it with the
+// stand-in site, runs the rule file named on the command line on a stand-in document through the
+// add-in's Automation object, prints what the rule did, and deactivates the add-in.
+using System;
+using System.Diagnostics;
+using System.IO;
+using Autodesk.iLogic.Core;
+using Autodesk.iLogic.Plugin;
+
+namespace Inventor
+{
+    internal static class Program
+    {
+        private static int Main(string[] args)
+        {
+            if (args.Length < 1)
+            {
+                Console.WriteLine("usage: InventorHostExample.exe <rule file> [document file name]");
+                return 2;
+            }
+            Trace.Listeners.Add(new ConsoleTraceListener());
+            var document = new StandInDocument(Path.GetFullPath(args.Length > 1 ? args[1] : "Part1.ipt"));
+            var addIn = new PluginServer();
+            addIn.Activate(new StandInAddInSite(new StandInServer()), true);
+
+            bool ran = ((iLogicAutomation)addIn.Automation).RunExternalRule(document, args[0]);
+            Console.WriteLine("Rule " + args[0] + (ran ? " ran." : " did not run.") + " Document name: " + document.DisplayName);
+
+            addIn.Deactivate();
+            return ran ? 0 : 1;
+        }
+    }
+}
