@@ -43,11 +43,15 @@ namespace Autodesk.iLogic.Exec
             }
 
             // The same sources and references give the same name, so an unchanged rule is not
-            // compiled again, unless a referenced DLL is recent.
+            // compiled again, unless a referenced DLL is recent or its file went with the temp files.
             string assemName = "Rule" + RuleSourceHash.Calculate(dllPaths, new List<string>(), sources);
-            if (OurDomainManager.GetData<bool>(curDomain, OurDomainManager.ADllIsRecentPropertyName))
-                assemName += "_" + OurDomainManager.GetData<int>(curDomain, OurDomainManager.DllCountPropertyName);
             Assembly assem = OurDomainManager.FindLoadedAssembly(assemName);
+            if (OurDomainManager.GetData<bool>(curDomain, OurDomainManager.ADllIsRecentPropertyName)
+                || (assem != null && !File.Exists(assem.Location)))
+            {
+                assemName += "_" + OurDomainManager.GetData<int>(curDomain, OurDomainManager.DllCountPropertyName);
+                assem = OurDomainManager.FindLoadedAssembly(assemName);
+            }
             string assemPath = assem != null ? assem.Location : null;
             if (assem == null)
             {
