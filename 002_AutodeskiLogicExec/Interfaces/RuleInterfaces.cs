@@ -32,6 +32,8 @@ namespace Autodesk.iLogic.Interfaces
         void SetCompilerMessages(string errors, string warnings, string title);
         /// <summary>The document the rule runs on.</summary>
         Inventor.Document Document { get; }
+        /// <summary>ThisDoc of the rule: the runtime object over the document.</summary>
+        ICadDoc ThisDoc { get; }
     }
 
     /// <summary>

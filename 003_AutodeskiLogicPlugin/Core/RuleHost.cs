@@ -7,7 +7,7 @@ namespace Autodesk.iLogic.Core
     /// <summary>
     /// The host one rule run gets: wraps the rule's statements into a class, maps compiled lines
     /// back to the user's lines, hands compile messages to the add-in, and gives the rule its
-    /// document (ThisDocument in the rule).
+    /// document (ThisDocument in the rule) and 008's runtime object over it (ThisDoc).
     /// </summary>
     internal class RuleHost : IRulesHost
     {
@@ -18,8 +18,10 @@ namespace Autodesk.iLogic.Core
             "Public Class ThisRule\n" +
             "Implements Autodesk.iLogic.Interfaces.IRuleInterface\n" +
             "Private ThisDocument As Inventor.Document\n" +
+            "Private ThisDoc As Autodesk.iLogic.Interfaces.ICadDoc\n" +
             "Public Sub SetHost(host As Autodesk.iLogic.Interfaces.IRulesHost) Implements Autodesk.iLogic.Interfaces.IRuleInterface.SetHost\n" +
             "ThisDocument = host.Document\n" +
+            "ThisDoc = host.ThisDoc\n" +
             "End Sub\n" +
             "Public Sub RuleParametersInit() Implements Autodesk.iLogic.Interfaces.IRuleInterface.RuleParametersInit\n" +
             "End Sub\n" +
@@ -35,6 +37,7 @@ namespace Autodesk.iLogic.Core
         {
             m_addin = addin;
             Document = doc;
+            ThisDoc = new Autodesk.iLogic.Runtime.CadDoc(doc);
         }
 
         internal string WrapRule(string ruleText)
@@ -43,6 +46,8 @@ namespace Autodesk.iLogic.Core
         }
 
         public Document Document { get; private set; }
+
+        public ICadDoc ThisDoc { get; private set; }
 
         public IErrorList GetErrorList()
         {

@@ -17,6 +17,7 @@ namespace Autodesk.iLogic.Exec.Tests
             public readonly List<string> Errors = new List<string>();
             public string Messages = "";
             public Document Document { get; } = new StandInDocument("Part1.ipt");
+            public ICadDoc ThisDoc => null;
             public IErrorList GetErrorList() => this;
             public string CompileErrorDialogTitle(string ruleName) => ruleName;
             public int GetUserLineNum(int compiledLine) => compiledLine;

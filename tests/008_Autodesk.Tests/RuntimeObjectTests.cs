@@ -100,6 +100,24 @@ public class RuntimeObjectTests
 	}
 
 	[Fact]
+	public void D1_RuleReadsThisDocThroughTheAddIn()
+	{
+		var addIn = new Autodesk.iLogic.Plugin.PluginServer();
+		addIn.Activate(new StandInAddInSite(new StandInServer()), true);
+		try
+		{
+			var doc = new StandInDocument(InFolder("bracket.ipt"));
+			Assert.True(((Autodesk.iLogic.Core.iLogicAutomation)addIn.Automation).RunRuleText(doc, "names",
+				"ThisDocument.DisplayName = ThisDoc.get_FileName(False) & \"|\" & ThisDoc.Path"));
+			Assert.Equal("bracket|" + m_folder, doc.DisplayName);
+		}
+		finally
+		{
+			addIn.Deactivate();
+		}
+	}
+
+	[Fact]
 	public void D2_SheetsByNameAndNotADrawing()
 	{
 		Sheet first;
