@@ -126,7 +126,7 @@ namespace Autodesk.iLogic.Exec
             Microsoft.CodeAnalysis.Emit.EmitResult emitted;
             using (FileStream dll = File.Create(results.PathToAssembly))
                 emitted = compilation.Emit(dll);
-            results.TempFiles.AddFile(results.PathToAssembly, false);
+            results.TempFiles.AddFile(results.PathToAssembly, true);
             foreach (Diagnostic diag in emitted.Diagnostics)
             {
                 if (diag.Severity != DiagnosticSeverity.Error && diag.Severity != DiagnosticSeverity.Warning)

@@ -13,6 +13,7 @@ namespace Autodesk.iLogic.Core
     {
         private const string Header =
             "Imports System\n" +
+            "Imports System.Collections.Generic\n" +
             "Imports Microsoft.VisualBasic\n" +
             "Imports Inventor\n" +
             "Public Class ThisRule\n" +
