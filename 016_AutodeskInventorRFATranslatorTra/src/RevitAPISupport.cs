@@ -2,6 +2,7 @@ using System.Collections.Generic;
 
 using Autodesk.Revit.DB;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
+using Plane = Autodesk.Revit.DB.Plane;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 {

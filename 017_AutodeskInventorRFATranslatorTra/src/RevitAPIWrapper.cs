@@ -2,6 +2,7 @@ using System;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 {
+#if SECOND_COPY // 016's RevitAPIWrapper (in RevitAPISupport.cs) is built; only typedef<T> below is taken from this file
     /// <summary>
     /// Wrapper class for deprecated Revit methods.
     /// </summary>
@@ -51,6 +52,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
             return new AssetWrapper(asset);
         }
     }
+#endif
 
     /// <summary>
     /// Holds a single value of T and forwards equality, hashing and text to it. Arithmetic and

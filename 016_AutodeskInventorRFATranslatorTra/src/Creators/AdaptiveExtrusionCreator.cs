@@ -6,6 +6,8 @@ using System;
 using System.Collections.Generic;
 using Extrusion = Autodesk.Inventor.RFATranslator.Translate.Component.Extrusion;
 using Sketch = Autodesk.Inventor.RFATranslator.Translate.Component.Sketch;
+using ReferencePlane = Autodesk.Revit.DB.ReferencePlane;
+using Plane = Autodesk.Revit.DB.Plane;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

@@ -3,6 +3,7 @@ using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using RevitAPI = Autodesk.Revit.DB;
 using RevitAPIExceptions = Autodesk.Revit.Exceptions;
+using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

@@ -3,6 +3,7 @@ using Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.Exceptions;
+using Parameter = Autodesk.Revit.DB.Parameter;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using RevitAPI = Autodesk.Revit.DB;
+using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

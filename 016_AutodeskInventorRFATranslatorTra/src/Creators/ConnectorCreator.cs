@@ -3,6 +3,7 @@ using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
 using Autodesk.Revit.Exceptions;
 using ApplicationException = Autodesk.Revit.Exceptions.ApplicationException;
+using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {
@@ -605,17 +606,17 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                             .Set(ductConnectorDefinition.FlowFactor);
                     }
 
-                    ((revitDuctConnector.
+                    (revitDuctConnector.
                         get_Parameter(Autodesk.Revit.DB.BuiltInParameter.RBS_DUCT_LOSS_METHOD_PARAM))
-                        .Set((int)GetRevitDuctLossMethod(ductConnectorDefinition.LossMethod)));
+                        .Set((int)GetRevitDuctLossMethod(ductConnectorDefinition.LossMethod));
 
                     // A coefficient is written only for the Coefficient method, and an expression
                     // only for PressureDrop. NoLoss writes no value.
                     if (ductConnectorDefinition.LossMethod == BIMConnector.BIMDuctLossMethodType.Coefficient)
                     {
-                        ((revitDuctConnector.
+                        (revitDuctConnector.
                             get_Parameter(Autodesk.Revit.DB.BuiltInParameter.RBS_DUCT_LOSS_COEFFICIENT_PARAM))
-                            .Set(ductConnectorDefinition.LossCoefficient));
+                            .Set(ductConnectorDefinition.LossCoefficient);
                     }
                     else if (ductConnectorDefinition.LossMethod == BIMConnector.BIMDuctLossMethodType.PressureDrop)
                     {

@@ -91,7 +91,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 			Arc curve = _revitObjectFactory.NewCircle(plane, radius);
 			curveArray.Append(curve);
 			SketchPlane sketchPlane = _revitObjectFactory.NewSketchPlane(plane);
-			return _revitObjectFactory.NewExtrusion(sketchPlane, curveArrArray, 0.0, height, isSilke: true);
+			return _revitObjectFactory.NewExtrusion(sketchPlane, curveArrArray, 0.0, height, isSolid: true);
 		}
 	}
 }

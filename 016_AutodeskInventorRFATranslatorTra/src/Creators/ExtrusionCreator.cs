@@ -2,21 +2,17 @@ using System;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.ApplicationServices;
 
-using CreatorHelper = Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils.MatchInvDisplayStyleToRevitObjectStyle;
-using RevitObjStyleKnownParamTools = Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils.RevitObjectStyleKnownParameterTools;
 
-using GeometryUtils = Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils.OrderCurvesGeometryUtils;
-using Enum = Autodesk.Inventor.RFATranslator.Translate.Component.EnumFactory;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
 
-using VirtualSketchUtils = Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils.VirtualSketchUtils;
 using Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 
 using Element = Autodesk.Inventor.RFATranslator.Translate.Component.Element;
 using Extrusion = Autodesk.Inventor.RFATranslator.Translate.Component.Extrusion;
 using Sketch = Autodesk.Inventor.RFATranslator.Translate.Component.Sketch;
 using ReferencePlane = Autodesk.Revit.DB.ReferencePlane;
+using Plane = Autodesk.Revit.DB.Plane;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

@@ -3,6 +3,8 @@ using System.Linq;
 using Autodesk.Revit.DB;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
+using Parameter = Autodesk.Inventor.RFATranslator.Translate.Component.Parameter;
+using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

@@ -3,6 +3,7 @@ using System.Linq;
 using Autodesk.Revit.DB;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
+using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

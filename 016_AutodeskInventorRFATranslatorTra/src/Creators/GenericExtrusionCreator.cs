@@ -4,6 +4,9 @@ using System.Linq;
 using Autodesk.Revit.DB;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
+using Extrusion = Autodesk.Revit.DB.Extrusion;
+using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
+using ReferencePlane = Autodesk.Revit.DB.ReferencePlane;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

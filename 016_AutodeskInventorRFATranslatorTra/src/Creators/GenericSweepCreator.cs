@@ -5,6 +5,8 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using ErrorDefinition = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
+using Sketch = Autodesk.Inventor.RFATranslator.Translate.Component.Sketch;
+using Sweep = Autodesk.Inventor.RFATranslator.Translate.Component.Sweep;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

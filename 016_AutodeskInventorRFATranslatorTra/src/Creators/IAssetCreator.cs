@@ -1,4 +1,4 @@
-using RevitAPIWrapper;
+using AssetWrapper = Autodesk.Inventor.RFATranslator.Translate.RevitServer.RevitAPIWrapper.AssetWrapper;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

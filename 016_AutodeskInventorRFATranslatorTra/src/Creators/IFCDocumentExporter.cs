@@ -2,7 +2,7 @@ using System;
 using System.IO;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Inventor.RFATranslator.Translate.Component.ShareMemory;
-using Autodesk.Inventor.RFATranslator.Translate.Component.ShareMemory.RevitSharedData;
+using static Autodesk.Inventor.RFATranslator.Translate.Component.ShareMemory.RevitSharedData;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
 using Autodesk.Revit.DB;
 

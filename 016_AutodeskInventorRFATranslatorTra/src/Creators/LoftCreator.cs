@@ -5,6 +5,10 @@ using ApplicationException = Autodesk.Revit.Exceptions.ApplicationException;
 using System;
 using System.Linq;
 using ErrorDefinition = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
+using Plane = Autodesk.Revit.DB.Plane;
+using Sketch = Autodesk.Inventor.RFATranslator.Translate.Component.Sketch;
+using Arc = Autodesk.Revit.DB.Arc;
+using Line = Autodesk.Revit.DB.Line;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

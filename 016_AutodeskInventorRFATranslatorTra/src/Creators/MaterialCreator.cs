@@ -1,8 +1,7 @@
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
 using Autodesk.Revit.DB;
-using RevitAPIWrapper;
-using AssetWrapper = RevitAPIWrapper.AssetWrapper;
+using AssetWrapper = Autodesk.Inventor.RFATranslator.Translate.RevitServer.RevitAPIWrapper.AssetWrapper;
 using ElementId = Autodesk.Revit.DB.ElementId;
 using ApplicationException = Autodesk.Revit.Exceptions.ApplicationException;
 using System;

@@ -6,6 +6,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
     using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
     using Autodesk.Revit.DB;
     using ProfilePath = System.Collections.Generic.List<Autodesk.Inventor.RFATranslator.Translate.Component.ProfileEntity>;
+    using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 
     /// <summary>
     /// Aligns each profile curve with the sketch reference curve it was created from, so the

@@ -7,6 +7,7 @@ using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.Err
 using Exceptions = Autodesk.Revit.Exceptions;
 using Revolution = Autodesk.Inventor.RFATranslator.Translate.Component.Revolution;
 using Sketch = Autodesk.Inventor.RFATranslator.Translate.Component.Sketch;
+using Line = Autodesk.Revit.DB.Line;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

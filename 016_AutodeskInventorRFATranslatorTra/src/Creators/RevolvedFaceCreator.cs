@@ -6,6 +6,7 @@ using System.Collections.Generic;
 using System.Linq;
 using ApplicationException = Autodesk.Revit.Exceptions.ApplicationException;
 using ErrorDefinition = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
+using RevolvedFace = Autodesk.Inventor.RFATranslator.Translate.Component.RevolvedFace;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 {

@@ -1,5 +1,5 @@
 using Autodesk.Revit.DB;
-using RevitAPIWrapper;
+using AssetWrapper = Autodesk.Inventor.RFATranslator.Translate.RevitServer.RevitAPIWrapper.AssetWrapper;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 {

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 
 using Autodesk.Revit.DB;
+using PlanarFace = Autodesk.Revit.DB.PlanarFace;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 {

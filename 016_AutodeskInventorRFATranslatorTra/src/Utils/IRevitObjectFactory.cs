@@ -4,7 +4,7 @@ using Autodesk.Revit.DB.Mechanical;
 using Autodesk.Revit.DB.Plumbing;
 using Autodesk.Revit.DB.Structure;
 using Autodesk.Revit.DB.Electrical;
-using RevitAPIWrapper;
+using AssetWrapper = Autodesk.Inventor.RFATranslator.Translate.RevitServer.RevitAPIWrapper.AssetWrapper;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 {

@@ -1,4 +1,5 @@
 using Autodesk.Inventor.RFATranslator.Translate.Component;
+using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 {

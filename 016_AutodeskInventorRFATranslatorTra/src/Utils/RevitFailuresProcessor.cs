@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Revit.DB;
+using ErrorDefinitions = Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 {

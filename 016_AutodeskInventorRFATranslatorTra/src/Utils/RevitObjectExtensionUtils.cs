@@ -1,5 +1,8 @@
 using Autodesk.Revit.DB;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
+using Plane = Autodesk.Revit.DB.Plane;
+using PlanarFace = Autodesk.Revit.DB.PlanarFace;
+using ReferencePlane = Autodesk.Revit.DB.ReferencePlane;
 
 namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 {

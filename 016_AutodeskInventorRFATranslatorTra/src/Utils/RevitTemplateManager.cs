@@ -1,6 +1,6 @@
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
-using Autodesk.Inventor.RFATranslator.Translate.Component.RFAExportSettings;
+using static Autodesk.Inventor.RFATranslator.Translate.Component.RFAExportSettings;
 using Autodesk.Inventor.RFATranslator.Translate.Component.ShareMemory;
 using Autodesk.Revit.ApplicationServices;
 using System.Collections.Generic;

@@ -84,6 +84,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
         }
     }
 
+#if SECOND_COPY // 016's CommonFaceMatcher is built; this copy stays out of the build
     class CommonFaceMatcher : RevitFaceMatcher, IRevitFaceMatcher
     {
         public CommonFaceMatcher(Creators.ICurveCreatorFactory curveCreatorFactory, IRevitEdgeLoopMatcher edgeLoopMatcher)
@@ -113,4 +114,5 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
                                              => this.MatchWithOuterLoopGenerations(revitOuterLoopGenerations, revitFace));
         }
     }
+#endif
 }
