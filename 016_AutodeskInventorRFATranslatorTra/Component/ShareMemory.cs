@@ -21,7 +21,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.Component.ShareMemory
 
     [Serializable] public class RevitSharedData
     {
-        public enum RevitRunningStatus { Normal, Converting, Success, SaveRevitFileFailed, SaveRVTFileFailed }
+        public enum RevitRunningStatus { Normal, Converting, Success, SaveRevitFileFailed, SaveRVTFileFailed, E_RUN_FAIL }
         public RevitRunningStatus RunningStatus { get; set; }
         public List<CreatorError> Errors { get; set; } = new List<CreatorError>();
         public List<uint> ObjectsFinishedCreating { get; set; } = new List<uint>();

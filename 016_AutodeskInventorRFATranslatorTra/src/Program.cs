@@ -59,9 +59,8 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
         [HandleProcessCorruptedStateExceptions]
         static void CreateFileWithRevitServer(InventorSharedData invData, MemoryMapShare shareMemory, CreatorLogWriter logWriter)
         {
-            // Starts as Success, so a creation failure before the export step still reports
-            // Success unless the export sets another status.
-            RevitSharedData.RevitRunningStatus runningStatus = RevitSharedData.RevitRunningStatus.Success;
+            // Starts as a failure; only the exporter reports success.
+            RevitSharedData.RevitRunningStatus runningStatus = RevitSharedData.RevitRunningStatus.E_RUN_FAIL;
 
             string applicationName = invData.InventorApplicationName;
             string applicationVersion = invData.InventorDisplayVersion;

@@ -164,22 +164,27 @@ namespace Autodesk.Revit.DB
         void Write(string path, string header)
         {
             if (IsClosed) throw new Exceptions.InvalidOperationException("The document is closed.");
-            var lines = new List<string> { (IsFamilyDocument ? "family document" : "project document") + " \"" + Title + "\" from template \"" + Path.GetFileName(Template) + "\", " + header };
+            File.WriteAllLines(path, new[] { (IsFamilyDocument ? "family document" : "project document") + " \"" + Title + "\" from template \"" + Path.GetFileName(Template) + "\", " + header }.Concat(Contents()));
+        }
+
+        internal IEnumerable<string> Contents()
+        {
+            var lines = new List<string>();
             if (OwnerFamily != null) lines.Add("category " + OwnerFamily.FamilyCategory.Name + (OwnerFamily.get_Parameter(BuiltInParameter.OMNICLASS_CODE).HasValue ? " omniclass " + OwnerFamily.get_Parameter(BuiltInParameter.OMNICLASS_CODE).AsString() : ""));
             if (FamilyManager != null) lines.AddRange(FamilyManager.Describe());
-            lines.AddRange(elements.Where(e => !(e is View || e is ViewFamilyType || e is Family)).Select(e => e.Describe()));
-            File.WriteAllLines(path, lines);
+            lines.AddRange(elements.Where(e => !(e is View || e is ViewFamilyType || e == OwnerFamily)).Select(e => e.Describe()));
+            return lines;
         }
 
         public bool Close(bool saveModified) { IsClosed = true; return true; }
 
-        /// <summary>Loads a family document into this project: the family and one symbol a family type.</summary>
-        public Family LoadFamily(Document familyDocument)
+        /// <summary>Loads this family document into the target: the family and one symbol a family type.</summary>
+        public Family LoadFamily(Document targetDocument)
         {
-            if (familyDocument == null || !familyDocument.IsFamilyDocument) throw new Exceptions.ArgumentException("Not a family document.");
-            var family = Add(new Family { Name = familyDocument.Title, FamilyCategory = familyDocument.OwnerFamily.FamilyCategory });
-            var names = familyDocument.FamilyManager.types.Select(t => t.Name).DefaultIfEmpty(familyDocument.Title);
-            foreach (string name in names) family.symbols.Add(Add(new FamilySymbol { Name = name, Family = family }).Id);
+            if (!IsFamilyDocument) throw new Exceptions.ArgumentException("Not a family document.");
+            var family = targetDocument.Add(new Family { Name = Title, FamilyCategory = OwnerFamily.FamilyCategory, contents = Contents().ToList() });
+            foreach (string name in FamilyManager.types.Select(t => t.Name).DefaultIfEmpty(Title))
+                family.symbols.Add(targetDocument.Add(new FamilySymbol { Name = name, Family = family }).Id);
             return family;
         }
 

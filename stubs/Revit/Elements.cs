@@ -167,7 +167,9 @@ namespace Autodesk.Revit.DB
     public class Family : Element
     {
         internal readonly List<ElementId> symbols = new List<ElementId>();
+        internal List<string> contents = new List<string>();
         public Category FamilyCategory { get; set; }
+        internal override string Describe() { return string.Join(Environment.NewLine + "  ", new[] { base.Describe() }.Concat(contents)); }
         public ISet<ElementId> GetFamilySymbolIds() { return new HashSet<ElementId>(symbols); }
     }
 
@@ -289,7 +291,7 @@ namespace Autodesk.Revit.DB
     {
         public string FilePath { get; internal set; }
         public Transform Transform { get; internal set; } = Transform.Identity;
-        internal override string Describe() { return base.Describe() + " imported from \"" + FilePath + "\""; }
+        internal override string Describe() { return base.Describe() + " imported from \"" + FilePath + "\" at " + Transform.Origin; }
     }
 
     public class ConnectorElement : Element
@@ -395,6 +397,8 @@ namespace Autodesk.Revit.DB
                 copy.Name = source.Name;
                 var sourceForm = source as CombinableElement;
                 if (sourceForm != null) ((CombinableElement)copy).solid = Shapes.Transformed(sourceForm.solid, transform, copy);
+                var import = source as ImportInstance;
+                if (import != null) { ((ImportInstance)copy).FilePath = import.FilePath; ((ImportInstance)copy).Transform = transform.Multiply(import.Transform); }
                 copies.Add(document.Add(copy).Id);
             }
             return copies;

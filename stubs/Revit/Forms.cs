@@ -137,7 +137,7 @@ namespace Autodesk.Revit.Creation
             var face = planarFace.Target as PlanarFace;
             if (face == null) throw new Exceptions.ArgumentException("The reference is no planar face.");
             var arc = edge?.AsCurve() as Arc;
-            XYZ origin = arc != null ? arc.Center : Shapes.Centroid(face.EdgeLoops.First().Select(e => e.AsCurve().GetEndPoint(0)));
+            XYZ origin = arc != null ? arc.Center : Shapes.Centroid(face.EdgeLoops.First().SelectMany(e => new[] { e.AsCurve().GetEndPoint(0), e.AsCurve().Evaluate(0.5, true) }));
             XYZ z = face.FaceNormal, x = (edge != null ? (edge.AsCurve().GetEndPoint(1) - edge.AsCurve().GetEndPoint(0)) : XYZ.Zero);
             if (x.IsZeroLength() || x.CrossProduct(z).IsZeroLength()) x = (Math.Abs(z.Z) < 0.9 ? XYZ.BasisZ : XYZ.BasisX).CrossProduct(z);
             x = (x - z * x.DotProduct(z)).Normalize();

@@ -39,7 +39,7 @@ namespace Autodesk.Revit.DB
         public static XYZ operator -(XYZ a) { return a.Negate(); }
         public static XYZ operator *(XYZ a, double s) { return a.Multiply(s); }
         public static XYZ operator *(double s, XYZ a) { return a.Multiply(s); }
-        public override string ToString() { return "(" + X + ", " + Y + ", " + Z + ")"; }
+        public override string ToString() { return "(" + Math.Round(X, 9) + ", " + Math.Round(Y, 9) + ", " + Math.Round(Z, 9) + ")"; }
     }
 
     public class Transform : APIObject
@@ -96,6 +96,8 @@ namespace Autodesk.Revit.DB
     {
         public Reference Reference { get; internal set; }
         public abstract XYZ GetEndPoint(int index);
+        /// <summary>The point at the normalized parameter (0 start, 1 end).</summary>
+        public abstract XYZ Evaluate(double parameter, bool normalized);
         public abstract Curve CreateTransformed(Transform t);
         public virtual double Length { get { return GetEndPoint(0).DistanceTo(GetEndPoint(1)); } }
         public bool IsBound { get { return true; } }
@@ -116,6 +118,7 @@ namespace Autodesk.Revit.DB
         XYZ p0, p1;
         public static Line CreateBound(XYZ p0, XYZ p1) { return new Line { p0 = p0, p1 = p1 }; }
         public override XYZ GetEndPoint(int index) { return index == 0 ? p0 : p1; }
+        public override XYZ Evaluate(double t, bool normalized) { return p0 + (p1 - p0) * t; }
         public XYZ Origin { get { return p0; } }
         public XYZ Direction { get { return (p1 - p0).Normalize(); } }
         public override Curve CreateTransformed(Transform t) { return CreateBound(t.OfPoint(p0), t.OfPoint(p1)); }
@@ -132,6 +135,7 @@ namespace Autodesk.Revit.DB
         public XYZ Normal { get { return XDirection.CrossProduct(YDirection); } }
         XYZ At(double a) { return Center + XDirection * (Radius * Math.Cos(a)) + YDirection * (Radius * Math.Sin(a)); }
         public override XYZ GetEndPoint(int index) { return At(index == 0 ? a0 : a1); }
+        public override XYZ Evaluate(double t, bool normalized) { return At(a0 + (a1 - a0) * t); }
         public override double Length { get { return Radius * (a1 - a0); } }
 
         public static Arc Create(Plane plane, double radius, double startAngle, double endAngle)
