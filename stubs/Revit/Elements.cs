@@ -22,7 +22,15 @@ namespace Autodesk.Revit.DB
 
     public class Element : APIObject
     {
-        internal readonly Dictionary<BuiltInParameter, Parameter> parameters = new Dictionary<BuiltInParameter, Parameter>();
+        internal Dictionary<BuiltInParameter, Parameter> parameters = new Dictionary<BuiltInParameter, Parameter>();
+
+        /// <summary>A copy of the element with copies of its parameters, not yet in a document.</summary>
+        internal Element Copy()
+        {
+            var copy = (Element)MemberwiseClone();
+            copy.parameters = parameters.ToDictionary(p => p.Key, p => p.Value.CopyFor(copy));
+            return copy;
+        }
         public ElementId Id { get; internal set; } = ElementId.InvalidElementId;
         public Document Document { get; internal set; }
         public virtual string Name { get; set; } = "";
@@ -67,6 +75,7 @@ namespace Autodesk.Revit.DB
         public Element Element { get; }
         public Definition Definition { get; }
         public FamilyParameter AssociatedFamilyParameter { get; internal set; }
+        internal Parameter CopyFor(Element element) { return new Parameter(element, Definition.Name) { value = value, AssociatedFamilyParameter = AssociatedFamilyParameter }; }
         public bool IsReadOnly { get { return false; } }
         internal bool HasValue { get { return value != null || AssociatedFamilyParameter != null; } }
         public StorageType StorageType
@@ -393,12 +402,11 @@ namespace Autodesk.Revit.DB
             foreach (ElementId id in ids)
             {
                 var source = document.GetElement(id);
-                var copy = (Element)Activator.CreateInstance(source.GetType(), true);
-                copy.Name = source.Name;
-                var sourceForm = source as CombinableElement;
-                if (sourceForm != null) ((CombinableElement)copy).solid = Shapes.Transformed(sourceForm.solid, transform, copy);
-                var import = source as ImportInstance;
-                if (import != null) { ((ImportInstance)copy).FilePath = import.FilePath; ((ImportInstance)copy).Transform = transform.Multiply(import.Transform); }
+                var copy = source.Copy();
+                var form = copy as CombinableElement;
+                if (form != null) form.solid = Shapes.Transformed(form.solid, transform, copy);
+                var import = copy as ImportInstance;
+                if (import != null) import.Transform = transform.Multiply(import.Transform);
                 copies.Add(document.Add(copy).Id);
             }
             return copies;

@@ -111,7 +111,7 @@ namespace Autodesk.Inventor.RFATranslator.Invoker
             part.Features.Add(extrusion);
             m.Add(new SolidBody { Id = 3, AffectedFeaturesId = { extrusion.Id } });
             part.Parameters.Add(Diameter(m));
-            var top = new PlanarFace { Id = 5, SurfaceBodyId = 3, CreatedByFeatureId = extrusion.Id, Plane = new Plane { Normal = V(0, 0, 1), RootPoint = P(0, 0, 0.5) } };
+            var top = m.Add(new PlanarFace { Id = 5, SurfaceBodyId = 3, CreatedByFeatureId = extrusion.Id, Plane = new Plane { Normal = V(0, 0, 1), RootPoint = P(0, 0, 0.5) } });
             part.Connectors.Add(Pipe(m, new BIMConnector.ReferencedConnectorLocation { FaceLocation = top, Direction = V(0, 0, 1) }));
             return part;
         }
