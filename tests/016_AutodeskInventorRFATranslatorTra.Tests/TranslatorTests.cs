@@ -111,6 +111,17 @@ namespace Autodesk.Inventor.RFATranslator.Translate.Tests
         }
 
         [Fact]
+        public void TemplatesFollowLanguageDisplayUnitAndTemplateType()
+        {
+            var imperial = new RevitTemplateManager(app, RevitLanguage.English_USA, InventorSharedData.DisplayUnit.DisplayUnit_Imperial);
+            var german = new RevitTemplateManager(app, RevitLanguage.German, InventorSharedData.DisplayUnit.DisplayUnit_Imperial);
+
+            Assert.Equal(Path.Combine(app.FamilyTemplatePath, "Imperial_Generic_Model_Adaptive-ENU.rft"), imperial.GetRevitFamilyTemplate(RFAExportSettings.RevitFamilyTemplateType.AdaptiveGeneric));
+            Assert.Equal(Path.Combine(app.FamilyTemplatePath, "Metric_Generic_Model-DEU.rft"), german.GetRevitFamilyTemplate(RFAExportSettings.RevitFamilyTemplateType.UseGenericModel));
+            Assert.EndsWith("Default_M_DEU.rte", german.GetRevitProjectTemplate());
+        }
+
+        [Fact]
         public void ConnectorWithoutAHostFaceIsLoggedAndTheJobGoesOn()
         {
             var job = (DerivedSubstituteRFAExportSettings)InvokerExample.Job(File("valve.rfa"), File("valve.dwg", "drawing"));
