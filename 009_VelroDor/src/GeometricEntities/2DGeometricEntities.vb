@@ -285,7 +285,7 @@ Namespace GeometricEntities
                     Dim normal = trimArc.mCentre - mCentre
                     Dim unitNormal As Vector = normal.Normalize
                     Dim offset As Vector = radius * unitNormal
-                    If solution = 1 Or solution = 3 Then
+                    If solution = 0 Or solution = 3 Then
                         mEndPoint = mCentre + offset
                     Else
                         mStartPoint = mCentre + offset
@@ -388,6 +388,14 @@ Namespace GeometricEntities
         'entity.  Used to test quickly if two volumes of entities could possibly intersect.
         Private mMinBound As Point
         Private mMaxBound As Point
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal minX As Double, ByVal minY As Double, ByVal minZ As Double, ByVal maxX As Double, ByVal maxY As Double, ByVal maxZ As Double)
+            mMinBound = New Point(minX, minY, minZ)
+            mMaxBound = New Point(maxX, maxY, maxZ)
+        End Sub
 
         Property MinX() As Double
             Get

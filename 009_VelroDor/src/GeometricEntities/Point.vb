@@ -90,7 +90,8 @@ Namespace GeometricEntities
 
     Shared Widening Operator CType(ByVal p As Point2D) As Point
         'Use this for possible future expansion to 2D files
-        Return New Point(p.X, p.Y, 0)
+        ' Invalid is carried over, so a failed 2D result (such as no intersection) stays invalid.
+        Return New Point(p.X, p.Y, 0) With {.Invalid = p.Invalid}
     End Operator
 
 #Region " Output to Powershape "

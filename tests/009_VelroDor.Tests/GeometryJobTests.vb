@@ -1,0 +1,62 @@
+' V2: lines, fillets, polylines and point files.
+Public Class GeometryJobTests
+
+    Private Shared Sub Near(ByVal x As Double, ByVal y As Double, ByVal z As Double, ByVal p As Point)
+        Assert.Equal(x, p.X, 6)
+        Assert.Equal(y, p.Y, 6)
+        Assert.Equal(z, p.Z, 6)
+    End Sub
+
+    <Fact>
+    Public Sub LineAtAnAngleEndsOnTheTrimLineAndAParallelOneIsRefused()
+        Dim trimLine As New Line(New Point(5, -10, 0), New Point(5, 10, 0), False)
+        Near(5, 5, 0, New Line(New Point(0, 0, 0), Math.PI / 4, trimLine, False).EndPoint)
+        Assert.ThrowsAny(Of Exception)(Function() New Line(New Point(0, 0, 0), Math.PI / 2, trimLine, False))
+        ' Tangent from (0, 0) to the unit circle at (2, 0): solution 0 lies anticlockwise about the centre.
+        Near(1.5, -Math.Sqrt(3) / 2, 0, New Line(New Point(0, 0, 0), New Arc(New Point(2, 0, 0), 1, False), 0, False).EndPoint)
+    End Sub
+
+    <Fact>
+    Public Sub FilletArcTouchesTheLineAndTheArc()
+        ' Line along +X, circle of radius 1 at (0, 2); fillet radius 1, left of the line, outside
+        ' the circle, the centre further back: (-sqrt3, 1).
+        Dim trimLine As New Line(New Point(-10, 0, 0), New Point(0, 0, 0), False)
+        Dim fillet As New Arc(trimLine, New Arc(New Point(0, 2, 0), 1, False), 1, 0, False)
+        Near(-Math.Sqrt(3), 1, 0, fillet.Centre)
+        Near(-Math.Sqrt(3), 0, 0, fillet.StartPoint)
+        Near(-Math.Sqrt(3) / 2, 1.5, 0, fillet.EndPoint)
+        Assert.Equal(2 * Math.PI / 3, fillet.SpanAngle, 6)
+        ' The circle of radius 1 cannot be touched from inside by a fillet of radius 1.
+        Assert.ThrowsAny(Of Exception)(Function() New Arc(trimLine, New Arc(New Point(0, 2, 0), 1, False), 1, 4, False))
+    End Sub
+
+    <Fact>
+    Public Sub PolyLineOffsetAndTrimToBox()
+        Dim corner As New PolyLine(New Point() {New Point(0, 0, 0), New Point(10, 0, 0), New Point(10, 10, 0)})
+        Dim offset As PolyLine = corner.Offset(1, New Point(0, 0, 0), New Point(10, 10, 0))
+        Near(0, -1, 0, offset(0))
+        Near(11, 10, 0, offset(2))
+
+        Dim across As New PolyLine(New Point2D() {New Point2D(-5, 5), New Point2D(5, 5), New Point2D(15, 5), New Point2D(20, 5)})
+        Dim inside As PolyLine = across.TrimToBox(0, 10, 0, 10)
+        Assert.Equal(3, inside.Points.Length)
+        Near(0, 5, 0, inside(0))
+        Near(5, 5, 0, inside(1))
+        Near(10, 5, 0, inside(2))
+        Assert.Null(across.TrimToBox(30, 40, 0, 10))
+    End Sub
+
+    <Fact>
+    Public Sub PolyLineWrittenAsPointFileReadsBackAsPointArray()
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+        Try
+            Assert.True(New PolyLine(New Point() {New Point(1.5, -2, 3.25), New Point(4, 5, 6)}).WriteToASCIIFile(file))
+            Dim points As New PointArray(file, " ")
+            Assert.Equal(2, points.Count)
+            Near(1.5, -2, 3.25, points(0))
+            Near(4, 5, 6, points(1))
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
+End Class
