@@ -299,7 +299,7 @@ Public Class PowershapeEntity
         Dim MaxString As String = ""
         ' Curves report their extent as a range, while surfaces and solids report a size. Every
         ' other type throws below.
-        Select Case mEntityType
+        Select Case EntityType
             Case EnumEntityType.Curve, EnumEntityType.CompCurve
                 MinString = "MIN_RANGE"
                 MaxString = "MAX_RANGE"

@@ -1,5 +1,5 @@
 // Stand-in for the CopyCAD host's OLE document (ProgId "CopyCAD.Document"), reached late-bound by
-// part 007. It keeps the settings it is told: ADVANCEDOPTS WINDOWS <kind> ON|OFF (INFORMATION,
+// parts 007 and 009 (DoCommand, DoCommandEx, ExecuteEx). It keeps the settings it is told: ADVANCEDOPTS WINDOWS <kind> ON|OFF (INFORMATION,
 // WARNING, MESSAGE, ERROR, STATUSDUP), SET <name> <value>, GUI ON|OFF. The command line answers
 // PRINT <name> with the value set, and only while STATUSDUP is on. Every command is kept in Commands.
 using System;
@@ -22,6 +22,11 @@ namespace PowerSolutionStandIn
         public void DoCommand(string command) => Run(command);
 
         public void DoCommandEx(string command, ref string response) => response = Run(command);
+
+        public void ExecuteEx(string command, ref int result, ref string response) => response = Run(command);
+
+        // Product activation: always refused (both answers stay as the caller set them).
+        public void CheckPAF(string option, ref int type, ref int number) { }
 
         string Run(string command)
         {

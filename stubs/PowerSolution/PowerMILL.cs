@@ -1,5 +1,5 @@
 // Stand-in for the PowerMILL host's OLE document (ProgId "PMILL.Document"), reached late-bound by
-// part 007. It keeps the entities it is told to create and answers from them:
+// parts 007 and 009 (DoCommand, DoCommandEx, ExecuteEx). It keeps the entities it is told to create and answers from them:
 //   CREATE <TYPE> ['name']                  new entity (auto-named 1, 2, ...), made active
 //   ACTIVATE|DELETE <TYPE> 'name', RENAME <TYPE> 'old' 'new'
 //   EDIT <TYPE> 'name' LIMITS x0 y0 z0 x1 y1 z1      extents (EDIT BLOCK LIMITS ... for the block)
@@ -39,6 +39,11 @@ namespace PowerSolutionStandIn
         public void DoCommand(string command) => Run(command);
 
         public void DoCommandEx(string command, ref string response) => response = Run(command);
+
+        public void ExecuteEx(string command, ref int result, ref string response) => response = Run(command);
+
+        // Product activation: always refused (both answers stay as the caller set them).
+        public void CheckPAF(string option, ref int type, ref int number) { }
 
         static string F(double v) => v.ToString("0.######", CultureInfo.InvariantCulture);
 

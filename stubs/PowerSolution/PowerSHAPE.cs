@@ -1,5 +1,5 @@
 // Stand-in for the PowerSHAPE host (ProgIds "PowerSHAPE.Application" and "PSSurfacer.Application") and
-// its model document, reached late-bound by parts 007 and 010. It holds models of plain entities
+// its model document, reached late-bound by parts 007, 009 and 010. It holds models of plain entities
 // (type, id, name, key points; composite curves also keep tangents) and answers from them.
 // Entities are made by commands, one a line (Exec splits on line ends):
 //   CREATE <ARC|COMPCURVE|CURVE|LINE|POINT|SOLID|SURFACE|WORKPLANE|TEXT|SYMBOL> ['name'] [words]
@@ -16,7 +16,7 @@
 //   NESTINGEX SHEET <width> <height>, NESTINGEX PART 'closed curve' (nests the curve's area on the last sheet).
 // Evaluate reads SELECTION|CREATED|UPDATED .NUMBER, .NAME[i], .TYPE[i], .OBJECT[i].<property>,
 // .MIN_RANGE/.MAX_RANGE[.X|Y|Z]; <TYPE>['name'] or <TYPE>[ID n] .NAME, .ID, .TYPE, .EXISTS,
-// .POINT.NUMBER, .POINT[i], .POSITION, .CLOSED, .MIN_RANGE, .MAX_RANGE; MODEL.SELECTED,
+// .POINT.NUMBER, .POINT[i], .POSITION, .CLOSED, .MIN_RANGE|MIN_SIZE, .MAX_RANGE|MAX_SIZE; MODEL.SELECTED,
 // UNIT[LENGTH].NAME, NESTINGEX.INFO. Every command line is kept in Commands. The environment
 // variable POWERSHAPE_STANDIN_MODEL names a model file the session opens when it starts.
 using System;
@@ -48,6 +48,8 @@ namespace PowerSolutionStandIn
         public int Version { get; set; } = 9000;
         public bool Visible { get; set; }
         public int WindowState { get; set; }
+        public bool FormsShown;
+        public void ShowForms(bool show) => FormsShown = show;
         PSEntity _creating;
         double[] _move;
         List<PSEntity> _clipboard = new List<PSEntity>();
@@ -247,6 +249,7 @@ namespace PowerSolutionStandIn
         {
             Documents.Add(doc);
             ActiveDocument = doc;
+            doc.App = this;
         }
 
         void Read(string path)
@@ -313,8 +316,10 @@ namespace PowerSolutionStandIn
                 case "EXISTS": return 1;
                 case "CLOSED": return e.Closed ? 1 : 0;
                 case "POSITION": return Component(e.Points[0], seg, at + 1, info);
-                case "MIN_RANGE": return Component(e.Range().Take(3).ToArray(), seg, at + 1, info);
-                case "MAX_RANGE": return Component(e.Range().Skip(3).ToArray(), seg, at + 1, info);
+                case "MIN_RANGE":
+                case "MIN_SIZE": return Component(e.Range().Take(3).ToArray(), seg, at + 1, info);
+                case "MAX_RANGE":
+                case "MAX_SIZE": return Component(e.Range().Skip(3).ToArray(), seg, at + 1, info);
                 case "POINT":
                     if (seg[at].Value == null && seg.Count > at + 1 && seg[at + 1].Key.ToUpperInvariant() == "NUMBER") return e.Points.Count;
                     return Component(e.Points[int.Parse(seg[at].Value, Inv) - 1], seg, at + 1, info);

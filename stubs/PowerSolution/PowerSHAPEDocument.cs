@@ -1,5 +1,5 @@
 // Stand-in for a PowerSHAPE model document (the application's ActiveDocument): its entities, the
-// selection and created lists, the nesting sheets, and the document calls parts 007 and 010 make
+// selection and created lists, the nesting sheets, and the document calls parts 007, 009 and 010 make
 // (workplanes, object ids, nearest point, minimum distance, composite-curve point data). Distances
 // and nearest points are taken on each entity's polyline through its key points.
 using System;
@@ -34,6 +34,49 @@ namespace PowerSolutionStandIn
         internal void Select(IEnumerable<PSEntity> entities) => Selection.AddRange(entities.Where(e => !Selection.Contains(e)).ToList());
 
         public void AbortCommand() { }
+
+        // Part 009's calls: units, undo markers, display, and entities made from coordinates (in mm)
+        // or from other entities; a made entity is the created list and the selection.
+        internal PowerSHAPEApplication App;
+        public string Get_Current_Units() => App.Units;
+        public void SetUndoMarker(int kind, string name) { }
+        public void RebuildDisplay(int compositeId) { }
+        public void DeleteObject(int compositeId) => Entities.RemoveAll(e => e.CompositeId == compositeId);
+        public int CreateLine(double x1, double y1, double z1, double x2, double y2, double z2) => Make("LINE", new[] { x1, y1, z1 }, new[] { x2, y2, z2 });
+        public int Create2DLine(double x1, double y1, double x2, double y2) => Make("LINE", new[] { x1, y1, 0 }, new[] { x2, y2, 0 });
+
+        // Key points: start, middle of the arc, end.
+        public int Create2DArc(double sx, double sy, double cx, double cy, double ex, double ey, int ccw)
+        {
+            double a0 = Math.Atan2(sy - cy, sx - cx), span = Math.Atan2(ey - cy, ex - cx) - a0, r = Math.Sqrt((sx - cx) * (sx - cx) + (sy - cy) * (sy - cy));
+            span = ccw == 1 ? (span <= 0 ? span + 2 * Math.PI : span) : (span >= 0 ? span - 2 * Math.PI : span);
+            return Make("ARC", new[] { sx, sy, 0 }, new[] { cx + r * Math.Cos(a0 + span / 2), cy + r * Math.Sin(a0 + span / 2), 0 }, new[] { ex, ey, 0 });
+        }
+
+        // The block's corners from the workplane (origin, Z axis, Y axis; X = Y x Z) and its sizes along X, Y, Z.
+        public int CreateBlock(object workplane, double length, double width, double thickness)
+        {
+            var v = ((Array)workplane).Cast<object>().Select(x => Convert.ToDouble(x, Inv)).ToArray();
+            double[] z = { v[3], v[4], v[5] }, y = { v[6], v[7], v[8] }, x = { y[1] * z[2] - y[2] * z[1], y[2] * z[0] - y[0] * z[2], y[0] * z[1] - y[1] * z[0] };
+            return Make("SOLID", Enumerable.Range(0, 8).Select(c => Enumerable.Range(0, 3).Select(i =>
+                v[i] + (c & 1) * length * x[i] + (c >> 1 & 1) * width * y[i] + (c >> 2) * thickness * z[i]).ToArray()).ToArray());
+        }
+
+        // The entities' key points joined in the order given.
+        public int CreateCompositeCurve(int number, object ids, int closed, int planar)
+        {
+            var points = ((Array)ids).Cast<object>().Take(number).SelectMany(id => Entities.First(e => e.CompositeId == Convert.ToInt32(id, Inv)).Points).ToList();
+            return Make("COMPCURVE", points.Where((p, i) => i == 0 || Geometry.Distance(p, points[i - 1]) > 1e-9).Concat(points.Take(closed)).ToArray());
+        }
+
+        int Make(string kind, params double[][] points)
+        {
+            var e = Add(PowerSHAPEApplication.KindIndex(kind), null);
+            foreach (var p in points) e.AddPoint(p);
+            Created = new List<PSEntity> { e };
+            Selection = new List<PSEntity> { e };
+            return e.CompositeId;
+        }
 
         public int CreateWorkplane(object values)
         {
