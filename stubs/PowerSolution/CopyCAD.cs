@@ -2,8 +2,13 @@
 // parts 007 and 009 (DoCommand, DoCommandEx, ExecuteEx). It keeps the settings it is told: ADVANCEDOPTS WINDOWS <kind> ON|OFF (INFORMATION,
 // WARNING, MESSAGE, ERROR, STATUSDUP), SET <name> <value>, GUI ON|OFF. The command line answers
 // PRINT <name> with the value set, and only while STATUSDUP is on. Every command is kept in Commands.
+// Models (part 009's mesh transfer) are the DMT files they were read from: GET FILE '<file>' makes the
+// active model (named after the file), SAVE MODEL '<name>' DMT '<file>' writes it back, PRINT ENTITY
+// MODEL lists the models with "*" before the active one.
 using System;
 using System.Collections.Generic;
+using System.IO;
+using System.Linq;
 using System.Runtime.InteropServices;
 
 namespace PowerSolutionStandIn
@@ -18,6 +23,8 @@ namespace PowerSolutionStandIn
         public int Version { get; set; } = 6000;
         public bool Visible { get; set; }
         public int WindowState { get; set; }
+        public readonly Dictionary<string, byte[]> Models = new Dictionary<string, byte[]>(StringComparer.OrdinalIgnoreCase);
+        public string ActiveModel = "";
 
         public void DoCommand(string command) => Run(command);
 
@@ -38,6 +45,12 @@ namespace PowerSolutionStandIn
                 Windows[w[2]] = w[3].ToUpperInvariant() == "ON";
             else if (verb == "SET" && w.Length >= 3)
                 Settings[w[1]] = string.Join(" ", w, 2, w.Length - 2);
+            else if (verb == "GET" && w.Length == 3 && w[1].ToUpperInvariant() == "FILE")
+                Models[ActiveModel = Path.GetFileNameWithoutExtension(w[2].Trim('\'').Replace('\\', '/'))] = File.ReadAllBytes(w[2].Trim('\''));
+            else if (verb == "SAVE" && w.Length == 5 && w[3].ToUpperInvariant() == "DMT" && Models.ContainsKey(w[2].Trim('\'')))
+                File.WriteAllBytes(w[4].Trim('\''), Models[w[2].Trim('\'')]);
+            else if (verb == "PRINT" && w.Length == 3 && w[1].ToUpperInvariant() == "ENTITY" && w[2].ToUpperInvariant() == "MODEL")
+                return string.Concat(Models.Keys.Select(m => (m == ActiveModel ? "*" : " ") + " '" + m + "'\r\n"));
             else if (verb == "GUI" && w.Length >= 2)
                 Gui = w[1].ToUpperInvariant() == "ON";
             else if (verb == "PRINT" && w.Length == 2)

@@ -39,8 +39,19 @@ Public Class HostJobTests
     End Sub
 
     <Fact>
-    Public Sub CopyCADConnectsAndAnswersOnTheCommandLine()
+    Public Sub CopyCADAnswersOnTheCommandLineAndTakesAndGivesBackAMesh()
         Assert.True(CopyCADOLE.Connect())
         Assert.Equal("AUTOSAVE = OFF", CopyCADOLE.ExecuteAndReturnCMDLine("PRINT AUTOSAVE"))
+
+        Dim mesh As New DMT.DMTObject()
+        mesh.AddTriangleBlock(New DMT.DMTObject.clsTriangleBlock(
+            {New DMT.DMTObject.clsTriangleNode(0, 0, 0), New DMT.DMTObject.clsTriangleNode(4, 0, 0), New DMT.DMTObject.clsTriangleNode(0, 3, 1)},
+            New Integer(,) {{0, 1, 2}}))
+        Dim model As String = CopyCADOLE.CreateModelFromDMTObject(mesh)
+        Assert.Equal({model}, CopyCADOLE.GetModelList())
+        Dim back As DMT.DMTObject = CopyCADOLE.GetDMTObjectFromModel(model)
+        Assert.Equal(1, back.TotalNumberOfTriangles)
+        Assert.Equal(1.0, back.GetBoundingBox().MaxZ)
+        Assert.Null(CopyCADOLE.GetDMTObjectFromModel("Missing"))
     End Sub
 End Class
