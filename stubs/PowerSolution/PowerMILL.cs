@@ -1,8 +1,9 @@
 // Stand-in for the PowerMILL host's OLE document (ProgId "PMILL.Document"), reached late-bound by
-// part 007. It keeps the entities it is told to create and answers from them:
+// parts 007 and 009 (DoCommand, DoCommandEx, ExecuteEx). It keeps the entities it is told to create and answers from them:
 //   CREATE <TYPE> ['name']                  new entity (auto-named 1, 2, ...), made active
 //   ACTIVATE|DELETE <TYPE> 'name', RENAME <TYPE> 'old' 'new'
 //   EDIT <TYPE> 'name' LIMITS x0 y0 z0 x1 y1 z1      extents (EDIT BLOCK LIMITS ... for the block)
+//   IMPORT MODEL 'file.stl'                 new model named after an ASCII STL file, its extents from the vertices
 //   EDIT <TYPE> 'name' PARAMETER <group> <setting> <value>
 //   PRINT ENTITY <TYPE>, PRINT ENTITY PARAMETERS <TYPE> 'name', SIZE <TYPE> 'name', SIZE BLOCK, SIZE MODEL
 //   DIALOGS MESSAGE|ERROR ON|OFF, ECHO ON|OFF, GUI ON|OFF
@@ -39,6 +40,11 @@ namespace PowerSolutionStandIn
         public void DoCommand(string command) => Run(command);
 
         public void DoCommandEx(string command, ref string response) => response = Run(command);
+
+        public void ExecuteEx(string command, ref int result, ref string response) => response = Run(command);
+
+        // Product activation: always refused (both answers stay as the caller set them).
+        public void CheckPAF(string option, ref int type, ref int number) { }
 
         static string F(double v) => v.ToString("0.######", CultureInfo.InvariantCulture);
 
@@ -96,6 +102,12 @@ namespace PowerSolutionStandIn
                         .Select(e => (e.Active ? "*" : " ") + " '" + e.Name + "'\r\n"));
                 case "SIZE":
                     return Size(type, name);
+                case "IMPORT":
+                    var pts = System.IO.File.ReadAllLines(name).Select(r => r.Trim().Split(' ')).Where(r => r[0] == "vertex")
+                        .Select(r => r.Skip(1).Select(s => double.Parse(s, CultureInfo.InvariantCulture)).ToArray()).ToList();
+                    Entities.Add(new Entity { Type = type, Name = System.IO.Path.GetFileNameWithoutExtension(name),
+                        Limits = Enumerable.Range(0, 6).Select(i => i < 3 ? pts.Min(p => p[i]) : pts.Max(p => p[i - 3])).ToArray() });
+                    return "";
                 case "DIALOGS":
                     bool on = w.Count > 2 && w[2].ToUpperInvariant() == "ON";
                     if (type == "MESSAGE") MessageDialogs = on;
