@@ -389,9 +389,6 @@ Namespace GeometricEntities
         Private mMinBound As Point
         Private mMaxBound As Point
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(ByVal minX As Double, ByVal minY As Double, ByVal minZ As Double, ByVal maxX As Double, ByVal maxY As Double, ByVal maxZ As Double)
             mMinBound = New Point(minX, minY, minZ)
             mMaxBound = New Point(maxX, maxY, maxZ)
