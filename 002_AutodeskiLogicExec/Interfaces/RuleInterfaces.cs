@@ -34,6 +34,8 @@ namespace Autodesk.iLogic.Interfaces
         Inventor.Document Document { get; }
         /// <summary>ThisDoc of the rule: the runtime object over the document.</summary>
         ICadDoc ThisDoc { get; }
+        /// <summary>ThisDrawing of the rule: the runtime object over the drawing document.</summary>
+        ICadDrawing ThisDrawing { get; }
     }
 
     /// <summary>

@@ -7,7 +7,7 @@ namespace Autodesk.iLogic.Core
     /// <summary>
     /// The host one rule run gets: wraps the rule's statements into a class, maps compiled lines
     /// back to the user's lines, hands compile messages to the add-in, and gives the rule its
-    /// document (ThisDocument in the rule) and 008's runtime object over it (ThisDoc).
+    /// document (ThisDocument in the rule) and 008's runtime objects over it (ThisDoc, ThisDrawing).
     /// </summary>
     internal class RuleHost : IRulesHost
     {
@@ -20,9 +20,11 @@ namespace Autodesk.iLogic.Core
             "Implements Autodesk.iLogic.Interfaces.IRuleInterface\n" +
             "Private ThisDocument As Inventor.Document\n" +
             "Private ThisDoc As Autodesk.iLogic.Interfaces.ICadDoc\n" +
+            "Private ThisDrawing As Autodesk.iLogic.Interfaces.ICadDrawing\n" +
             "Public Sub SetHost(host As Autodesk.iLogic.Interfaces.IRulesHost) Implements Autodesk.iLogic.Interfaces.IRuleInterface.SetHost\n" +
             "ThisDocument = host.Document\n" +
             "ThisDoc = host.ThisDoc\n" +
+            "ThisDrawing = host.ThisDrawing\n" +
             "End Sub\n" +
             "Public Sub RuleParametersInit() Implements Autodesk.iLogic.Interfaces.IRuleInterface.RuleParametersInit\n" +
             "End Sub\n" +
@@ -34,11 +36,12 @@ namespace Autodesk.iLogic.Core
 
         private readonly iLogicAddin m_addin;
 
-        internal RuleHost(iLogicAddin addin, Document doc)
+        internal RuleHost(iLogicAddin addin, Document doc, InventorServer server)
         {
             m_addin = addin;
             Document = doc;
             ThisDoc = new Autodesk.iLogic.Runtime.CadDoc(doc);
+            ThisDrawing = new Autodesk.iLogic.Runtime.CadDrawing(doc, server);
         }
 
         internal string WrapRule(string ruleText)
@@ -49,6 +52,8 @@ namespace Autodesk.iLogic.Core
         public Document Document { get; private set; }
 
         public ICadDoc ThisDoc { get; private set; }
+
+        public ICadDrawing ThisDrawing { get; private set; }
 
         public IErrorList GetErrorList()
         {

@@ -39,7 +39,7 @@ namespace Autodesk.iLogic.Core
         /// </summary>
         public bool RunRuleText(Document doc, string ruleName, string ruleText)
         {
-            RuleHost host = new RuleHost(m_central.Addin, doc);
+            RuleHost host = new RuleHost(m_central.Addin, doc, m_central.Server);
             string addinPath = m_central.CommonSettings != null ? m_central.CommonSettings.AddinPath : null;
             AppDomain domain = m_central.DomainManager.GetOrCreateOtherDomain(addinPath);
             AppDomExec exec = new AppDomExec { HostInterface = host };

@@ -18,6 +18,7 @@ namespace Autodesk.iLogic.Exec.Tests
             public string Messages = "";
             public Document Document { get; } = new StandInDocument("Part1.ipt");
             public ICadDoc ThisDoc => null;
+            public ICadDrawing ThisDrawing => null;
             public IErrorList GetErrorList() => this;
             public string CompileErrorDialogTitle(string ruleName) => ruleName;
             public int GetUserLineNum(int compiledLine) => compiledLine;

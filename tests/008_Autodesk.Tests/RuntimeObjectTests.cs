@@ -99,22 +99,38 @@ public class RuntimeObjectTests
 		Assert.StartsWith("ThisDoc.Launch: cannot launch 'missing.txt'.", error.Message);
 	}
 
-	[Fact]
-	public void D1_RuleReadsThisDocThroughTheAddIn()
+	// Runs the rule's text on the document through the add-in, as the host example does.
+	private static bool RunThroughAddIn(Document doc, string ruleText)
 	{
 		var addIn = new Autodesk.iLogic.Plugin.PluginServer();
 		addIn.Activate(new StandInAddInSite(new StandInServer()), true);
 		try
 		{
-			var doc = new StandInDocument(InFolder("bracket.ipt"));
-			Assert.True(((Autodesk.iLogic.Core.iLogicAutomation)addIn.Automation).RunRuleText(doc, "names",
-				"ThisDocument.DisplayName = ThisDoc.get_FileName(False) & \"|\" & ThisDoc.Path"));
-			Assert.Equal("bracket|" + m_folder, doc.DisplayName);
+			return ((Autodesk.iLogic.Core.iLogicAutomation)addIn.Automation).RunRuleText(doc, "rule", ruleText);
 		}
 		finally
 		{
 			addIn.Deactivate();
 		}
+	}
+
+	[Fact]
+	public void D1_RuleReadsThisDocThroughTheAddIn()
+	{
+		var doc = new StandInDocument(InFolder("bracket.ipt"));
+		Assert.True(RunThroughAddIn(doc, "ThisDocument.DisplayName = ThisDoc.get_FileName(False) & \"|\" & ThisDoc.Path"));
+		Assert.Equal("bracket|" + m_folder, doc.DisplayName);
+	}
+
+	[Fact]
+	public void D2_RuleChangesTheActiveSheetThroughTheAddIn()
+	{
+		Sheet sheet;
+		StandInDrawingDocument doc = Drawing(out sheet);
+		Assert.True(RunThroughAddIn(doc, "ThisDrawing.ActiveSheet.ChangeSize(\"A2\", True)\n" +
+			"ThisDocument.DisplayName = ThisDrawing.ActiveSheet.Name & \"|\" & Math.Round(ThisDrawing.ActiveSheet.Width)"));
+		Assert.Equal("Sheet:1|594", doc.DisplayName);
+		Assert.Equal(DrawingSheetSizeEnum.kA2DrawingSheetSize, sheet.Size);
 	}
 
 	[Fact]

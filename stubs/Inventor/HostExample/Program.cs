@@ -1,6 +1,7 @@
 // Host example: plays the 3D CAD server host. It creates 003's add-in, activates it with the
-// stand-in site, runs the rule file named on the command line on a stand-in document through the
-// add-in's Automation object, prints what the rule did, and deactivates the add-in.
+// stand-in site, runs the rule file named on the command line on a stand-in document (a drawing with
+// one sheet when the document file name ends in .idw or .dwg) through the add-in's Automation object,
+// prints what the rule did, and deactivates the add-in.
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -19,7 +20,16 @@ namespace Inventor
                 return 2;
             }
             Trace.Listeners.Add(new ConsoleTraceListener());
-            var document = new StandInDocument(Path.GetFullPath(args.Length > 1 ? args[1] : "Part1.ipt"));
+            string fileName = Path.GetFullPath(args.Length > 1 ? args[1] : "Part1.ipt");
+            var document = new StandInDocument(fileName);
+            string extension = Path.GetExtension(fileName).ToLowerInvariant();
+            if (extension == ".idw" || extension == ".dwg")
+            {
+                // A drawing in millimetres with one A3 sheet.
+                var drawing = new StandInDrawingDocument(fileName, UnitsTypeEnum.kMillimeterLengthUnits);
+                drawing.AddSheet("Sheet:1", 0, 0).Size = DrawingSheetSizeEnum.kA3DrawingSheetSize;
+                document = drawing;
+            }
             var addIn = new PluginServer();
             addIn.Activate(new StandInAddInSite(new StandInServer()), true);
 
