@@ -83,6 +83,27 @@ namespace FeatureCAM
 			get;
 		}
 
+		FMToolCrib ActiveToolCribObj
+		{
+			[DispId(34)]
+			[return: MarshalAs(UnmanagedType.Interface)]
+			get;
+		}
+
+		IFMModels Models
+		{
+			[DispId(1001)]
+			[return: MarshalAs(UnmanagedType.Interface)]
+			get;
+		}
+
+		FMCurves curves
+		{
+			[DispId(1003)]
+			[return: MarshalAs(UnmanagedType.Interface)]
+			get;
+		}
+
 		[DispId(44)]
 		void InvalidateAll();
 
@@ -138,6 +159,9 @@ namespace FeatureCAM
 			[return: MarshalAs(UnmanagedType.Interface)]
 			get;
 		}
+
+		[DispId(1060)]
+		void SilentImport([In][MarshalAs(UnmanagedType.BStr)] string filename, [In][Optional][MarshalAs(UnmanagedType.Struct)] object FMImportType);
 	}
 	[ComImport, Guid("BF2C6371-4783-4B6E-95BE-BB01FDABB5F9"), TypeIdentifier]
 	public interface IFMFeature : IFMModel

@@ -41,7 +41,6 @@ namespace FeatureCAM
         [System.Runtime.CompilerServices.IndexerName("Attribute")]
         dynamic this[tagFMAttributeId attr_id, object sub_id = null] { get; }
         void SetAttribute(tagFMAttributeId attr_id, object sub_id = null, object newVal = null, bool reset = false, object invalidate_toolpaths = null);
-        FMCurves curves { get; }
         FMCurvePtList CreateCurvePtList();
         void Activate();
     }
@@ -78,7 +77,10 @@ namespace FeatureCAM
         void BoundingBox(out double minX, out double minY, out double minZ, out double maxX, out double maxY, out double maxZ,
             tagFMCoordinateSpace coordinate_system = tagFMCoordinateSpace.eCS_World, object specified_ucs_or_setup = null);
     }
-    public interface FMCurves : IEnumerable { }
+    public interface FMCurves : IEnumerable
+    {
+        FMCurve AddRevolvedProfile(FMModel model, double tolerance, double merge_tolerance);
+    }
     public interface FMCurvePtList
     {
         void AddPt(double x, double y, double z);
@@ -93,9 +95,161 @@ namespace FeatureCAM
     public interface FMSolids { void Add(string file_name); }
     public interface FMToolMaps { }
     public interface FMToolCribs { }
-    public interface FMToolCrib { }
-    public interface IFMTool { string Name { get; } }
+    public interface FMToolCrib
+    {
+        string Name { get; }
+        FMToolList BackBores { get; }
+        FMToolList BoringBars { get; }
+        FMToolList ChamferMills { get; }
+        FMToolList CounterBores { get; }
+        FMToolList CounterSinks { get; }
+        FMToolList EndMills { get; }
+        FMToolList FaceMills { get; }
+        FMToolList GrooveTools { get; }
+        FMToolList PlungeRoughers { get; }
+        FMToolList Probes { get; }
+        FMToolList Reamers { get; }
+        FMToolList RoundingMills { get; }
+        FMToolList SideMills { get; }
+        FMToolList SpotDrills { get; }
+        FMToolList Taps { get; }
+        FMToolList ThreadMills { get; }
+        FMToolList ThreadingTools { get; }
+        FMToolList TurningTools { get; }
+        FMToolList TwistDrills { get; }
+    }
+    /// <summary>One of the crib's tool collections.</summary>
+    public interface FMToolList : IEnumerable { int Count { get; } }
+
+    /// <summary>What every tool kind has; the kinds add their own dimensions.</summary>
+    public interface IFMTool
+    {
+        string Name { get; }
+        bool Metric { get; }
+        string Holder { get; }
+        double ExposedLength { get; }
+        int DefToolSlot { get; }
+        tagFMCoolantType CoolantOverride { get; }
+        void SaveHolderGeomAsSTL(string file_name, bool metric);
+    }
+    public interface FMEndMill : IFMEndMill
+    {
+        bool IsBallEnd { get; }
+        bool IsFormTool { get; }
+        FMGeoms GetCopyOfFormCurve(bool metric);
+    }
+    public interface FMFaceMill : IFMFaceMill
+    {
+        bool CornerIsChamfer { get; }
+        double Height { get; }
+    }
+    public interface FMPlungeMill : IFMPlungeMill { double InsertTipRadius { get; } }
+    public interface FMProbe : IFMTool
+    {
+        double BallDiameter { get; }
+        double StemDiameter { get; }
+        double LowerShankDiameter { get; }
+        double UpperShankDiameter { get; }
+        double ShankLength { get; }
+        double TaperLength { get; }
+        double OverallLength { get; }
+    }
+    public interface FMReam : IFMReam { }
+    public interface FMRoundingMill : IFMRoundingMill { }
+    public interface FMSideMill : IFMTool
+    {
+        double Diameter { get; }
+        double ArborDiameter { get; }
+        double CutterWidth { get; }
+        double NeckLength { get; }
+        double ShankDiameter { get; }
+        double OverallLength { get; }
+        double TipRadius { get; }
+        int Teeth { get; }
+        bool IsFormTool { get; }
+    }
+    public interface FMSpotDrill : IFMTool
+    {
+        double Diameter { get; }
+        double BodyDiameter { get; }
+        double Length { get; }
+        double OverallLength { get; }
+        double TipAngle { get; }
+        bool IsCenterDrill { get; }
+        double CenterDrillIncludedAngle { get; }
+    }
+    public interface FMTwistDrill : IFMTool
+    {
+        double Diameter { get; }
+        double Length { get; }
+        double OverallLength { get; }
+        double angle { get; }
+        bool IsFormTool { get; }
+        FMGeoms GetCopyOfFormCurve(bool metric);
+    }
+    public interface FMTap : IFMTool
+    {
+        double Diameter { get; }
+        double Length { get; }
+        double OverallLength { get; }
+        double thread { get; }
+        bool IsLeftHandTool { get; }
+    }
+    public interface FMThreadMill : IFMTool
+    {
+        double CutterDiameter { get; }
+        double CutterLength { get; }
+        double BodyDiameter { get; }
+        double BodyLength { get; }
+        double ShankDiameter { get; }
+        double OverallLength { get; }
+        double Taper { get; }
+        double MaxPitch { get; }
+        int Flutes { get; }
+    }
+    public interface FMCounterBore : IFMCounterBore { }
+    public interface FMCounterSink : IFMCounterSink
+    {
+        double BodyDiameter { get; }
+        double FlatDiameter { get; }
+        double angle { get; }
+    }
+    public interface FMChamferMill : IFMChamferMill { double angle { get; } }
+    public interface FMBackBore : IFMBackBore { }
+    public interface FMBoringBar : IFMBoringBar { }
+    /// <summary>Turning and grooving tools.</summary>
+    public interface FMLatheTool : IFMLatheTool
+    {
+        tagFMTurnToolType Type { get; }
+        tagFMTurnInsertShape InsertShape { get; }
+        double InscrCircDia { get; }
+        double InsertTipAngle { get; }
+        double InsertWidth { get; }
+        double Depth { get; }
+        double HolderHeight { get; }
+        double DefaultBAxisAngle { get; }
+        double angle { get; }
+        bool IsLeftHandTool { get; }
+        bool IsSideCut { get; }
+    }
+    public interface FMThreadTool : IFMTool
+    {
+        tagFMTurnToolType Type { get; }
+        tagFMTurnHolderOrientation HolderOrientation { get; }
+        double HolderHeight { get; }
+        double HolderLength { get; }
+        double InsertTipAngle { get; }
+        double InsertTipRadius { get; }
+        double MaxPitch { get; }
+        bool IsLeftHandTool { get; }
+    }
+
     public interface IFMGeom { }
+    public interface FMGeom : IFMGeom { }
+    public interface FMGLine : IFMGLine { }
+    public interface FMGCircle : IFMGCircle { }
+    public interface FMGPoint : IFMGPoint { }
+    public interface FMModel : IFMModel { }
     public interface FMGCurve : IFMGCurve { }
     public interface FMGeoms : IEnumerable
     {

@@ -120,6 +120,9 @@ namespace FeatureCAM
         public int Activations;
         public void Activate() => Activations++;
         public FMPoint AddPoint(double X, double Y, double Z) => throw new NotImplementedException();
+        public FMToolCrib ActiveToolCribObj => throw new NotImplementedException();
+        public IFMModels Models => throw new NotImplementedException();
+        public void SilentImport(string filename, object FMImportType) => throw new NotImplementedException();
         public FMSetup ActiveSetup => throw new NotImplementedException();
         public FMStock Stock => StockBox;
     }

@@ -45,6 +45,7 @@ namespace FeatureCAM
     public class StandInCurves : List<StandInCurve>, FMCurves
     {
         IEnumerator IEnumerable.GetEnumerator() => this.ToList().GetEnumerator();
+        public FMCurve AddRevolvedProfile(FMModel model, double tolerance, double merge_tolerance) => throw new NotImplementedException();
     }
 
     public class StandInCurve : FMCurve

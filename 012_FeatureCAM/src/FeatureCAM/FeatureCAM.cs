@@ -366,6 +366,13 @@ namespace FeatureCAM {
         eTHO_EN = 6,
         
         eTHO_ES = 7,
+
+        eTHO_NEUTRAL = 9,
+
+        /// <summary>
+        /// Named by 013 and given by no declaration: a stand-in value.
+        /// </summary>
+        eTHO_NN = 10,
     }
     
     [TypeIdentifier("a36fb69c-863c-4a65-84e2-221867b0d191", "FeatureCAM.tagFMTurretType")]

@@ -1291,7 +1291,7 @@ namespace FusionToolsExporter
             Lines.Add("            \"GRADE\": \"Mill Generic\",");
             Lines.Add("            \"description\": \"" + ToolName + "\",");
             Lines.Add("            \"geometry\": {");
-            if (Coolant == "through tool")
+            if (Coolant == "tool")
             {
                 Lines.Add("                \"CSP\": true,");
             } 
@@ -1494,7 +1494,7 @@ namespace FusionToolsExporter
             // with more than one model.
             Doc.SilentImport(SavePath);
 
-            m = Doc.Models.Item(1);
+            m = (FMModel)Doc.Models.Item(1);
 
 
 
