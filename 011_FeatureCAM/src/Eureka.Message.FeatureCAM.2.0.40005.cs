@@ -83,6 +83,27 @@ namespace FeatureCAM
 			get;
 		}
 
+		FMToolCrib ActiveToolCribObj
+		{
+			[DispId(34)]
+			[return: MarshalAs(UnmanagedType.Interface)]
+			get;
+		}
+
+		IFMModels Models
+		{
+			[DispId(1001)]
+			[return: MarshalAs(UnmanagedType.Interface)]
+			get;
+		}
+
+		FMCurves curves
+		{
+			[DispId(1003)]
+			[return: MarshalAs(UnmanagedType.Interface)]
+			get;
+		}
+
 		[DispId(44)]
 		void InvalidateAll();
 
@@ -141,6 +162,9 @@ namespace FeatureCAM
 
 		[DispId(1079)]
 		void DrawToolToBMPFile([In, MarshalAs(UnmanagedType.BStr)] string bmp_name, [In] int bmp_width, [In] int bmp_height, [In, MarshalAs(UnmanagedType.Interface)] IFMTool Tool, [In] int options = 0);
+
+		[DispId(1060)]
+		void SilentImport([In][MarshalAs(UnmanagedType.BStr)] string filename, [In][Optional][MarshalAs(UnmanagedType.Struct)] object FMImportType);
 	}
 	[ComImport, Guid("BF2C6371-4783-4B6E-95BE-BB01FDABB5F9"), TypeIdentifier]
 	public interface IFMFeature : IFMModel

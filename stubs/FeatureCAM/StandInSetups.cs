@@ -40,14 +40,11 @@ namespace FeatureCAM
     {
         public readonly StandInSetups AllSetups = new StandInSetups();
         public readonly StandInToolMaps Maps = new StandInToolMaps();
-        public readonly StandInStock StockModel = new StandInStock();
         public readonly StandInPartDocumentation Part = new StandInPartDocumentation();
         public readonly StandInWindow Window = new StandInWindow();
         internal StandInSetup active;
 
-        public FMSetups Setups => AllSetups;
         public FMSetup ActiveSetup => active;
-        public FMStock Stock => StockModel;
         public FMToolMaps ToolMaps => Maps;
         public FMPartDocumentation PartDocumentation => Part;
         public FMWindow ActiveWindow => Window;
@@ -55,7 +52,7 @@ namespace FeatureCAM
 
         public StandInSetup AddSetup(string name, tagFMSetupType type)
         {
-            var setup = new StandInSetup(this, name, type);
+            var setup = new StandInSetup { Document = this, Name = name, Type = type };
             AllSetups.Add(setup);
             if (active == null) active = setup;
             return setup;
@@ -68,15 +65,17 @@ namespace FeatureCAM
             return map;
         }
 
-        /// <summary>A sample part: a milling setup and a turning setup on two turrets, with their tools.</summary>
+        /// <summary>A sample part (in place of the default setup): a milling setup and a turning setup on two turrets, with their tools.</summary>
         public void AddSampleSetups()
         {
+            AllSetups.Clear();
+            StockBox.Type = tagFMStockType.eST_Block;
             Part.Title = "Bracket";
             Part.Comments = "Sample part";
             var em12 = new StandInEndMill { Name = "EM 12", Diameter = 12, ShankDiameter = 12, CutterLength = 30, OverallLength = 80, Flutes = 4 };
             var em6 = new StandInEndMill { Name = "EM 6", Diameter = 6, ShankDiameter = 6, CutterLength = 16, OverallLength = 60, EndRadius = 0.5, Flutes = 3 };
-            var rough = new StandInLatheTool { Name = "OD Rough", HolderLength = 100, InsertTipRadius = 0.8, HolderOrientation = tagFMTurnHolderOrientation.eTHO_WN };
-            var finish = new StandInLatheTool { Name = "OD Finish", HolderLength = 100, InsertTipRadius = 0.4, HolderOrientation = tagFMTurnHolderOrientation.eTHO_WS };
+            var rough = new StandInLatheTool { Name = "OD Rough", HolderLength = 100, InsertTipRadius = 0.8, HolderOrientation = tagFMTurnHolderOrientation.eTHO_WN, CoolantOverride = tagFMCoolantType.eCT_Flood };
+            var finish = new StandInLatheTool { Name = "OD Finish", HolderLength = 100, InsertTipRadius = 0.4, HolderOrientation = tagFMTurnHolderOrientation.eTHO_WS, CoolantOverride = tagFMCoolantType.eCT_Flood };
 
             var mill = AddSetup("Mill", tagFMSetupType.eST_Milling);
             mill.FixtureID = "Vise 1";
@@ -123,25 +122,23 @@ namespace FeatureCAM
         }
     }
 
-    public class StandInSetups : StandInCollection<FMSetup>, FMSetups { }
-    public class StandInFeatures : StandInCollection<FMFeature>, FMFeatures { }
     public class StandInToolMaps : StandInCollection<IFMToolMap2>, FMToolMaps { }
     public class StandInOperToolMaps : StandInCollection<FMOperToolMap>, IFMOperToolMaps { }
 
-    public class StandInSetup : FMSetup
+    public partial class StandInSetup
     {
-        private readonly StandInDocument doc;
+        public StandInDocument Document;
         public readonly StandInFeatures AllFeatures = new StandInFeatures();
-        public StandInSetup(StandInDocument document, string name, tagFMSetupType type) { doc = document; Name = name; Type = type; }
-
-        public string Name { get; set; }
-        public tagFMSetupType Type { get; }
+        public tagFMSetupType Type { get; set; }
         public string FixtureID { get; set; } = "";
         public string PartName { get; set; } = "";
         public bool Enabled { get; set; } = true;
         public FMFeatures Features => AllFeatures;
-        public void Activate() => doc.active = this;
-        public void GetMachineSimLocation(out double X, out double Y, out double Z) => throw new NotImplementedException();
+        public void Activate()
+        {
+            Activations++;
+            if (Document != null) Document.active = this;
+        }
 
         /// <summary>The sum of its operations' machining times.</summary>
         public void TotalMachineTime(out int hours, out int minutes, out int seconds, out int tenth_second)
@@ -155,14 +152,14 @@ namespace FeatureCAM
 
         public StandInFeature AddFeature(string name, tagFMFeatureType type, double minZ, double maxZ)
         {
-            var feature = new StandInFeature(doc, name, type) { MinZ = minZ, MaxZ = maxZ };
+            var feature = new StandInFeature(Document, name, type) { MinZ = minZ, MaxZ = maxZ };
             AllFeatures.Add(feature);
             return feature;
         }
     }
 
     /// <summary>A feature: its operations, its own attributes (falling back to the document's) and user attributes.</summary>
-    public class StandInFeature : FMFeature
+    public partial class StandInFeature
     {
         private readonly StandInDocument doc;
         private readonly tagFMFeatureType type;
@@ -170,9 +167,8 @@ namespace FeatureCAM
         public readonly StandInAttributes Attributes = new StandInAttributes();
         public readonly Dictionary<string, object> UserAttributes = new Dictionary<string, object>();
         public double MinZ, MaxZ;
-        public StandInFeature(StandInDocument document, string name, tagFMFeatureType featureType) { doc = document; Name = name; type = featureType; }
+        public StandInFeature(StandInDocument document, string name, tagFMFeatureType featureType) : this(name) { doc = document; type = featureType; }
 
-        public string Name { get; set; }
         public FMOperations Operations => AllOperations;
         public dynamic this[tagFMAttributeId attr_id, object sub_id = null] => Attributes.Get(attr_id, sub_id) ?? doc.Attributes.Get(attr_id, sub_id);
         public dynamic get_UserAttribute(string attr_id) => UserAttributes.TryGetValue(attr_id, out var value) ? value : null;
@@ -183,7 +179,6 @@ namespace FeatureCAM
             minZ = MinZ;
             maxZ = MaxZ;
         }
-        public void Delete(bool invalidate_toolpaths = true) => throw new NotImplementedException();
 
         public StandInOperation AddOperation(string name, IFMTool tool, tagFMAttributeOperationType kind, double depth, double feed, double seconds)
         {
@@ -193,10 +188,20 @@ namespace FeatureCAM
         }
     }
 
-    public class StandInEndMill : IFMEndMill
+    /// <summary>What every tool kind has.</summary>
+    public class StandInTool : IFMTool
     {
         public string Name { get; set; }
         public tagFMCoolantType CoolantOverride { get; set; } = tagFMCoolantType.eCT_NoOverride;
+        public bool Metric { get; set; }
+        public string Holder { get; set; } = "";
+        public double ExposedLength { get; set; }
+        public int DefToolSlot { get; set; }
+        public void SaveHolderGeomAsSTL(string file_name, bool metric) => throw new NotImplementedException();
+    }
+
+    public class StandInEndMill : StandInTool, IFMEndMill
+    {
         public double Diameter { get; set; }
         public double ShankDiameter { get; set; }
         public double CutterLength { get; set; }
@@ -209,10 +214,8 @@ namespace FeatureCAM
         public double RampAngle { get; set; }
     }
 
-    public class StandInLatheTool : IFMLatheTool
+    public class StandInLatheTool : StandInTool, IFMLatheTool
     {
-        public string Name { get; set; }
-        public tagFMCoolantType CoolantOverride { get; set; } = tagFMCoolantType.eCT_Flood;
         public double HolderLength { get; set; }
         public double InsertTipRadius { get; set; }
         public tagFMTurnHolderOrientation HolderOrientation { get; set; }
@@ -240,9 +243,10 @@ namespace FeatureCAM
         public int Length2ndOffsetRegister { get; set; } = -1;
     }
 
-    public class StandInStock : FMStock
+    /// <summary>The stock's kind and dimensions, as the stock dialog gives them.</summary>
+    public partial class StandInStock
     {
-        public tagFMStockType Type { get; set; } = tagFMStockType.eST_Block;
+        public tagFMStockType Type { get; set; }
         public double X = 100, Y = 60, ZLength = 25, ZStart;
         public void GetDimensions(out tagFMStockType type, out double x_or_diameter, out double y, out double z_length, out double z_start, out double taper, out tagFMAxisType axis, out int key, out string key_code)
         {
@@ -256,17 +260,6 @@ namespace FeatureCAM
             key = 0;
             key_code = "";
         }
-
-        public string Name { get; set; } = "Stock";
-        public void Delete(bool invalidate_toolpaths = true) => throw new NotImplementedException();
-        public void BoundingBox(out double minX, out double minY, out double minZ, out double maxX, out double maxY, out double maxZ, tagFMCoordinateSpace coordinate_system = tagFMCoordinateSpace.eCS_World, object specified_ucs_or_setup = null) => throw new NotImplementedException();
-        public void GetLocation(out double X, out double Y, out double Z) => throw new NotImplementedException();
-        public tagFMIndexType IndexType { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
-        public bool ToolDominant { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
-        public bool SingleProgram { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
-        public string TouchOffSetup { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
-        public bool SingleProgramWithProgramStop { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
-        public void ExportToSTL(string stl_file_name, out string err_msg) => throw new NotImplementedException();
     }
 
     public class StandInPartDocumentation : FMPartDocumentation
