@@ -18,6 +18,8 @@ namespace PWordPrompt.Tests
 
         public PWordPromptTests()
         {
+            // Mono's file dialog reopens its last folder from this file; a virtual one ("Desktop://") has no path box to type into.
+            File.Delete(Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal), ".mono", "mwf_config"));
             app.MakeRunning();
             Windows.RememberConfig(Windows.SampleConfig);
             Assert.True(host.Load(addin, "PWordPrompt"));
