@@ -10,8 +10,10 @@ using Xunit;
 
 namespace Autodesk.iLogic.Exec.Tests
 {
-    public class RuleEngineTests
+    public class RuleEngineTests : IDisposable
     {
+        public void Dispose() => TempFiles.DeleteAll();
+
         private class Host : IRulesHost, IErrorList
         {
             public readonly List<string> Errors = new List<string>();
