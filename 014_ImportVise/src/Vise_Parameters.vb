@@ -40,7 +40,7 @@ Public Class Vise_Parameters
         Do While Not VisesINIFile = ""
             ' Only the first entry named Vises.ini is processed, then the scan stops.
             If VisesINIFile = "Vises.ini" Then
-                FileOpen(1, Startup_Path & "\Vises.INI", OpenMode.Input)
+                FileOpen(1, Startup_Path & "\Vises.ini", OpenMode.Input)
                 Do While Not EOF(1)
                     Input(1, Row)
                     ' Every section header is written here exactly once; later branches skip rows

@@ -120,5 +120,17 @@ namespace Autodesk.Inventor.RFATranslator.Translate.Tests
             Assert.Equal(Path.Combine(app.FamilyTemplatePath, "Metric_Generic_Model-DEU.rft"), german.GetRevitFamilyTemplate(RFAExportSettings.RevitFamilyTemplateType.UseGenericModel));
             Assert.EndsWith("Default_M_DEU.rte", german.GetRevitProjectTemplate());
         }
+
+        [Fact]
+        public void ConnectorWithoutAHostFaceIsLoggedAndTheJobGoesOn()
+        {
+            var job = (DerivedSubstituteRFAExportSettings)InvokerExample.Job(File("valve.rfa"), File("valve.dwg", "drawing"));
+            ((BIMConnector.AbsoluteConnectorLocation)job.Data.Connectors[0].Definition.ConnectorLocation).Direction = new Vector();
+            string[] rfa = Family(job, new DerivedSubstituteRFADocuemntCreator(app, Templates, log));
+
+            Assert.Contains(log.GetErrorLists(), e => e.ElementId == 6 && e.ErrorCode == ErrorCode.CreateRevitConnectorFailed);
+            Assert.DoesNotContain(rfa, l => l.StartsWith("ConnectorElement "));
+            Assert.Contains(rfa, l => l.StartsWith("ImportInstance "));
+        }
     }
 }
