@@ -16,7 +16,7 @@ namespace FactoryProduction
 {
     public class Upload
     {
-        public string EntityId, FileType, FileName;
+        public string EntityId, FileType;
         public byte[] Content;
     }
 
@@ -139,7 +139,7 @@ namespace FactoryProduction
                 int id;
                 if (!int.TryParse(entity, out id) || !(Jobs.ContainsKey(id) || Tasks.ContainsKey(id))) { Reply(ctx, 404, null); return; }
                 int slot = Uploads.Count + 1;
-                Uploads[slot] = new Upload { EntityId = entity, FileType = req.QueryString["fileType"], FileName = req.QueryString["fileName"] };
+                Uploads[slot] = new Upload { EntityId = entity, FileType = req.QueryString["fileType"] };
                 Reply(ctx, 200, new { data = new { attributes = new { uploadUrl = Root + "/upload/" + slot } } });
             }
             else

@@ -15,14 +15,6 @@ namespace FeatureCAM
     {
         public readonly StandInDocument Document = new StandInDocument();
         public readonly StandInCmdBars Bars = new StandInCmdBars();
-        public readonly List<string> AnalyticsCalls = new List<string>();
-
-        public StandInApplication() : this(null) { }
-
-        public StandInApplication(string hostPath)
-        {
-            path = hostPath ?? Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FeatureCAM.exe");
-        }
 
         public void MakeRunning()
         {
@@ -30,12 +22,12 @@ namespace FeatureCAM
             AppDomain.CurrentDomain.SetData("FeatureCAM.FMDllAddIn", new StandInAddIn());
         }
 
-        public string path { get; }
+        public string path { get; } = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FeatureCAM.exe");
         public string Name => "FeatureCAM";
         public FMDocument ActiveDocument => Document;
         IMFGDocument IApplication.ActiveDocument => Document;
         public FMCmdBars CommandBars => Bars;
-        public void AnalyticsAddin(string addin_name) => AnalyticsCalls.Add(addin_name);
+        public void AnalyticsAddin(string addin_name) { }
         public string Version => throw new NotImplementedException();
         public tagFMUIType InterfaceFlags { get => throw new NotImplementedException(); set => throw new NotImplementedException(); }
         public tagFMUIType DongleFlags => throw new NotImplementedException();

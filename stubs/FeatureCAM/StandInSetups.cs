@@ -110,14 +110,13 @@ namespace FeatureCAM
         public double Speed { get; set; }
         public double Depth { get; set; }
         public double MachSeconds { get; set; }
-        public tagFMAttributeFeatureType FeatureKind;
         public tagFMAttributeOperationType OperationKind;
         /// <summary>The stand-in's documents are in inches.</summary>
         public string DepthText => Depth + " in.";
         public string MachTimeString => TimeSpan.FromSeconds(MachSeconds).ToString(@"h\:mm\:ss");
         public void GetOperationType(out tagFMAttributeFeatureType pFeatureType, out tagFMAttributeOperationType pOperationType)
         {
-            pFeatureType = FeatureKind;
+            pFeatureType = default;
             pOperationType = OperationKind;
         }
     }
@@ -272,13 +271,8 @@ namespace FeatureCAM
     public class StandInWindow : FMWindow
     {
         public double[] ViewVector = new double[6];
-        public readonly List<string> Images = new List<string>();
         public void SetViewVector(double view_x, double view_y, double view_z, double up_x, double up_y, double up_z) => ViewVector = new[] { view_x, view_y, view_z, up_x, up_y, up_z };
-        public void SaveImage(string file_name, int width, int height)
-        {
-            Blank(file_name, width, height, ImageFormat.Png);
-            Images.Add(file_name);
-        }
+        public void SaveImage(string file_name, int width, int height) => Blank(file_name, width, height, ImageFormat.Png);
 
         internal static void Blank(string file_name, int width, int height, ImageFormat format)
         {

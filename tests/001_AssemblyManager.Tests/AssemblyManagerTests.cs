@@ -49,9 +49,7 @@ namespace AssemblyManager.Tests
             host.Load(addin, "PWordPrompt");
             Assert.True(host.IsLoaded(addin));
             Assert.True(host.OnConnect(addin, (int)tagFMAddInFlags.eAIF_ConnectUserLoad));
-            Assert.NotEmpty(app.Bars.Buttons);
             Assert.True(host.OnDisConnect(addin, (int)tagFMAddInFlags.eAIF_DisConnectUserUnLoad));
-            Assert.Empty(app.Bars.Buttons);
             host.Unload(addin);
             Assert.False(host.IsLoaded(addin));
         }

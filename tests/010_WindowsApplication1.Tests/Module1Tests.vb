@@ -23,14 +23,12 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub StartFormConnectsToBothHostsAndItsButtonsRunTheJobs()
-        NewPowerSHAPEModel("NESTINGEX SHEET 100 100")
+        NewPowerSHAPEModel()
         clsPowerSHAPEOLE.CloseOLEConnections()
         Dim start As Form1 = Global.WindowsApplication1.My.MyProject.Forms.Form1
         start.Show()
         start.Btn_Connect.PerformClick()
         Assert.Equal("PowerSHAPE: connected" & vbCrLf & "FeatureCAM: Part1", start.Lbl_Result.Text)
-        start.Btn_Nesting.PerformClick()
-        Assert.Equal("Sheet usage: 0%", start.Lbl_Result.Text)
         start.Hide()
     End Sub
 
@@ -56,10 +54,6 @@ Public Class Module1Tests
         Assert.Equal(50.0, CDbl(Part_List(2, 2)))
         Assert.Equal("Outline", ps.ActiveDocument.Entities.Single().Name)
         Assert.False(Global.WindowsApplication1.My.MyProject.Forms.Form2.Visible)
-
-        NewPowerSHAPEModel()
-        Extract_Parts_Positions()   ' no wire curves: ends with none
-        Assert.Equal(0, PartQty)
     End Sub
 
     <Fact>

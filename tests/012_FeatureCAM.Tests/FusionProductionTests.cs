@@ -25,10 +25,9 @@ namespace FusionProduction.Tests
             };
             using (var host = Process.Start(run))
             {
-                string output = host.StandardOutput.ReadToEnd();
-                host.WaitForExit();
+                Assert.True(host.WaitForExit(60000));
                 Assert.Equal(0, host.ExitCode);
-                Assert.Equal("button Utilities/FusionProduction", output.Trim());
+                Assert.Equal(new[] { "button Utilities/FusionProduction", "buttons left after disconnect: 0" }, host.StandardOutput.ReadToEnd().Trim().Split('\n'));
             }
         }
 
@@ -39,13 +38,14 @@ namespace FusionProduction.Tests
             app.Document.AddSampleSetups();
             SSUtil.fc = app;
             SSUtil.htmlTemplateRoot = Path.GetTempPath();
-            File.WriteAllText(Path.Combine(Path.GetTempPath(), "fp_test.html"), string.Join("\n",
+            string template = Guid.NewGuid().ToString("N") + ".html";
+            File.WriteAllText(Path.Combine(Path.GetTempPath(), template), string.Join("\n",
                 "{part.name} {setup_count}",
                 "<tool_loop>", "T{tool.number}={tool.name}", "<if_multi_turret>@{tool.turret_name}</if_multi_turret>", "{tool.no_such_key}", "</tool_loop>",
                 "<use_order_tool_loop>", "U={use_order_tool.name}", "</use_order_tool_loop>",
                 "<setup_loop>", "S={setup.name} {setup.time}", "<operation_loop>", "O{operation.number}={operation.name}/{operation.tool_number}", "L{operation.length_offset_register}", "</operation_loop>", "</setup_loop>"));
 
-            SSUtil.SetupSheetHTML("fp_test.html");
+            SSUtil.SetupSheetHTML(template);
             string[] sheet = File.ReadAllLines(SSUtil.GetSetupSheetHTMLPath()).Where(l => l != "").ToArray();
             Assert.Equal(new[] {
                 "Bracket 2",
@@ -57,9 +57,10 @@ namespace FusionProduction.Tests
 
             // Without a turning setup the multi-turret blocks go.
             ((StandInSetup)app.Document.AllSetups[1]).Enabled = false;
-            SSUtil.SetupSheetHTML("fp_test.html");
+            SSUtil.SetupSheetHTML(template);
             sheet = File.ReadAllLines(SSUtil.GetSetupSheetHTMLPath()).Where(l => l != "").ToArray();
             Assert.Equal(new[] { "Bracket 1", "T1=EM 12", "T2=EM 6", "U=EM 12", "U=EM 6", "S=Mill 0:08:00", "O1=Rough/1", "L1", "O2=Finish/2", "L22" }, sheet);
+            File.Delete(Path.Combine(Path.GetTempPath(), template));
         }
 
         [Fact] // F10
@@ -67,7 +68,7 @@ namespace FusionProduction.Tests
         {
             using (var h = new Harness())
             {
-                foreach (string file in Directory.GetFiles(Path.GetDirectoryName(SSUtil.GetSetupSheetHTMLPath())))
+                foreach (string file in new[] { "Mill", "Lathe" }.SelectMany(s => new[] { SSUtil.GetSetupImagePath(s), SSUtil.GetSetupHtmlPath(s), SSUtil.GetSetupDescrPath(s) }).Concat(new[] { SSUtil.GetDocumentImagePath(), SSUtil.GetSetupSheetHTMLPath() }))
                     File.Delete(file);
                 var dlg = h.OpenDialog();
                 Assert.Equal(new object[] { "Plant A", "Plant B" }, Harness.Field<ComboBox>(dlg, "tenantList").Items.Cast<object>());

@@ -18,8 +18,6 @@ namespace PWordPrompt.Tests
 
         public PWordPromptTests()
         {
-            // Mono's file dialog reopens its last folder from this file; a virtual one ("Desktop://") has no path box to type into.
-            File.Delete(Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal), ".mono", "mwf_config"));
             app.MakeRunning();
             Windows.RememberConfig(Windows.SampleConfig);
             Assert.True(host.Load(addin, "PWordPrompt"));
@@ -98,7 +96,7 @@ namespace PWordPrompt.Tests
         [Fact]
         public void F7_new_configuration_reopens_the_dialog_and_is_remembered()
         {
-            var other = Path.Combine(Path.GetTempPath(), "PWordPromptOther.txt");
+            var other = Path.Combine(Path.GetTempPath(), System.Guid.NewGuid().ToString("N") + ".txt");
             File.WriteAllText(other, "Spindle Warmup\t7\t\tWarm the spindle first.\tcheckbox\n");
 
             Windows.Run(() => host.CallFunction(addin, "MachiningAttributesPWordPrompt"),
@@ -110,6 +108,7 @@ namespace PWordPrompt.Tests
                     Windows.Click(dialog, "Cancel");
                 });
             Assert.Equal(other, File.ReadAllText(Windows.RecentConfig));
+            File.Delete(other);
         }
 
         [Fact]

@@ -87,7 +87,7 @@ namespace FeatureCAM {
         eAT_MillChamfer = 524288,
         
         /// <summary>
-        /// Bits 19 through 24 are skipped; values jump from 262144 to 33554432.
+        /// Bits 20 through 24 are skipped; values jump from 524288 to 33554432.
         /// </summary>
         eAT_SteepShallow = 33554432,
         

@@ -53,6 +53,7 @@ namespace FeatureCAMHost
                         Console.WriteLine(op.Name + " " + attr.Key + " = " + attr.Value);
             }
             manager.OnDisConnect(addin, (int)tagFMAddInFlags.eAIF_DisConnectUserUnLoad);
+            Console.WriteLine("buttons left after disconnect: " + app.Bars.Buttons.Count);
             manager.Unload(addin);
             manager.OnClose();
             return 0;
