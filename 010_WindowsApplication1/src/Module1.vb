@@ -221,6 +221,7 @@ Module Module1
             If k = 0 Then
                 clsPowerSHAPEOLE.Execute("QUICK QUICKSELECTWIRE")
                 Total_Curves = clsPowerSHAPEOLE.Evaluate("selection.number")
+                If Total_Curves = 0 Then Exit Do
             End If
             Original_Curve = clsPowerSHAPEOLE.Evaluate("selection.object[" & k & "].name")
             If InStr(Original_Curve, "c1") > 0 Then

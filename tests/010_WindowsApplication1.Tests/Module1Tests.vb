@@ -54,6 +54,10 @@ Public Class Module1Tests
         Assert.Equal(50.0, CDbl(Part_List(2, 2)))
         Assert.Equal("Outline", ps.ActiveDocument.Entities.Single().Name)
         Assert.False(Global.WindowsApplication1.My.MyProject.Forms.Form2.Visible)
+
+        NewPowerSHAPEModel()
+        Extract_Parts_Positions()   ' no wire curves: ends with none
+        Assert.Equal(0, PartQty)
     End Sub
 
     <Fact>
