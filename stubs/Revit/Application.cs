@@ -41,7 +41,6 @@ namespace Autodesk.Revit.ApplicationServices
         public Creation.Application Create { get; } = new Creation.Application();
         public string FamilyTemplatePath { get; }
         public string VersionNumber { get { return "2020"; } }
-        public LanguageType Language { get; set; } = LanguageType.English_USA;
         public static void RegisterFailuresProcessor(IFailuresProcessor processor) { processors.Add(processor); }
 
         /// <summary>The stand-in's templates are its own: the document starts with the template's planes and views.</summary>
@@ -68,7 +67,6 @@ namespace Autodesk.Revit.Creation
         public CurveArray NewCurveArray() { return new CurveArray(); }
         public CurveArrArray NewCurveArrArray() { return new CurveArrArray(); }
         public ReferenceArray NewReferenceArray() { return new ReferenceArray(); }
-        public ReferenceArrayArray NewReferenceArrayArray() { return new ReferenceArrayArray(); }
         public CombinableElementArray NewCombinableElementArray() { return new CombinableElementArray(); }
         public Options NewGeometryOptions() { return new Options(); }
         public XYZ NewXYZ(double x, double y, double z) { return new XYZ(x, y, z); }
@@ -211,12 +209,10 @@ namespace Autodesk.Revit.DB
         public Transaction(Document document, string name) { this.document = document; this.name = name; }
         public TransactionStatus Status { get; private set; }
         public string GetName() { return name; }
-        public void SetName(string value) { name = value; }
         public TransactionStatus Start() { return Status = TransactionStatus.Started; }
         public TransactionStatus Start(string value) { name = value; return Start(); }
         public TransactionStatus Commit() { return Status = Status == TransactionStatus.Started ? TransactionStatus.Committed : TransactionStatus.RolledBack; }
         public TransactionStatus RollBack() { return Status = TransactionStatus.RolledBack; }
-        public bool HasStarted() { return Status == TransactionStatus.Started; }
     }
 
     public interface IFailuresProcessor

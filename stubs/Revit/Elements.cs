@@ -34,8 +34,6 @@ namespace Autodesk.Revit.DB
         public ElementId Id { get; internal set; } = ElementId.InvalidElementId;
         public Document Document { get; internal set; }
         public virtual string Name { get; set; } = "";
-        public Category Category { get; internal set; }
-        public bool IsValidObject { get { return Document != null && Document.elements.Contains(this); } }
 
         /// <summary>The element's built-in parameter, made on first use.</summary>
         public Parameter get_Parameter(BuiltInParameter id)
@@ -76,7 +74,6 @@ namespace Autodesk.Revit.DB
         public Definition Definition { get; }
         public FamilyParameter AssociatedFamilyParameter { get; internal set; }
         internal Parameter CopyFor(Element element) { return new Parameter(element, Definition.Name) { value = value, AssociatedFamilyParameter = AssociatedFamilyParameter }; }
-        public bool IsReadOnly { get { return false; } }
         internal bool HasValue { get { return value != null || AssociatedFamilyParameter != null; } }
         public StorageType StorageType
         {
@@ -87,8 +84,6 @@ namespace Autodesk.Revit.DB
         public bool Set(string v) { value = v; return true; }
         public bool Set(ElementId v) { value = v; return true; }
         public bool SetValueString(string v) { value = v; return true; }
-        public int AsInteger() { return value is int ? (int)value : 0; }
-        public double AsDouble() { return value is double ? (double)value : 0; }
         public string AsString() { return value as string; }
         public ElementId AsElementId() { return value as ElementId ?? ElementId.InvalidElementId; }
         public string AsValueString() { return AssociatedFamilyParameter != null ? "<" + AssociatedFamilyParameter.Definition.Name + ">" : Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture); }
@@ -102,7 +97,6 @@ namespace Autodesk.Revit.DB
         public BuiltInParameterGroup Group { get; internal set; }
         public StorageType StorageType { get; internal set; }
         public string Formula { get; internal set; }
-        public bool IsDeterminedByFormula { get { return Formula != null; } }
         public List<Parameter> AssociatedParameters { get; } = new List<Parameter>();
     }
 
@@ -335,7 +329,6 @@ namespace Autodesk.Revit.DB
     {
         internal Visual.Asset asset;
         public Visual.Asset GetRenderingAsset() { return asset; }
-        public void SetRenderingAsset(Visual.Asset a) { asset = a; }
         public static AppearanceAssetElement Create(Document document, string name, Visual.Asset asset) { return document.Add(new AppearanceAssetElement { Name = name, asset = asset }); }
         internal override string Describe() { return base.Describe() + " asset \"" + asset?.Name + "\""; }
     }
@@ -385,10 +378,7 @@ namespace Autodesk.Revit.DB
             elements = document.elements.Where(e => !(e is View) && !(e is ViewFamilyType) && (view == null || !view.IsElementHidden(e.Id))).ToList();
         }
         public FilteredElementCollector OfClass(Type type) { elements = elements.Where(type.IsInstanceOfType).ToList(); return this; }
-        public FilteredElementCollector OfCategory(BuiltInCategory category) { elements = elements.Where(e => e.Category != null && e.Category.BuiltInCategory == category).ToList(); return this; }
         public IList<Element> ToElements() { return elements.ToList(); }
-        public ICollection<ElementId> ToElementIds() { return elements.Select(e => e.Id).ToList(); }
-        public Element FirstElement() { return elements.FirstOrDefault(); }
         public IEnumerator<Element> GetEnumerator() { return elements.GetEnumerator(); }
         System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() { return GetEnumerator(); }
     }
@@ -435,7 +425,7 @@ namespace Autodesk.Revit.DB
     }
 
     public class CopyPasteOptions : APIObject { }
-    public class SaveAsOptions : APIObject { public ElementId PreviewViewId { get; set; } = ElementId.InvalidElementId; public bool OverwriteExistingFile { get; set; } }
+    public class SaveAsOptions : APIObject { public ElementId PreviewViewId { get; set; } = ElementId.InvalidElementId; }
     public class DWGImportOptions : APIObject { public bool AutoCorrectAlmostVHLines { get; set; } public ElementId ReferencePoint { get; set; } }
     public class IFCExportOptions : APIObject { public IFCVersion FileVersion { get; set; } }
 

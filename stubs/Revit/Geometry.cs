@@ -31,7 +31,6 @@ namespace Autodesk.Revit.DB
         public XYZ CrossProduct(XYZ v) { return new XYZ(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X); }
         public double AngleTo(XYZ v) { return Math.Acos(Math.Max(-1, Math.Min(1, Normalize().DotProduct(v.Normalize())))); }
         public bool IsZeroLength() { return GetLength() < 1e-9; }
-        public bool IsUnitLength() { return Math.Abs(GetLength() - 1) < 1e-9; }
         public bool IsAlmostEqualTo(XYZ v) { return DistanceTo(v) < 1e-9; }
         public bool IsAlmostEqualTo(XYZ v, double tolerance) { return DistanceTo(v) < tolerance; }
         public static XYZ operator +(XYZ a, XYZ b) { return a.Add(b); }
@@ -87,10 +86,7 @@ namespace Autodesk.Revit.DB
         public object Target { get; }
     }
 
-    public class GeometryObject : APIObject
-    {
-        public bool Visibility { get; set; } = true;
-    }
+    public class GeometryObject : APIObject { }
 
     public abstract class Curve : GeometryObject
     {
@@ -100,7 +96,6 @@ namespace Autodesk.Revit.DB
         public abstract XYZ Evaluate(double parameter, bool normalized);
         public abstract Curve CreateTransformed(Transform t);
         public virtual double Length { get { return GetEndPoint(0).DistanceTo(GetEndPoint(1)); } }
-        public bool IsBound { get { return true; } }
 
         /// <summary>Compares two curves by their end points (and their kind).</summary>
         public SetComparisonResult Intersect(Curve other)
@@ -165,7 +160,6 @@ namespace Autodesk.Revit.DB
         public Edge(Curve curve) { this.curve = curve; }
         public Reference Reference { get; internal set; }
         public Curve AsCurve() { return curve; }
-        public double ApproximateLength { get { return curve.Length; } }
     }
 
     public class ListArray<T> : APIObject, IEnumerable<T>
