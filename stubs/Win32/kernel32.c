@@ -93,13 +93,6 @@ unsigned int GetPrivateProfileStringA(const char *app, const char *key, const ch
     return (unsigned int)len;
 }
 
-unsigned int GetPrivateProfileIntA(const char *app, const char *key, int def, const char *file)
-{
-    char buf[64];
-    if (GetPrivateProfileStringA(app, key, "", buf, sizeof buf, file) == 0) return (unsigned int)def;
-    return (unsigned int)strtol(buf, NULL, 10);
-}
-
 int WritePrivateProfileStringA(const char *app, const char *key, const char *str, const char *file)
 {
     char **lines, buf[4096], *value, *path;
