@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using Autodesk.iLogic.Core.Security;
-using Autodesk.iLogic.Interfaces;
 using Inventor;
 
 namespace iLogic
@@ -11,15 +10,8 @@ namespace iLogic
     /// </summary>
     public interface iLogicAddin
     {
-        bool iLogicSilentOperation { get; set; }
-        void SaveSilentOperation();
-        void UpdateCommandStates();
-        bool ActiveCommandIsValid { get; set; }
-        int ActiveCommandValidCounter { get; set; }
         void ShowException(Exception ex, string title);
         void ShowCompileErrors(string errors, string warnings, string title);
-        void RulesBrowserUpdate(Document doc, bool outOfProcess);
-        void UiLauncherUpdate(Document doc, bool outOfProcess);
         /// <summary>True lets a rule with unsafe items run.</summary>
         bool ApproveUnsafeRuleItems(RuleWithUnsafeItems rule);
     }
@@ -27,9 +19,6 @@ namespace iLogic
     public interface UserInput
     {
         void IncrementRulesRun();
-        void ActivateCommand();
-        void TerminateCommand();
-        bool WithinUpdateDuringOpen { get; }
     }
 
     public interface CommonSettings
@@ -40,9 +29,6 @@ namespace iLogic
         IList<string> ExternalRuleFilenames { get; set; }
         string ExternalRuleCurrentDir { get; set; }
         string ExternalRuleDefaultExtension { get; set; }
-        bool RulesOnEventsEnabled { get; set; }
-        RulesOnEventsFilter RulesOnEventsFilter { get; set; }
-        bool RuleInspectionEnabled { get; set; }
     }
 
     /// <summary>
@@ -58,7 +44,6 @@ namespace Autodesk.iLogic.Core
     public interface UiBuilderGlue
     {
         void RenameParameter(Document doc, string oldName, string newName);
-        IiLogicForm CreateFormObjectForRuleCode(Document doc, Application app);
     }
 }
 
