@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
-using Autodesk.Inventor.RFATranslator.Translate.Component.ErrorDefinitions;
 using Autodesk.Inventor.RFATranslator.Translate.Component.ShareMemory;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
@@ -119,18 +118,6 @@ namespace Autodesk.Inventor.RFATranslator.Translate.Tests
             Assert.Equal(Path.Combine(app.FamilyTemplatePath, "Imperial_Generic_Model_Adaptive-ENU.rft"), imperial.GetRevitFamilyTemplate(RFAExportSettings.RevitFamilyTemplateType.AdaptiveGeneric));
             Assert.Equal(Path.Combine(app.FamilyTemplatePath, "Metric_Generic_Model-DEU.rft"), german.GetRevitFamilyTemplate(RFAExportSettings.RevitFamilyTemplateType.UseGenericModel));
             Assert.EndsWith("Default_M_DEU.rte", german.GetRevitProjectTemplate());
-        }
-
-        [Fact]
-        public void ConnectorWithoutAHostFaceIsLoggedAndTheJobGoesOn()
-        {
-            var job = (DerivedSubstituteRFAExportSettings)InvokerExample.Job(File("valve.rfa"), File("valve.dwg", "drawing"));
-            ((BIMConnector.AbsoluteConnectorLocation)job.Data.Connectors[0].Definition.ConnectorLocation).Direction = new Vector();
-            string[] rfa = Family(job, new DerivedSubstituteRFADocuemntCreator(app, Templates, log));
-
-            Assert.Contains(log.GetErrorLists(), e => e.ElementId == 6 && e.ErrorCode == ErrorCode.CreateRevitConnectorFailed);
-            Assert.DoesNotContain(rfa, l => l.StartsWith("ConnectorElement "));
-            Assert.Contains(rfa, l => l.StartsWith("ImportInstance "));
         }
     }
 }

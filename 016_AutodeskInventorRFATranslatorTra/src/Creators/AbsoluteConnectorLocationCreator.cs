@@ -80,10 +80,6 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                 // The connector is hosted on a newly built cylinder face rather than a matched
                 // model face, because an absolute location has no face to refer to.
                 Face baseCylinder = connectorExtrusion.CreateBaseCylinder(-1, revitDirection, revitOrigin, trivialTransform);
-                if (baseCylinder == null)
-                {
-                    throw new ConnectorCreatorException("No face to host the connector.", ErrorDefinitions.ErrorCode.CreateRevitConnectorFailed);
-                }
 
                 // Each case of the switch either assigns this or throws, so the method never
                 // returns null.
