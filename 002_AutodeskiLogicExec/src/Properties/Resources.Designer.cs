@@ -50,7 +50,7 @@ namespace Autodesk.iLogic.Exec.Properties {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Error on Line {0}: {1}.
+        ///   Looks up a localized string similar to Error in Rule &apos;{0}&apos; on Line {1}: {2}.
         /// </summary>
         internal static string ErrorOnLine_Format {
             get {
@@ -68,7 +68,7 @@ namespace Autodesk.iLogic.Exec.Properties {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Warning on Line {0}: {1}.
+        ///   Looks up a localized string similar to Warning in Rule &apos;{0}&apos; on Line {1}: {2}.
         /// </summary>
         internal static string WarningOnLine_Format {
             get {

@@ -82,12 +82,7 @@ namespace FeatureCAM {
         eAT_3DSpiral = 262144,
         
         /// <summary>
-        /// Named by part 012's callers; its value is this stand-in's own, one of the skipped bits.
-        /// </summary>
-        eAT_MillChamfer = 524288,
-        
-        /// <summary>
-        /// Bits 20 through 24 are skipped; values jump from 524288 to 33554432.
+        /// Bits 19 through 24 are skipped; values jump from 262144 to 33554432.
         /// </summary>
         eAT_SteepShallow = 33554432,
         
@@ -96,6 +91,12 @@ namespace FeatureCAM {
         eAT_NT2DFinish = 134217728,
         
         eAT_NT2DSemiFinish = 268435456,
+        
+        /// <summary>
+        /// Named by part 012's callers and given by no declaration; its value is chosen here, a bit
+        /// that no other value and no skipped range uses.
+        /// </summary>
+        eAT_MillChamfer = 536870912,
         
         /// <summary>
         /// Hole operation values restart at 1 and overlap the milling values, so a number only has
@@ -380,7 +381,7 @@ namespace FeatureCAM {
         eTHO_NEUTRAL = 9,
 
         /// <summary>
-        /// Named by 013 and given by no declaration: a stand-in value.
+        /// Named by 013 and given by no declaration: its value is chosen here.
         /// </summary>
         eTHO_NN = 10,
     }
