@@ -56,7 +56,7 @@ namespace FusionProduction.Tests
             {
                 foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
                 {
-                    messages.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box));
+                    messages.Add(PWordPrompt.Tests.Windows.MessageText(box));
                     box.Close();
                 }
             };
