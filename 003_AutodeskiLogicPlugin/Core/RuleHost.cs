@@ -40,7 +40,7 @@ namespace Autodesk.iLogic.Core
         {
             m_addin = addin;
             Document = doc;
-            ThisDoc = new Autodesk.iLogic.Runtime.CadDoc(doc);
+            ThisDoc = new Autodesk.iLogic.Runtime.CadDoc(doc, server);
             ThisDrawing = new Autodesk.iLogic.Runtime.CadDrawing(doc, server);
         }
 

@@ -100,10 +100,10 @@ public class RuntimeObjectTests
 	}
 
 	// Runs the rule's text on the document through the add-in, as the host example does.
-	private static bool RunThroughAddIn(Document doc, string ruleText)
+	private bool RunThroughAddIn(Document doc, string ruleText)
 	{
 		var addIn = new Autodesk.iLogic.Plugin.PluginServer();
-		addIn.Activate(new StandInAddInSite(new StandInServer()), true);
+		addIn.Activate(new StandInAddInSite(m_server), true);
 		try
 		{
 			return ((Autodesk.iLogic.Core.iLogicAutomation)addIn.Automation).RunRuleText(doc, "rule", ruleText);
@@ -117,9 +117,13 @@ public class RuntimeObjectTests
 	[Fact]
 	public void D1_RuleReadsThisDocThroughTheAddIn()
 	{
+		m_server.DesignProjectManager.ActiveDesignProject.WorkspacePath = "/projects/ws";
+		File.WriteAllText(InFolder("other.ipt"), "");
 		var doc = new StandInDocument(InFolder("bracket.ipt"));
-		Assert.True(RunThroughAddIn(doc, "ThisDocument.DisplayName = ThisDoc.get_FileName(False) & \"|\" & ThisDoc.Path"));
-		Assert.Equal("bracket|" + m_folder, doc.DisplayName);
+		Assert.True(RunThroughAddIn(doc, "ThisDoc.Launch(\"other.ipt\")\n" +
+			"ThisDocument.DisplayName = ThisDoc.get_FileName(False) & \"|\" & ThisDoc.Path & \"|\" & ThisDoc.WorkspacePath"));
+		Assert.Equal("bracket|" + m_folder + "|/projects/ws", doc.DisplayName);
+		Assert.Equal(new[] { InFolder("other.ipt") }, m_server.Documents.Opened);
 	}
 
 	[Fact]
@@ -160,8 +164,10 @@ public class RuntimeObjectTests
 		Assert.Contains("drawing resource file", Assert.Throws<ArgumentException>(() => cadSheet.TitleBlock = "ISO").Message);
 
 		File.WriteAllText(InFolder("standard.idw"), "");
+		m_server.Documents.Add(new StandInDocument(InFolder("standard.idw")));
 		Assert.Contains("cannot open resource file", Assert.Throws<ArgumentException>(() => cadSheet.TitleBlock = "ISO").Message);
 
+		m_server.Documents.Clear();
 		var resources = new StandInDrawingDocument(InFolder("standard.idw"), UnitsTypeEnum.kMillimeterLengthUnits);
 		resources.TitleBlockDefinitions.Add(new TitleBlockDefinition { Name = "ISO" });
 		m_server.Documents.Add(resources);

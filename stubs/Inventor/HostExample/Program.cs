@@ -1,7 +1,7 @@
 // Host example: plays the 3D CAD server host. It creates 003's add-in, activates it with the
 // stand-in site, runs the rule file named on the command line on a stand-in document (a drawing with
 // one sheet when the document file name ends in .idw or .dwg) through the add-in's Automation object,
-// prints what the rule did, and deactivates the add-in.
+// prints what the rule did, and deactivates the add-in. The design project's workspace is the current folder.
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -31,7 +31,9 @@ namespace Inventor
                 document = drawing;
             }
             var addIn = new PluginServer();
-            addIn.Activate(new StandInAddInSite(new StandInServer()), true);
+            var server = new StandInServer();
+            server.DesignProjectManager.ActiveDesignProject.WorkspacePath = Directory.GetCurrentDirectory();
+            addIn.Activate(new StandInAddInSite(server), true);
 
             bool ran = ((iLogicAutomation)addIn.Automation).RunExternalRule(document, args[0]);
             Console.WriteLine("Rule " + args[0] + (ran ? " ran." : " did not run.") + " Document name: " + document.DisplayName);

@@ -133,7 +133,11 @@ namespace Inventor
         public TransientGeometry TransientGeometry { get { return m_geometry; } }
     }
 
-    /// <summary>The documents the host knows: Open finds one by its file name, without any "&lt;representation&gt;" (it reads no files).</summary>
+    /// <summary>
+    /// The documents the host knows: Open finds one by its file name, without any "&lt;representation&gt;";
+    /// an existing file it was not given opens as a new empty document of the type its extension names
+    /// (it reads no files).
+    /// </summary>
     public class Documents : List<Document>
     {
         public List<string> Opened = new List<string>();
@@ -142,6 +146,14 @@ namespace Inventor
         {
             string fileName = fullDocumentName.Split('<')[0];
             Document doc = Find(d => string.Equals(d.FullFileName, fileName, StringComparison.OrdinalIgnoreCase));
+            if (doc == null && System.IO.File.Exists(fileName))
+            {
+                string extension = System.IO.Path.GetExtension(fileName).ToLowerInvariant();
+                doc = extension == ".iam" ? new StandInAssemblyDocument(fileName)
+                    : extension == ".idw" || extension == ".dwg" ? new StandInDrawingDocument(fileName, UnitsTypeEnum.kDatabaseLengthUnits)
+                    : new StandInDocument(fileName);
+                Add(doc);
+            }
             if (doc == null)
                 throw new ArgumentException("Cannot open '" + fullDocumentName + "'.");
             Opened.Add(fullDocumentName);
