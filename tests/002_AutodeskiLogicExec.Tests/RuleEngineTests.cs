@@ -57,6 +57,7 @@ namespace Autodesk.iLogic.Exec.Tests
         [Theory]
         [InlineData("Dim n As Integer = h.Document.DisplayName.Length", null)]
         [InlineData("System.IO.File.Delete(h.Document.FullFileName)", "System.IO.File.Delete")]
+        [InlineData("My.Computer.FileSystem.DeleteFile(h.Document.FullFileName)", "Microsoft.VisualBasic.MyServices.FileSystemProxy.DeleteFile")]
         [InlineData("Dim o As Object = h\no.Launch(\"notepad\")", "ThisDoc.Launch")]
         public void R2_UnsafeCodeIsReported(string main, string unsafeItem)
         {

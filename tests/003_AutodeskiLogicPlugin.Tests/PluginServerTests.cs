@@ -42,6 +42,7 @@ namespace Autodesk.iLogic.Plugin.Tests
             Assert.Equal("n9", doc.DisplayName);
 
             Assert.False(Automation.RunRuleText(doc, "unsafe", "System.IO.File.Delete(ThisDocument.FullFileName)"));
+            Assert.False(Automation.RunRuleText(doc, "unsafeMy", "My.Computer.FileSystem.DeleteFile(ThisDocument.FullFileName)"));
             Assert.True(System.IO.File.Exists(doc.FullFileName));
 
             Assert.False(Automation.RunRuleText(doc, "broken", "\nDim x As Integer = \"a\" +"));
