@@ -1,4 +1,4 @@
-' V2: lines, fillets, polylines and point files.
+' V2: lines, fillets, polylines, point files and point sections.
 Public Class GeometryJobTests
 
     Private Shared Sub Near(ByVal x As Double, ByVal y As Double, ByVal z As Double, ByVal p As Point)
@@ -31,7 +31,7 @@ Public Class GeometryJobTests
     End Sub
 
     <Fact>
-    Public Sub PolyLineOffsetAndTrimToBox()
+    Public Sub PolyLineOffsetAndTrimToBoxAndVector()
         Dim corner As New PolyLine(New Point() {New Point(0, 0, 0), New Point(10, 0, 0), New Point(10, 10, 0)})
         Dim offset As PolyLine = corner.Offset(1, New Point(0, 0, 0), New Point(10, 10, 0))
         Near(0, -1, 0, offset(0))
@@ -44,10 +44,23 @@ Public Class GeometryJobTests
         Near(5, 5, 0, inside(1))
         Near(10, 5, 0, inside(2))
         Assert.Null(across.TrimToBox(30, 40, 0, 10))
+        ' The last point is tested too: the polyline leaves the box on its last span.
+        Dim leaving As PolyLine = New PolyLine(New Point2D() {New Point2D(-5, 2), New Point2D(3, 2), New Point2D(3, 20)}).TrimToBox(0, 10, 0, 10)
+        Assert.Equal(3, leaving.Points.Length)
+        Near(0, 2, 0, leaving(0))
+        Near(3, 10, 0, leaving(2))
+
+        ' A V below the X axis, off the XY plane, trimmed to the axis: its first point is not doubled.
+        Dim dip As New PolyLine(New Point() {New Point(0, 0, 1), New Point(5, -5, 1), New Point(10, 0, 1), New Point(15, 5, 1)})
+        Dim below As PolyLine = dip.TrimToVector(New Point2D(0, 0), New Vector2D(1, 0), False)
+        Assert.Equal(3, below.Points.Length)
+        Near(0, 0, 1, below(0))
+        Near(5, -5, 1, below(1))
+        Near(10, 0, 1, below(2))
     End Sub
 
     <Fact>
-    Public Sub PolyLineWrittenAsPointFileReadsBackAsPointArray()
+    Public Sub PolyLineWrittenAsPointFileReadsBackAsPointArrayAndSections()
         Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
         Try
             Assert.True(New PolyLine(New Point() {New Point(1.5, -2, 3.25), New Point(4, 5, 6)}).WriteToASCIIFile(file))
@@ -58,5 +71,11 @@ Public Class GeometryJobTests
         Finally
             IO.File.Delete(file)
         End Try
+
+        ' Sections along Z: each point that no section holds yet seeds the next one.
+        Dim sections() As PointArray = New PointArray(New Point(0, 0, 3), New Point(1, 0, 6), New Point(2, 0, 0.5), New Point(3, 0, 0.5)).ExtractSections(GlobalEnumerations.Axis.ZAxis, 0.1)
+        Assert.Equal({1, 1, 2}, Array.ConvertAll(sections, Function(s) s.Count))
+        Near(1, 0, 6, sections(1)(0))
+        Assert.Equal(2, New PointArray(New Point(0, 0, 0), New Point(0, 0, 5)).ExtractSections(GlobalEnumerations.Axis.ZAxis, 0.1).Length)
     End Sub
 End Class

@@ -315,7 +315,7 @@ Public Class PointArray
             ' Ends when the last point has already been placed, so no empty seed search follows.
             If i = Me.Count - 1 And foundPoints(i) = True Then Exit Do
             'Set up the next current coordinate and increment i to point to the next coordinate to be retrieved
-            For index As Integer = i + 1 To Me.Count - 1
+            For index As Integer = i To Me.Count - 1
                 ' Moves i past the candidate seed. If no unassigned point remains, i reaches Count
                 ' and the Do loop ends.
                 i = index + 1

@@ -988,7 +988,7 @@ Namespace GeometricEntities
 			ReDim outputPoints(mPoints.Length - 1)
 			' The first hit is added only when it is not the vertex that starts the copy, so it is
 			' not doubled.
-			If (firstIntPt - mPoints(firstIntSegment)).Len > 0.000001 Then
+			If (firstIntPt - CType(mPoints(firstIntSegment), Point2D)).Len > 0.000001 Then
 				outputPoints(numPoints) = firstIntPt
 				numPoints += 1
 			End If
@@ -1116,9 +1116,8 @@ Namespace GeometricEntities
 
             last = first
             ' Only the first inside run is kept. Anything after the first exit is dropped, even if
-            ' the curve comes back in. The last point is never tested, so when no earlier outside
-            ' point is found, the curve is kept to its end.
-            While foundLast = False And last < mPoints.Length - 1
+            ' the curve comes back in. When no outside point is found, the curve is kept to its end.
+            While foundLast = False And last < mPoints.Length
                 If mPoints(last).X < minPX OrElse mPoints(last).X > maxPX OrElse _
                         mPoints(last).Y < minPY OrElse mPoints(last).Y > maxPY Then
                     foundLast = True
