@@ -7,13 +7,17 @@
 //     "ScrolledText <text>" sets a text ($variables are replaced); ACCEPT, QUIT or SELECT ends it.
 //     A new entity is the created list and the selection. Text has no font here: each character
 //     takes a square of the text height.
-//   SELECT CLEARLIST, SELECT WORKPLANES, ADD <TYPE> 'name', QUICK QUICKSELECTWIRE, DELETE, COPY,
+//   SELECT CLEARLIST, SELECT WORKPLANES, [SELECT] ADD <TYPE> 'name', QUICK QUICKSELECTWIRE, DELETE, COPY,
 //   CUT, PASTE, DISPLAY BLANKSELECTED|UNBLANK, EDIT MOVE then X|Y|Z <value> and APPLY,
-//   CONVERT WIREFRAME (text becomes its closed outline), TEXT HEIGHT <h>, STRING|LET <var> = <value>,
+//   CONVERT WIREFRAME (text becomes its closed outline), CONVERT COMPCURVE (one composite curve
+//   through the selection's key points, which becomes the selection), TEXT HEIGHT <h>, STRING|LET <var> = <value>,
 //   UNIT LENGTH mm|inches, DIALOG ON|OFF, PRINT CREATED.CLEARLIST,
 //   FILE OPEN IFNONE, FILE OPEN NAME <file>, FILE IMPORT '<file>', FILE CLOSE SELECTED YES,
 //   FILE SAVEAS SAVEASPATH <file> (a model file holds the commands that rebuild the model),
 //   NESTINGEX SHEET <width> <height>, NESTINGEX PART 'closed curve' (nests the curve's area on the last sheet).
+// Levels 0-999: each entity has one (its Level, 0 unless set), and a level is shown or not.
+//   TOOLBAR LEVEL ON <n>, LEVEL POPUP RAISE <n> LEVEL POPUP SOLO (only n shown); the selection
+//   filter's ALLLEVELS, INVERTLEVEL, SELECTLEVEL <n>, then ALL selects what is shown on its levels.
 // Evaluate reads SELECTION|CREATED|UPDATED .NUMBER, .NAME[i], .TYPE[i], .OBJECT[i].<property>,
 // .MIN_RANGE/.MAX_RANGE[.X|Y|Z]; <TYPE>['name'] or <TYPE>[ID n] .NAME, .ID, .TYPE, .EXISTS,
 // .POINT.NUMBER, .POINT[i], .POSITION, .CLOSED, .MIN_RANGE|MIN_SIZE, .MAX_RANGE|MAX_SIZE; MODEL.SELECTED,
@@ -52,6 +56,7 @@ namespace PowerSolutionStandIn
         public void ShowForms(bool show) => FormsShown = show;
         PSEntity _creating;
         double[] _move;
+        HashSet<int> _filterLevels = PowerSHAPEDocument.AllLevels();
         List<PSEntity> _clipboard = new List<PSEntity>();
 
         public PowerSHAPEApplication()
@@ -84,7 +89,7 @@ namespace PowerSolutionStandIn
             return words;
         }
 
-        static bool Quoted(string word) => word.StartsWith("\0");
+        static bool Quoted(string word) => word.StartsWith("\0", StringComparison.Ordinal);
         static string Text(string word) => word.TrimStart('\0');
 
         internal static int KindIndex(string keyword)
@@ -125,9 +130,30 @@ namespace PowerSolutionStandIn
                 case "SELECT":
                     if (second == "CLEARLIST") Doc.Selection.Clear();
                     if (second == "WORKPLANES") Doc.Select(Doc.Entities.Where(e => e.Kind == KindIndex("WORKPLANE")));
-                    break;
+                    if (second != "ADD") break;
+                    w.RemoveAt(0);
+                    up.RemoveAt(0);
+                    goto case "ADD";
                 case "ADD":
-                    if (up.Count > 2) Doc.Select(Doc.Entities.Where(e => e.Kind == KindIndex(second) && e.Is(Text(w[2]))));
+                    if (up.Count > 2) Doc.Select(Doc.Entities.Where(e => e.Kind == KindIndex(up[1]) && e.Is(Text(w[2]))));
+                    break;
+                case "TOOLBAR":
+                    if (second == "LEVEL" && up.Count > 3 && up[2] == "ON") Doc.LevelsShown.Add(int.Parse(up[3], Inv));
+                    break;
+                case "LEVEL":
+                    if (up.Count > 6 && up[6] == "SOLO") Doc.LevelsShown = new HashSet<int> { int.Parse(up[3], Inv) };
+                    break;
+                case "ALLLEVELS":
+                    _filterLevels = PowerSHAPEDocument.AllLevels();
+                    break;
+                case "INVERTLEVEL":
+                    _filterLevels.SymmetricExceptWith(PowerSHAPEDocument.AllLevels());
+                    break;
+                case "SELECTLEVEL":
+                    _filterLevels.Add(int.Parse(second, Inv));
+                    break;
+                case "ALL":
+                    Doc.Select(Doc.Entities.Where(e => !e.Blank && Doc.LevelsShown.Contains(e.Level) && _filterLevels.Contains(e.Level)));
                     break;
                 case "QUICK":
                     if (second == "QUICKSELECTWIRE")
@@ -160,6 +186,8 @@ namespace PowerSolutionStandIn
                     _move = null;
                     break;
                 case "CONVERT":
+                    if (second == "COMPCURVE" && Doc.Selection.Count > 0)
+                        Doc.CreateCompositeCurve(Doc.Selection.Count, Doc.Selection.Select(e => (object)e.CompositeId).ToArray(), 0, 1);
                     if (second == "WIREFRAME")
                         foreach (var t in Doc.Selection.Where(e => Kinds[e.Kind, 0] == "TEXT").ToList())
                         {

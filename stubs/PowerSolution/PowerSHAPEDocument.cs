@@ -1,5 +1,5 @@
 // Stand-in for a PowerSHAPE model document (the application's ActiveDocument): its entities, the
-// selection and created lists, the nesting sheets, and the document calls parts 007, 009 and 010 make
+// selection and created lists, the levels shown, the nesting sheets, and the document calls parts 007, 009 and 010 make
 // (workplanes, object ids, nearest point, minimum distance, composite-curve point data). Distances
 // and nearest points are taken on each entity's polyline through its key points.
 using System;
@@ -18,6 +18,8 @@ namespace PowerSolutionStandIn
         public List<PSEntity> Selection = new List<PSEntity>();
         public List<PSEntity> Created = new List<PSEntity>();
         public readonly List<PSSheet> Sheets = new List<PSSheet>();
+        public HashSet<int> LevelsShown = AllLevels();
+        internal static HashSet<int> AllLevels() => new HashSet<int>(Enumerable.Range(0, 1000));
 
         public PowerSHAPEDocument(string name) { Name = name; }
 
@@ -201,7 +203,7 @@ namespace PowerSolutionStandIn
 
     public class PSEntity
     {
-        public int Kind, Id;
+        public int Kind, Id, Level;
         public string Name, Text;
         public double Height = 10;
         public bool Closed, Blank;

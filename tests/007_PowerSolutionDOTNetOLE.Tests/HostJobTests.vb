@@ -68,6 +68,10 @@ Public Class HostJobTests
         Assert.Equal(2, clsPowerSHAPEOLE.GetSelectedEntities().Length)
         Assert.Equal("P1", clsPowerSHAPEOLE.GetSelectedEntities(enum_EntityType.Point).Single().Name)
         Assert.Null(clsPowerSHAPEOLE.GetSelectedEntities(enum_EntityType.Surface))
+        Dim session As PowerSHAPEApplication = AppDomain.CurrentDomain.GetData("PowerSHAPE.Application")
+        session.ActiveDocument.Entities.Find(Function(e) e.Name = "P1").Level = 2
+        clsPowerSHAPEOLE.SelectAllOnLevel(2)
+        Assert.Equal("P1", clsPowerSHAPEOLE.GetSelectedEntities().Single().Name)
         Dim workplane As clsEntityType = clsPowerSHAPEOLE.CreateWorkplane(New clsPoint3D(1, 2, 3), New clsPoint3D(0, 0, 1), New clsPoint3D(0, 1, 0))
         Assert.Equal(enum_EntityType.Workplane, workplane.Type)
         Assert.Equal(3.0, New clsPoint3D(workplane, "POSITION").Z)
@@ -81,7 +85,7 @@ Public Class HostJobTests
     Public Sub PowerSHAPEModelIsSavedClosedOpenedAndImported()
         NewPowerSHAPEModel()
         clsPowerSHAPEOLE.Execute("CREATE CURVE 'C1'", "0 0 0", "4 0 0", "ACCEPT")
-        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".psmodel")
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & " part one.psmodel")
         Try
             Assert.True(clsPowerSHAPEOLE.SaveModelAs(file))
             clsPowerSHAPEOLE.CloseAllModels()

@@ -25,6 +25,27 @@ Public Class HostJobTests
     End Sub
 
     <Fact>
+    Public Sub PowerSHAPEEntitySelectedDuplicatedJoinedAndDeletedByName()
+        Assert.True(PowerSHAPEOLE.Connect())
+        Dim first As PowershapeEntity = New Line(New Point(0, 0, 0), New Point(10, 0, 0), True).LineEntity
+        Dim second As PowershapeEntity = New Line(New Point(10, 0, 0), New Point(10, 5, 0), True).LineEntity
+        first.SelectObject()
+        Assert.Equal(first.EntityName, New PowershapeEntity(PowershapeEntity.EnumObjectList.Selection, 0).EntityName)
+
+        Dim copy As PowershapeEntity = first.Duplicate()
+        Assert.Equal(PowershapeEntity.EnumEntityType.Line, copy.EntityType)
+        Assert.NotEqual(first.EntityName, copy.EntityName)
+        copy.DeleteObject()
+        Assert.Equal(0, PowerSHAPEOLE.Evaluate("LINE['" & copy.EntityName & "'].EXISTS"))
+
+        Dim joined As PowershapeEntity = New Profile(first, second).Entity
+        Assert.Equal(PowershapeEntity.EnumEntityType.CompCurve, joined.EntityType)
+        Dim curve As New CompositeCurve(joined)
+        Assert.Equal(3, curve.NumberOfPoints)
+        Assert.Equal(New Point(10, 5, 0), curve(2))
+    End Sub
+
+    <Fact>
     Public Sub PowerMILLBoundaryListedAndSized()
         Dim pm As New PowerMILLInstance()
         Assert.True(pm.Connect())
