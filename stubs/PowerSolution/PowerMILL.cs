@@ -5,7 +5,7 @@
 //   EDIT <TYPE> 'name' LIMITS x0 y0 z0 x1 y1 z1      extents (EDIT BLOCK LIMITS ... for the block)
 //   IMPORT MODEL 'file.stl'                 new model named after an ASCII STL file, its extents from the vertices
 //   EDIT <TYPE> 'name' PARAMETER <group> <setting> <value>
-//   PRINT ENTITY <TYPE>, PRINT ENTITY PARAMETERS <TYPE> 'name', SIZE <TYPE> 'name', SIZE BLOCK, SIZE MODEL
+//   PRINT ENTITY <TYPE>, PRINT ENTITY PARAMETERS <TYPE> 'name', SIZE <TYPE> 'name', SIZE BLOCK, SIZE MODEL (all models)
 //   DIALOGS MESSAGE|ERROR ON|OFF, ECHO ON|OFF, GUI ON|OFF
 // Every command is kept in Commands.
 using System;
@@ -165,7 +165,7 @@ namespace PowerSolutionStandIn
             double[] l;
             if (type == "MODEL")
             {
-                var models = Entities.Where(e => e.Type == "MODEL" && e.Limits != null).Select(e => e.Limits).ToList();
+                var models = Entities.Where(e => e.Type == "MODEL" && e.Limits != null && (name == "" || e == Find(type, name))).Select(e => e.Limits).ToList();
                 if (models.Count == 0) return "No models";
                 l = new double[6];
                 for (int i = 0; i < 6; i++) l[i] = i < 3 ? models.Min(m => m[i]) : models.Max(m => m[i]);

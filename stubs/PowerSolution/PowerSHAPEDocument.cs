@@ -277,7 +277,8 @@ namespace PowerSolutionStandIn
     static class Geometry
     {
         internal static double[] Sub(double[] a, double[] b) => new[] { a[0] - b[0], a[1] - b[1], a[2] - b[2] };
-        static double Dot(double[] a, double[] b) => a[0] * b[0] + a[1] * b[1] + a[2] * b[2];
+        internal static double Dot(double[] a, double[] b) => a[0] * b[0] + a[1] * b[1] + a[2] * b[2];
+        internal static double[] Cross(double[] a, double[] b) => new[] { a[1] * b[2] - a[2] * b[1], a[2] * b[0] - a[0] * b[2], a[0] * b[1] - a[1] * b[0] };
         internal static double Length(double[] a) => Math.Sqrt(Dot(a, a));
         internal static double Distance(double[] a, double[] b) => Length(Sub(a, b));
         internal static double[] Unit(double[] a) { double l = Length(a); return l == 0 ? a : new[] { a[0] / l, a[1] / l, a[2] / l }; }

@@ -74,5 +74,12 @@ Public Class HostJobTests
         Assert.Equal(1, back.TotalNumberOfTriangles)
         Assert.Equal(1.0, back.GetBoundingBox().MaxZ)
         Assert.Null(CopyCADOLE.GetDMTObjectFromModel("Missing"))
+
+        Dim cloud As String = CopyCADOLE.CreateModelFromPointCloud(New PointArray(New Point(0, 0, 2), New Point(4, 1.5, 3)))
+        Dim points As PointArray = CopyCADOLE.GetPointCloudFromModel(cloud)
+        Assert.Equal(2, points.Count)
+        Assert.Equal(New Point(4, 1.5, 3), points(1))
+        Assert.True(CopyCADOLE.SelectModel(model))
+        Assert.False(CopyCADOLE.SelectModel("Missing"))
     End Sub
 End Class
