@@ -25,6 +25,27 @@ Public Class HostJobTests
     End Sub
 
     <Fact>
+    Public Sub PowerSHAPEEntitySelectedDuplicatedJoinedAndDeletedByName()
+        Assert.True(PowerSHAPEOLE.Connect())
+        Dim first As PowershapeEntity = New Line(New Point(0, 0, 0), New Point(10, 0, 0), True).LineEntity
+        Dim second As PowershapeEntity = New Line(New Point(10, 0, 0), New Point(10, 5, 0), True).LineEntity
+        first.SelectObject()
+        Assert.Equal(first.EntityName, New PowershapeEntity(PowershapeEntity.EnumObjectList.Selection, 0).EntityName)
+
+        Dim copy As PowershapeEntity = first.Duplicate()
+        Assert.Equal(PowershapeEntity.EnumEntityType.Line, copy.EntityType)
+        Assert.NotEqual(first.EntityName, copy.EntityName)
+        copy.DeleteObject()
+        Assert.Equal(0, PowerSHAPEOLE.Evaluate("LINE['" & copy.EntityName & "'].EXISTS"))
+
+        Dim joined As PowershapeEntity = New Profile(first, second).Entity
+        Assert.Equal(PowershapeEntity.EnumEntityType.CompCurve, joined.EntityType)
+        Dim curve As New CompositeCurve(joined)
+        Assert.Equal(3, curve.NumberOfPoints)
+        Assert.Equal(New Point(10, 5, 0), curve(2))
+    End Sub
+
+    <Fact>
     Public Sub PowerMILLBoundaryListedAndSized()
         Dim pm As New PowerMILLInstance()
         Assert.True(pm.Connect())
@@ -53,5 +74,12 @@ Public Class HostJobTests
         Assert.Equal(1, back.TotalNumberOfTriangles)
         Assert.Equal(1.0, back.GetBoundingBox().MaxZ)
         Assert.Null(CopyCADOLE.GetDMTObjectFromModel("Missing"))
+
+        Dim cloud As String = CopyCADOLE.CreateModelFromPointCloud(New PointArray(New Point(0, 0, 2), New Point(4, 1.5, 3)))
+        Dim points As PointArray = CopyCADOLE.GetPointCloudFromModel(cloud)
+        Assert.Equal(2, points.Count)
+        Assert.Equal(New Point(4, 1.5, 3), points(1))
+        Assert.True(CopyCADOLE.SelectModel(model))
+        Assert.False(CopyCADOLE.SelectModel("Missing"))
     End Sub
 End Class
