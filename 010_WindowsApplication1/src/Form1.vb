@@ -11,6 +11,11 @@ Public Class Form1
         FeatureCAM_App = GetObject(, "FeatureCAM.Application")
         Lbl_Result.Text = "PowerSHAPE: " & IIf(PowerSHAPE_Running, "connected", "not running") & vbCrLf & _
             "FeatureCAM: " & FeatureCAM_App.ActiveDocument.Name
+        Btn_Nesting.Enabled = PowerSHAPE_Running
+        Btn_Positions.Enabled = PowerSHAPE_Running
+        Btn_PartName.Enabled = PowerSHAPE_Running
+        Btn_Pattern.Enabled = True
+        Btn_Turning.Enabled = True
     End Sub
 
     Private Sub Btn_Nesting_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Btn_Nesting.Click

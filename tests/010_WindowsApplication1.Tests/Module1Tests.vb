@@ -27,8 +27,11 @@ Public Class Module1Tests
         clsPowerSHAPEOLE.CloseOLEConnections()
         Dim start As Form1 = Global.WindowsApplication1.My.MyProject.Forms.Form1
         start.Show()
+        Assert.False(start.Btn_Turning.Enabled)
         start.Btn_Connect.PerformClick()
         Assert.Equal("PowerSHAPE: connected" & vbCrLf & "FeatureCAM: Part1", start.Lbl_Result.Text)
+        start.Btn_Turning.PerformClick()
+        Assert.Equal("Turning document Part1 activated.", start.Lbl_Result.Text)
         start.Hide()
     End Sub
 
