@@ -75,6 +75,9 @@ Public Class ImportViseTests
             Assert.Equal({-1, -2.5, -4.25, 5, 8.902, 0.25}, Bounds(App.Document.SolidFiles(0)))
             Assert.Equal({-1, 0, -0.5, 5, 0.125, 0}, Bounds(App.Document.SolidFiles(1)))
             Assert.Equal({-1, 1.875, -0.5, 5, 2, 0}, Bounds(App.Document.SolidFiles(2)))
+            F.Vises_Names.SelectedIndex = 1   ' self-centering: on the stock's centre, the jaws' top as high
+            F.Import.PerformClick()
+            Assert.Equal({0, -3.5, -2.25, 4, 5.5, 0.25}, Bounds(App.Document.SolidFiles(3)))
         Finally
             AppDomain.CurrentDomain.SetData("FeatureCAM.Application", Nothing)
         End Try
