@@ -118,6 +118,10 @@ namespace FusionProduction.Tests
                 var uploads = h.Server.Uploads.Values.Where(u => u.Content != null).Select(u => u.EntityId + " " + u.FileType).OrderBy(u => u);
                 var ids = new[] { job.Key }.Concat(h.Server.Tasks.Keys).ToArray();
                 Assert.Equal(ids.SelectMany(id => new[] { id + " DOCUMENT", id + " SYSTEM_PRIMARY_IMAGE" }).OrderBy(u => u), uploads);
+
+                // A second Send rewrites the sheets that the first one uploaded.
+                h.Click(dlg, "sendbutton_Click");
+                Assert.Equal(2, h.Server.Jobs.Count);
             }
         }
 

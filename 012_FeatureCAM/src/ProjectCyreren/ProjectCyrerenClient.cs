@@ -197,6 +197,7 @@ namespace ProjectCyreren
       StreamContent sc = AddUploadHeadersHC(hc, fname, full_path, image);
       // An empty request URI means the PUT goes to BaseAddress, the pre-signed upload URL.
       var response = await hc.PutAsync("", sc);
+      sc.Dispose();
       return;
     }
     private JobInstBodyJS JobInstructions()
