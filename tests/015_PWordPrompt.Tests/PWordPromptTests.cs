@@ -60,6 +60,18 @@ namespace PWordPrompt.Tests
             Assert.False(first.Attributes.ContainsKey((PWord, "3")));
             Assert.Empty(other.Attributes);
             Assert.Equal(1, doc.Invalidations);
+
+            // Choosing a drop-down's opening entry again takes its override mark away.
+            Windows.Run(() => host.CallFunction(addin, "OperationPWordPrompt"), dialog =>
+            {
+                var offset = Words(dialog)[2];
+                int opening = ((ComboBox)offset.control).SelectedIndex;
+                ((ComboBox)offset.control).SelectedIndex = opening + 1;
+                Assert.Equal("*", offset.isOverrideLabel.Text);
+                ((ComboBox)offset.control).SelectedIndex = opening;
+                Assert.Equal("", offset.isOverrideLabel.Text);
+                Windows.Click(dialog, "Cancel");
+            });
         }
 
         [Fact]

@@ -462,17 +462,14 @@ namespace PWordPrompt
         }
 
         /// <summary>
-        /// Sets the "*" character if Pword is overridden
+        /// Shows the "*" character while the Pword is overridden
         /// </summary>
         /// <param name="index"></param>
         private void checkOverride(int index)
         {
             if (!global)
             {
-                if (PWords[index].isOverride)
-                {
-                    PWords[index].isOverrideLabel.Text = "*";
-                }
+                PWords[index].isOverrideLabel.Text = PWords[index].isOverride ? "*" : "";
 
                 advancedCheckOverride(index);
             }
