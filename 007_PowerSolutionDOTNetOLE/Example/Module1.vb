@@ -18,6 +18,7 @@ Module Module1
                                                  New clsDMT.clsTriangleNode(10, 5, 0), New clsDMT.clsTriangleNode(0, 5, 2.5)}
         Dim DMT As New clsDMT()
         DMT.AddTriangleBlock(New clsDMT.clsTriangleBlock(Nodes, New Integer(,) {{0, 1, 2}, {0, 2, 3}}))
+        IO.File.Delete(Args(0)) ' The writer refuses a file that is already there.
         DMT.WriteDMTFile(Args(0))
         Dim ReadBack As New clsDMT(Args(0))
         Console.WriteLine("DMT file " & Args(0) & ": " & ReadBack.NumberOfBlocks & " block(s), " &

@@ -25,6 +25,7 @@ Module Module1
                                                     New DMTObject.clsTriangleNode(10, 10, 10), New DMTObject.clsTriangleNode(0, 10, 10)}
         Dim Mesh As New DMTObject()
         Mesh.AddTriangleBlock(New DMTObject.clsTriangleBlock(Nodes, New Integer(,) {{0, 1, 2}, {0, 2, 3}}))
+        IO.File.Delete(Args(0)) ' The writer refuses a file that is already there.
         Mesh.WriteDMTFile(Args(0))
         Dim ReadBack As New DMTObject(Args(0))
         Console.WriteLine("DMT file " & Args(0) & ": " & ReadBack.TotalNumberOfNodes & " nodes, " & ReadBack.TotalNumberOfTriangles & " triangles")
