@@ -50,7 +50,7 @@ namespace Autodesk.iLogic.Exec
             appDomExecObj.m_parentAssemDir = m_parentAssemDir;
             appDomExecObj.m_checkUnsafeCode = m_checkUnsafeCode;
             // The work runs in a fresh object that gets copies of this object's compile settings.
-            appDomExecObj.CompileCodeHere();
+            otherDomain.DoCallBack(appDomExecObj.CompileCodeHere);
 
             // The name of the compiled assembly is stored in the domain data.
             string retAssemName = otherDomain.GetData("CurrentAssem").ToString();
@@ -66,7 +66,7 @@ namespace Autodesk.iLogic.Exec
             AppDomExec appDomExecObj = new AppDomExec();
             appDomExecObj.HostInterface = this.HostInterface;
             appDomExecObj.AssemblyName = assemName;
-            appDomExecObj.ExecCodeHere();
+            otherDomain.DoCallBack(appDomExecObj.ExecCodeHere);
         }
 
         /// <summary>
