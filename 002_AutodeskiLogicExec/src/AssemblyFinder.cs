@@ -67,7 +67,7 @@ namespace Autodesk.iLogic.Exec
                 // interop DLL next to this assembly. A name that failed to resolve can land in
                 // both sets.
                 if (OurDomainManager.SafeLoadAssemblyMode &&
-                    !fileName.StartsWith(Environment.GetFolderPath(Environment.SpecialFolder.Windows), StringComparison.OrdinalIgnoreCase) &&
+                    !fileName.StartsWith(Environment.GetFolderPath(Environment.SpecialFolder.Windows).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) &&
                     !IsDebugInventorDll(fileName)) {
                     unsafeDllNames.Add(testName);
                 }
