@@ -59,6 +59,8 @@ namespace Autodesk.iLogic.Exec.Tests
         [InlineData("System.IO.File.Delete(h.Document.FullFileName)", "System.IO.File.Delete")]
         [InlineData("My.Computer.FileSystem.DeleteFile(h.Document.FullFileName)", "Microsoft.VisualBasic.MyServices.FileSystemProxy.DeleteFile")]
         [InlineData("Dim o As Object = h\no.Launch(\"notepad\")", "ThisDoc.Launch")]
+        [InlineData("Dim f As System.Action(Of String) = Sub(p) System.IO.File.Delete(p)\nf(h.Document.FullFileName)", "System.IO.File.Delete")]
+        [InlineData("Dim f As System.Action(Of String) = AddressOf System.IO.File.Delete\nf(h.Document.FullFileName)", "System.IO.File.Delete")]
         public void R2_UnsafeCodeIsReported(string main, string unsafeItem)
         {
             Assert.NotEqual("", Compile(Rule(main), true));

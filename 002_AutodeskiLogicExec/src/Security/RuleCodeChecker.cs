@@ -77,7 +77,9 @@ namespace Autodesk.iLogic.Exec.Security
                     }
                 }
 
-                foreach (TypeDefinition typeDef in module.Types)
+                // Nested types are checked too, but for those of the compiler's My template, which
+                // create their objects through Activator.
+                foreach (TypeDefinition typeDef in module.GetTypes().Where(t => !t.FullName.StartsWith("My.MyProject/", StringComparison.Ordinal)))
                 {
                     if (HasUnsafeAttribute(typeDef))
                     {
@@ -211,7 +213,7 @@ namespace Autodesk.iLogic.Exec.Security
 
                 // The operands of newarr and calli are not MethodReferences. For those, only the
                 // dynamic-call tracking below sees the instruction.
-                if (opCode == OpCodes.Call || opCode == OpCodes.Calli || opCode == OpCodes.Callvirt || opCode == OpCodes.Newobj || opCode == OpCodes.Newarr)
+                if (opCode == OpCodes.Call || opCode == OpCodes.Calli || opCode == OpCodes.Callvirt || opCode == OpCodes.Newobj || opCode == OpCodes.Newarr || opCode == OpCodes.Ldftn || opCode == OpCodes.Ldvirtftn)
                 {
                     MethodReference methodCall = instruction.Operand as MethodReference;
                     if (methodCall != null)
@@ -443,7 +445,7 @@ namespace Autodesk.iLogic.Exec.Security
                     // Continue matching type tags with this filter
                     if ((level < typeNameLevels.Length - 1) && filter.HasChildren)
                     {
-                        return MatchType(typeNameLevels, level + 1, filter.Children, accumulatedPath);
+                        return MatchType(typeNameLevels, level + 1, filter.Children, accumulatedPath, testingDerivedType);
                     }
 
                     // If we've hit the method name, then we've matched the type without the method
