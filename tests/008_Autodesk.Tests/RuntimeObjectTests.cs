@@ -203,7 +203,9 @@ public class RuntimeObjectTests
 	public void D3_ChangeSizeByName()
 	{
 		Sheet sheet;
-		ICadDrawingSheet cadSheet = new CadDrawing(Drawing(out sheet), (InventorServer)m_server).ActiveSheet;
+		StandInDrawingDocument doc = Drawing(out sheet);
+		var thisDrawing = new CadDrawing(doc, (InventorServer)m_server);
+		ICadDrawingSheet cadSheet = thisDrawing.ActiveSheet;
 		cadSheet.ChangeSize("a2", true);
 		Assert.Equal("A2", cadSheet.Size);
 		Assert.Equal(57.4, sheet.SketchedSymbols["Stamp"].Position.X, 6);
@@ -211,6 +213,11 @@ public class RuntimeObjectTests
 		Assert.Equal(DrawingSheetSizeEnum.k12x18InDrawingSheetSize, sheet.Size);
 		Assert.Equal("Sheet.ChangeSize: 'G' has no corresponding sheet size enumeration value.",
 			Assert.Throws<ArgumentException>(() => cadSheet.ChangeSize("G", true)).Message);
+
+		// Another ordinary sheet is activated before its size changes.
+		ICadDrawingSheet second = thisDrawing.get_Sheet("Sheet:2");
+		second.ChangeSize("A4", false);
+		Assert.Same(second.Sheet, doc.ActiveSheet);
 	}
 
 	[Fact]

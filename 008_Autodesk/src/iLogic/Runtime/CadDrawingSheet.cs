@@ -335,12 +335,6 @@ namespace Autodesk.iLogic.Runtime
 				return false;
 			}
 
-			// The sheet is activated only when it differs from the active sheet in its model-space
-			// flag; two ordinary sheets leave the active sheet unchanged.
-			if (m_sheet.IsModelSpaceSheet == activeSheet.IsModelSpaceSheet)
-			{
-				return false;
-			}
 			m_sheet.Activate();
 			return true;
 		}
