@@ -116,9 +116,9 @@ namespace ProjectCyreren
           string name = (station["attributes"] as Dictionary<string, object>)["name"].ToString();
           workstation_names.Add(name);
         }
-        // Set only after every station has parsed; on failure it stays -1, and TaskInstructions
-        // would then index out of range.
-        workstation_idx = 0;
+        // Set only after every station has parsed; on failure or an empty list it stays -1, so
+        // no workstation is selected and the dialog's Send asks for one.
+        if (workstation_IDs.Count > 0) workstation_idx = 0;
       }
       catch { }
     }
