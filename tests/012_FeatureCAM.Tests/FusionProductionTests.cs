@@ -122,6 +122,11 @@ namespace FusionProduction.Tests
                 // A second Send rewrites the sheets that the first one uploaded.
                 h.Click(dlg, "sendbutton_Click");
                 Assert.Equal(2, h.Server.Jobs.Count);
+
+                // An unchecked setup is not sent.
+                Harness.Field<ListView>(dlg, "setups_listview").Items[1].Checked = false;
+                h.Click(dlg, "sendbutton_Click");
+                Assert.Equal(new[] { "Mill" }, h.Server.Tasks.Values.Skip(4).Select(t => (string)((dynamic)t)["attributes"]["name"]));
             }
         }
 

@@ -278,7 +278,8 @@ using FeatureCAM;
             // name comes from the text box, not the part title.
             GenerateAllSetupData(false);
             part_data.PartName = job_name.Text;
-            job_api = new ProjectCyrerenClient(part_data, stock_data, all_setups);
+            List<FcSetupData> checked_setups = all_setups.Where((s, i) => setups_listview.Items[i].Checked).ToList();
+            job_api = new ProjectCyrerenClient(part_data, stock_data, checked_setups);
             job_api.CreateJob();
             job_api.CreateTasks();
             // A JobId of 0 means no job was created, and no confirmation is shown.
