@@ -60,6 +60,7 @@ namespace FusionToolsExporter
             string InsertType;
             int numberOfTools = 0;
             int CurrentTool = 0;
+            System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.InvariantCulture;
             try
             {
                 fc = (FeatureCAM.Application)Marshal.GetActiveObject("FeatureCAM.Application");
@@ -78,7 +79,7 @@ namespace FusionToolsExporter
 
             // ConvertHolderToPoints relies on the imported holder being model 1, so a document
             // with other models is refused.
-            if (Doc.Models.Count > 1)
+            if (Doc.Models.Count > 0)
             {
                 System.Windows.MessageBox.Show("The file needs to be empty, please create an empty file");
                 return;
@@ -86,6 +87,11 @@ namespace FusionToolsExporter
             if (OutputPath.Text == "" && ExportLocal.IsChecked == true)
             {
                 System.Windows.MessageBox.Show("Please select a save location for the database");
+                return;
+            }
+            if (!Double.TryParse(Export_Tolerance.Text, out _))
+            {
+                System.Windows.MessageBox.Show("Please enter a numeric export tolerance");
                 return;
             }
             Crib = Doc.ActiveToolCribObj;
@@ -107,9 +113,9 @@ namespace FusionToolsExporter
             }
             else
             {
-                // Colons from the current time are replaced because they are not allowed in
-                // Windows file names.
-                IndexMode = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Autodesk\\CAM360\\libraries\\Local\\" + Crib.Name + " - " + DateTime.Now.ToString().Replace(":", "-") + ".json";
+                // Colons and slashes from the current date and time are replaced because they are
+                // not allowed in Windows file names.
+                IndexMode = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Autodesk\\CAM360\\libraries\\Local\\" + Crib.Name + " - " + DateTime.Now.ToString().Replace(":", "-").Replace("/", "-") + ".json";
             }
 
             Lines.Clear();
@@ -1491,7 +1497,7 @@ namespace FusionToolsExporter
             Z_Coordinates = new List<double>();
             // The holder STL saved just before this call is imported into the document. Item(1) is
             // taken to be that import, which holds only because Export_Click refuses documents
-            // with more than one model.
+            // that already contain a model.
             Doc.SilentImport(SavePath);
 
             m = (FMModel)Doc.Models.Item(1);
