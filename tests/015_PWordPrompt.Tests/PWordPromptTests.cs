@@ -72,6 +72,11 @@ namespace PWordPrompt.Tests
                 Assert.Equal("", offset.isOverrideLabel.Text);
                 Windows.Click(dialog, "Cancel");
             });
+
+            // A word that the first selected operation lacks, left alone, stays on the others.
+            doc.Selection.Insert(0, other);
+            Windows.Run(() => host.CallFunction(addin, "OperationPWordPrompt"), dialog => Windows.Click(dialog, "Ok"));
+            Assert.Equal("1234", first[PWord, 1]);
         }
 
         [Fact]

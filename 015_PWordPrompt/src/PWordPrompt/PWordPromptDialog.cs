@@ -319,7 +319,7 @@ namespace PWordPrompt
             foreach (PWord p in PWords)
             {
                 //if reset option is selected
-                if (p.value == null)
+                if (p.value == null && p.hasChanged)
                 {
                     p.reset = true;
                 }
