@@ -74,6 +74,10 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
         {
             try
             {
+                if (asset == null)
+                {
+                    throw new AppearanceCreatorException("BodyAppearanceCreator failed", null, ErrorCode.kBodyAppearanceCreatorFailure);
+                }
                 var revitAssetWrapper = _assetCreator.Create(asset);
                 // Uses the element's material id parameter, both to read the current material and
                 // to write the result.
