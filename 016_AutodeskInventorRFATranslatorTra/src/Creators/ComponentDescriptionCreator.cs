@@ -266,8 +266,8 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                 case "electrical_loads":
                     return RevitAPI.BuiltInParameterGroup.PG_ELECTRICAL_LOADS;
                 case "identity_data":
-                    // Identity data shares the construction group.
-                    return RevitAPI.BuiltInParameterGroup.PG_CONSTRUCTION;
+                    // Identity data has its own group.
+                    return RevitAPI.BuiltInParameterGroup.PG_IDENTITY_DATA;
                 case "mechanical":
                     return RevitAPI.BuiltInParameterGroup.PG_MECHANICAL;
                 case "mechanical_airflow":
