@@ -64,13 +64,17 @@ namespace Autodesk.Inventor.RFATranslator.Translate.Tests
         [Fact]
         public void T1_NativeFeaturesFamilyListsExtrusionParameterAndPipeConnector()
         {
-            string[] rfa = Family(InvokerExample.Job(File("block.rfa"), null), new RFADocumentCreator(app, Templates, log));
+            var job = (NativeFeaturesRFAExportSettings)InvokerExample.Job(File("block.rfa"), null);
+            var pipe = (BIMConnector.BIMPipeConnectorDefinition)job.InventorPart.Connectors[0].Definition;
+            pipe.FlowConfiguration = BIMConnector.BIMPipeFlowConfiguration.Specified;
+            pipe.FlowFactor = 2;
+            string[] rfa = Family(job, new RFADocumentCreator(app, Templates, log));
 
             Assert.Empty(log.GetErrorLists());
             Assert.Contains(rfa, l => l.StartsWith("FamilyType \"Block\""));
             Assert.Contains(rfa, l => l.StartsWith("FamilyParameter \"Diameter\" Length type = 0.25 ft"));
             Assert.Contains(rfa, l => l.StartsWith("Extrusion ") && l.Contains("EXTRUSION_END_PARAM=0.5] solid faces 6"));
-            Assert.Contains(rfa, l => l.StartsWith("ConnectorElement ") && l.Contains("CONNECTOR_DIAMETER=<Diameter>") && l.EndsWith("Pipe DomesticColdWater Round at (1, 0.5, 0.5) direction (0, 0, 1)"));
+            Assert.Contains(rfa, l => l.StartsWith("ConnectorElement ") && l.Contains("CONNECTOR_DIAMETER=<Diameter>") && l.Contains("RBS_PIPE_FLOW_PARAM=2") && l.EndsWith("Pipe DomesticColdWater Round at (1, 0.5, 0.5) direction (0, 0, 1)"));
         }
 
         [Fact]

@@ -854,7 +854,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                             break;
                         case BIMConnector.BIMPipeFlowConfiguration.Specified:
                             revitPipeConnector.
-                                get_Parameter(Autodesk.Revit.DB.BuiltInParameter.RBS_DUCT_FLOW_PARAM)
+                                get_Parameter(Autodesk.Revit.DB.BuiltInParameter.RBS_PIPE_FLOW_PARAM)
                                 .Set(pipeConnectorDefinition.FlowFactor);
                             break;
                         case BIMConnector.BIMPipeFlowConfiguration.Fixture:
