@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using System.Globalization;
 using Autodesk.Revit.DB;
 using Autodesk.Inventor.RFATranslator.Translate.Component;
 using Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils;
@@ -82,9 +83,9 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                     else
                     {
                         // This builds a string such as "6 in" from the numeric value, a space and
-                        // the unit symbol. ToString uses the current culture, so the decimal
-                        // separator follows the thread culture.
-                        string valueString = param.NumericalValue.ToString() + " " +
+                        // the unit symbol. ToString uses the invariant culture, so the decimal
+                        // separator is always a period.
+                        string valueString = param.NumericalValue.ToString(CultureInfo.InvariantCulture) + " " +
                             RevitUnitsUtils.RevitSymbolForRevitStandardUnits(param.Units);
                         familyMgr.SetValueString(revitParam, valueString);
                     }
