@@ -136,6 +136,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                         // its model curves.
                         foreach (var profile in pas.Profiles)
                         {
+                            loop = new ReferenceArray();
                             var curveArrArray = _profileCreator.Create(profile);
                             foreach (var item in curveArrArray)
                             {
@@ -146,8 +147,8 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                                 }
                             }
 
-                            // The loop is created once per section, so with several profiles each
-                            // append adds the same growing loop.
+                            // A new loop is started for each profile, so each append adds only
+                            // that profile's curves.
                             revitProfiles.Append(loop);
                         }
 
