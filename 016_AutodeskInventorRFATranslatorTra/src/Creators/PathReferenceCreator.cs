@@ -34,9 +34,15 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                     // The view is picked from the sketch plane's normal, so curves in that plane
                     // can be aligned there.
                     Autodesk.Revit.DB.View view = _revitViewUtil.GetDimensioningViewByNormalDirection(revitReferenceCurve.SketchPlane.GetPlane().Normal);
-                    // Only curves reported as Overlap are aligned; disjoint or merely touching
-                    // curves are skipped, and several overlapping curves each get an alignment.
-                    foreach( var revitPathCurve in revitPathCurves.Where( revitPathCurve => revitPathCurve.Intersect( revitReferenceCurve.GeometryCurve ) == Autodesk.Revit.DB.SetComparisonResult.Overlap ) )
+                    // Only curves reported as Equal, Subset or Superset are aligned; disjoint or merely touching
+                    // curves are skipped, and several coinciding curves each get an alignment.
+                    foreach( var revitPathCurve in revitPathCurves.Where( revitPathCurve =>
+                    {
+                        var comparison = revitPathCurve.Intersect( revitReferenceCurve.GeometryCurve );
+                        return comparison == Autodesk.Revit.DB.SetComparisonResult.Equal
+                            || comparison == Autodesk.Revit.DB.SetComparisonResult.Subset
+                            || comparison == Autodesk.Revit.DB.SetComparisonResult.Superset;
+                    } ) )
                     {
                         _revitObjectFactory.NewAlignment(view, revitReferenceCurve.GeometryCurve.Reference, revitPathCurve.Reference);
                     }
