@@ -61,7 +61,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                 // a usable plane.
                 _revitElementManager.RegisterReferencePlane(referencePlane.Id, revitReferencePlane);
 
-                if (refPlaneToDriveThis != null && drivenByDef != null)
+                if (revitReferencePlane != null && refPlaneToDriveThis != null && drivenByDef != null)
                 {
                     FamilyParameter parameter = _revitElementManager.FindFamilyParameter(drivenByDef.DrivenParameterId);
                     try
