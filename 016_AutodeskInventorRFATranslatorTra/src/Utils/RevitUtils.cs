@@ -60,9 +60,9 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 				// reference lines.
 				FilteredElementCollector curveCollector = new FilteredElementCollector(this._revitDocument, ((Element)view).Id);
 				curveCollector.OfClass(typeof(CurveElement));
-				// Non-model curves become null from the cast and would throw in the
+				// Non-model curves become null from the cast and are skipped by the
 				// IsReferenceLine filter.
-				ICollection<ElementId> elements = Enumerable.ToArray<ElementId>(Enumerable.Select<ModelCurve, ElementId>(Enumerable.Where<ModelCurve>(Enumerable.Select<Element, ModelCurve>(curveCollector.ToElements(), (Element curve) => curve as ModelCurve), (ModelCurve curve) => curve.IsReferenceLine), (ModelCurve curve) => ((Element)curve).Id));
+				ICollection<ElementId> elements = Enumerable.ToArray<ElementId>(Enumerable.Select<ModelCurve, ElementId>(Enumerable.Where<ModelCurve>(Enumerable.Select<Element, ModelCurve>(curveCollector.ToElements(), (Element curve) => curve as ModelCurve), (ModelCurve curve) => curve != null && curve.IsReferenceLine), (ModelCurve curve) => ((Element)curve).Id));
 				try
 				{
 					// A failure in one view is swallowed so the remaining 3D views are still
