@@ -80,14 +80,21 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
                 return false;
             }
 
-            // Throws NullReferenceException when the wrapped value is null and obj is not.
+            // Another typedef is compared by its wrapped value; a null wrapped value equals only null.
+            if (obj is typedef<T>)
+            {
+                obj = ((typedef<T>)obj).m_value;
+            }
+            if (m_value == null || obj == null)
+            {
+                return Object.Equals(m_value, obj);
+            }
             if (m_value.GetType() != obj.GetType())
             {
                 return false;
             }
 
-            // Compares the wrapped value with obj itself, so comparing two typedef instances is
-            // false unless m_value's own Equals accepts a typedef.
+            // Compares the wrapped value with the raw value or the other wrapper's value.
             return m_value.Equals(obj);
         }
 
@@ -169,14 +176,13 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsInteger(value))
             {
-                // The result is boxed as Int64 or decimal, so the cast back to T throws
-                // InvalidCastException unless T is that exact type; for example a typedef<int>
-                // fails here.
-                return (T)(object)GetInteger(value);
+                // The Int64 or decimal result is converted back to T; for example a typedef<int>
+                // yields an int.
+                return (T)Convert.ChangeType(GetInteger(value), typeof(T));
             }
             else if (IsFloatingPoint(value))
             {
-                return (T)(object)GetFloatingPoint(value);
+                return (T)Convert.ChangeType(GetFloatingPoint(value), typeof(T));
             }
 
             return value;
@@ -188,11 +194,11 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsInteger(value))
             {
-                return (T)(object)(-GetInteger(value));
+                return (T)Convert.ChangeType(-GetInteger(value), typeof(T));
             }
             else if (IsFloatingPoint(value))
             {
-                return (T)(object)(-GetFloatingPoint(value));
+                return (T)Convert.ChangeType(-GetFloatingPoint(value), typeof(T));
             }
 
             return value;
@@ -209,8 +215,8 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
             else if (IsNumeric(value))
             {
                 decimal val = (decimal)Convert.ChangeType(value, TypeCode.Decimal);
-                // Returns the decimal 1 or 0, which casts back only when T is decimal or object.
-                return (T)(object)((val == 0) ? 1m : 0m);
+                // Returns 1 or 0, converted to T.
+                return (T)Convert.ChangeType((val == 0) ? 1m : 0m, typeof(T));
             }
 
             try
@@ -229,7 +235,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
             T value = operand.m_value;
             if (IsInteger(value))
             {
-                return (T)(object)(~GetInteger(value));
+                return (T)Convert.ChangeType(~GetInteger(value), typeof(T));
             }
 
             return value;
@@ -293,9 +299,8 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
             }
             else if (IsNumeric(leftValue) && IsNumeric(rightValue))
             {
-                // Mixed numeric types are combined as decimal; for example int 2 + double 0.5
-                // gives the decimal 2.5, which only casts back when T is decimal or object.
-                return (T)(object)(GetNumeric(leftValue) + GetNumeric(rightValue));
+                // Numeric values are combined as decimal and the result is converted to T.
+                return (T)Convert.ChangeType(GetNumeric(leftValue) + GetNumeric(rightValue), typeof(T));
             }
 
             // When either side is not numeric, the left value is returned and the right one is
@@ -310,7 +315,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsNumeric(leftValue) && IsNumeric(rightValue))
             {
-                return (T)(object)(GetNumeric(leftValue) - GetNumeric(rightValue));
+                return (T)Convert.ChangeType(GetNumeric(leftValue) - GetNumeric(rightValue), typeof(T));
             }
 
             return leftValue;
@@ -323,7 +328,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsNumeric(leftValue) && IsNumeric(rightValue))
             {
-                return (T)(object)(GetNumeric(leftValue) * GetNumeric(rightValue));
+                return (T)Convert.ChangeType(GetNumeric(leftValue) * GetNumeric(rightValue), typeof(T));
             }
 
             return leftValue;
@@ -337,7 +342,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
             if (IsNumeric(leftValue) && IsNumeric(rightValue))
             {
                 // A zero divisor throws DivideByZeroException from decimal division.
-                return (T)(object)(GetNumeric(leftValue) / GetNumeric(rightValue));
+                return (T)Convert.ChangeType(GetNumeric(leftValue) / GetNumeric(rightValue), typeof(T));
             }
 
             return leftValue;
@@ -350,7 +355,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsNumeric(leftValue) && IsNumeric(rightValue))
             {
-                return (T)(object)(GetNumeric(leftValue) % GetNumeric(rightValue));
+                return (T)Convert.ChangeType(GetNumeric(leftValue) % GetNumeric(rightValue), typeof(T));
             }
 
             return leftValue;
@@ -363,7 +368,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsInteger(leftValue) && IsInteger(rightValue))
             {
-                return (T)(object)(GetInteger(leftValue) & GetInteger(rightValue));
+                return (T)Convert.ChangeType(GetInteger(leftValue) & GetInteger(rightValue), typeof(T));
             }
 
             return leftValue;
@@ -376,7 +381,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsInteger(leftValue) && IsInteger(rightValue))
             {
-                return (T)(object)(GetInteger(leftValue) | GetInteger(rightValue));
+                return (T)Convert.ChangeType(GetInteger(leftValue) | GetInteger(rightValue), typeof(T));
             }
 
             return leftValue;
@@ -389,7 +394,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsInteger(leftValue) && IsInteger(rightValue))
             {
-                return (T)(object)(GetInteger(leftValue) ^ GetInteger(rightValue));
+                return (T)Convert.ChangeType(GetInteger(leftValue) ^ GetInteger(rightValue), typeof(T));
             }
 
             return leftValue;
@@ -401,7 +406,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsInteger(value))
             {
-                return (T)(object)(GetInteger(value) << right);
+                return (T)Convert.ChangeType(GetInteger(value) << right, typeof(T));
             }
 
             return value;
@@ -413,7 +418,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
 
             if (IsInteger(value))
             {
-                return (T)(object)(GetInteger(value) >> right);
+                return (T)Convert.ChangeType(GetInteger(value) >> right, typeof(T));
             }
 
             return value;
