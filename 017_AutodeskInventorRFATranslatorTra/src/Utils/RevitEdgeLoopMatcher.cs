@@ -22,7 +22,8 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
                 // Counts a match only when one curve contains the other; partial overlap does not
                 // count here.
                 if (result == SetComparisonResult.Superset ||
-                    result == SetComparisonResult.Subset)
+                    result == SetComparisonResult.Subset ||
+                    result == SetComparisonResult.Equal)
                 {
                     return true;
                 }
@@ -44,7 +45,8 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
                     // Overlap is also accepted, which makes this test looser than EdgeOnLoop.
                     if (result == SetComparisonResult.Superset ||
                         result == SetComparisonResult.Subset ||
-                        result == SetComparisonResult.Overlap)
+                        result == SetComparisonResult.Overlap ||
+                        result == SetComparisonResult.Equal)
                     {
                         return true;
                     }
