@@ -58,6 +58,10 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 						throw new AppearanceCreatorException("Face matching failed", null);
 					}
 					Asset asset = _elementManager.FindElement<Asset>(faceAppearanceData.AssetId);
+					if (asset == null)
+					{
+						throw new AppearanceCreatorException("FaceAppearanceCreator failed", null, Component.ErrorDefinitions.ErrorCode.ParameterElementNotSupportIt);
+					}
 					// The asset must be created before the material, because the material is built
 					// from it.
 					_assetCreator.Create(asset);
