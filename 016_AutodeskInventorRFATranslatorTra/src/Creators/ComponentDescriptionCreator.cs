@@ -183,7 +183,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                             // Set through the value string so Revit parses the number in the
                             // parameter's own display format.
                             familyMgr.SetValueString(
-                                familyParameter, ((decimal)value).ToString());
+                                familyParameter, ((decimal)value).ToString(System.Globalization.CultureInfo.InvariantCulture));
                         } 
                         else if (value is DateTime) 
                         {
