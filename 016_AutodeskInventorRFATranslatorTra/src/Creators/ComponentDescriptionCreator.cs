@@ -183,7 +183,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                             // Set through the value string so Revit parses the number in the
                             // parameter's own display format.
                             familyMgr.SetValueString(
-                                familyParameter, ((decimal)value).ToString());
+                                familyParameter, ((decimal)value).ToString(System.Globalization.CultureInfo.InvariantCulture));
                         } 
                         else if (value is DateTime) 
                         {
@@ -266,8 +266,8 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                 case "electrical_loads":
                     return RevitAPI.BuiltInParameterGroup.PG_ELECTRICAL_LOADS;
                 case "identity_data":
-                    // Identity data shares the construction group.
-                    return RevitAPI.BuiltInParameterGroup.PG_CONSTRUCTION;
+                    // Identity data has its own group.
+                    return RevitAPI.BuiltInParameterGroup.PG_IDENTITY_DATA;
                 case "mechanical":
                     return RevitAPI.BuiltInParameterGroup.PG_MECHANICAL;
                 case "mechanical_airflow":
