@@ -321,22 +321,22 @@ namespace AssemblyManager
 			return true;
 		}
 
-		public void CallFunction(string assemblyName, string functionName)
+		public void CallFunction(string assemblyFilename, string functionName)
 		{
 			MethodInfo callback = null;
 
-			var assembly = GetLoadedAssemblyByPath(assemblyName);
+			var assembly = GetLoadedAssemblyByPath(assemblyFilename);
 			if (assembly != null && GetCallbackByName(assembly, functionName, out callback))
 			{
 				callback.Invoke(null, null);
 			}
 		}
 
-		public bool HasFunction(string assemblyName, string functionName)
+		public bool HasFunction(string assemblyFilename, string functionName)
 		{
 			MethodInfo callback = null;
 
-			var assembly = GetLoadedAssemblyByPath(assemblyName);
+			var assembly = GetLoadedAssemblyByPath(assemblyFilename);
 			return assembly != null && GetCallbackByName(assembly, functionName, out callback);
 		}
 	}
