@@ -33,7 +33,7 @@ namespace PWordPrompt
         public static IFMDllAddIn Addin
         {
             get { return ai; }
-            set { ai = (IFMDllAddIn)value; }
+            set { ai = value; }
         }
 
         public static void OnConnect(object obj, tagFMAddInFlags flags)
@@ -67,9 +67,9 @@ namespace PWordPrompt
         private static void ShowForm()
         {
             // Check if user has a recent config
-            string appData = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
+            string recentConfigPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
             // The first line of this file holds the last settings path chosen.
-            appData = appData + @"\FMPostWordPrompt\RecentConfig.txt";
+            recentConfigPath = recentConfigPath + @"\FMPostWordPrompt\RecentConfig.txt";
 
             StreamReader r = null;
 
@@ -77,7 +77,7 @@ namespace PWordPrompt
             // through to the file picker.
             try
             {
-                r = File.OpenText(appData);
+                r = File.OpenText(recentConfigPath);
             }
             catch(Exception e)
             {
@@ -106,7 +106,7 @@ namespace PWordPrompt
                     openNewPrompt(openFileDialog1.FileName);
 
                     // file doesn't exist
-                    FileInfo fileInfo = new FileInfo(appData);
+                    FileInfo fileInfo = new FileInfo(recentConfigPath);
                     fileInfo.Directory.Create(); // If the directory already exists, this method does nothing.
                     File.WriteAllText(fileInfo.FullName, openFileDialog1.FileName);
                 }
@@ -115,8 +115,8 @@ namespace PWordPrompt
 
         private static void newConfigClicked(object sender, EventArgs e)
         {
-            string file = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
-            file = file + @"\FMPostWordPrompt\RecentConfig.txt";
+            string recentConfigPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
+            recentConfigPath = recentConfigPath + @"\FMPostWordPrompt\RecentConfig.txt";
 
             OpenFileDialog openFileDialog1 = new OpenFileDialog();
             openFileDialog1.Filter = "Text Files (*.txt)|*.txt";
@@ -129,7 +129,7 @@ namespace PWordPrompt
                 prompt = null;
                 openNewPrompt(openFileDialog1.FileName);
 
-                FileInfo fileInfo = new FileInfo(file);
+                FileInfo fileInfo = new FileInfo(recentConfigPath);
                 fileInfo.Directory.Create(); // If the directory already exists, this method does nothing.
                 File.WriteAllText(fileInfo.FullName, openFileDialog1.FileName);
             }

@@ -134,7 +134,7 @@ namespace PWordPrompt
                 //defaults
                 string label = "P0";
                 int index = 0;
-                string tooltip = "";
+                string defaultValue = "";
                 string inputType = "textbox";
                 List<string> inputParameters = new List<string>();
                 string description = "";
@@ -158,7 +158,7 @@ namespace PWordPrompt
                 }
                 if (values.Length >= 3)
                 {
-                    tooltip = values[2];
+                    defaultValue = values[2];
                 }
 
                 if (values.Length >= 4)
@@ -204,16 +204,15 @@ namespace PWordPrompt
                     inputType = "textbox";
                 }
 
-                if (tooltip.Equals(""))
+                if (defaultValue.Equals(""))
                 {
-                    // Null rather than "" so toolTip1.SetToolTip attaches no tooltip.
-                    tooltip = null;
+                    // Null rather than "" marks a word with no default value.
+                    defaultValue = null;
                 }
                 // Inserts a line break after every 75 characters. A 160-character description
                 // becomes lines of 75, 75 and 10.
                 description = System.Text.RegularExpressions.Regex.Replace(description, "(.{75})", "$1" + System.Environment.NewLine);
-                PWord PW = new PWord(label, index, tooltip, inputType, inputParameters, description);
-                PWords.Add(PW);
+                PWords.Add(new PWord(label, index, defaultValue, inputType, inputParameters, description));
             }
         }
 
@@ -315,7 +314,7 @@ namespace PWordPrompt
         {
             // Reset to true at the end of each pass, so one word's outcome never carries into the
             // next.
-            bool overrideHasChanged = true;//whether the current value gets written to the attribute
+            bool writeValue = true;//whether the current value gets written to the attribute
             foreach (PWord p in PWords)
             {
                 //if reset option is selected
@@ -335,32 +334,32 @@ namespace PWordPrompt
                         oper.SetAttribute(tagFMAttributeId.eAID_PostPword, p.index, "", true, false);
                     }
                     // Clearing value keeps the word null, so every later operation in the same
-                    // ok_Click pass is cleared as well. overrideHasChanged stops the cleared word
+                    // ok_Click pass is cleared as well. writeValue stops the cleared word
                     // from being written a second time below.
                     p.value = null;
                     p.reset = false;
-                    overrideHasChanged = false;
+                    writeValue = false;
                 }
 
                 //so if a value didn't change, we don't need to reset the values
                 if (!p.hasChanged)
                 {
-                    overrideHasChanged = false;
+                    writeValue = false;
                 }
 
 
                 // oper is only dereferenced when global is false. ok_Click passes null when
                 // nothing is selected.
-                if (overrideHasChanged && !global)
+                if (writeValue && !global)
                 {
                     oper.SetAttribute(tagFMAttributeId.eAID_PostPword, p.index, p.value, false, false);
                 }
-                else if (overrideHasChanged && global)
+                else if (writeValue && global)
                 {
                     app.ActiveDocument.SetAttribute(tagFMAttributeId.eAID_PostPword, p.index, p.value, false, false);
                 }
 
-                overrideHasChanged = true;
+                writeValue = true;
             }
 
         }
@@ -445,9 +444,7 @@ namespace PWordPrompt
 
                         if (val != null)
                         {
-                            int index = 0;
-                            index = (p.inputParams.IndexOf(val));
-                            (child as ComboBox).SelectedIndex = index;
+                            (child as ComboBox).SelectedIndex = p.inputParams.IndexOf(val);
                         }
                         else
                         {
@@ -512,9 +509,9 @@ namespace PWordPrompt
         /// </summary>
         private void resetOverrideLables()
         {
-            foreach (PWord i in PWords)
+            foreach (PWord p in PWords)
             {
-                i.isOverrideLabel.Text = "";
+                p.isOverrideLabel.Text = "";
             }
         }
 
@@ -564,20 +561,20 @@ namespace PWordPrompt
         {
 
             int index = 0;
-            int cordX = 70;
+            int rowY = 70;
             int xLoc = 20;
             //add the labels
             for (; index < PWords.Count; index++)
             {
                 // Rows are 40 pixels apart starting at 70, and each divider sits 30 below its row,
                 // e.g. row 2 has its label at 150 and its line at 180.
-                AddLabelHelper(PWords[index].label, PWords[index].tooltip, xLoc, cordX, 200);
-                drawHorizontalLine(index, cordX + 30); //30 for height
-                cordX += 40;
+                AddLabelHelper(PWords[index].label, PWords[index].tooltip, xLoc, rowY, 200);
+                drawHorizontalLine(index, rowY + 30); //30 for height
+                rowY += 40;
             }
 
             index = 0;
-            cordX = 70;
+            rowY = 70;
             xLoc = 290;
             //add the labels
             for (; index < PWords.Count; index++)
@@ -585,9 +582,9 @@ namespace PWordPrompt
 
                 // The second column shows the variable name built from the index, e.g. index 7
                 // gives "P7".
-                AddLabelHelper("P" + PWords[index].index.ToString(), PWords[index].tooltip, xLoc, cordX, 80);
+                AddLabelHelper("P" + PWords[index].index.ToString(), PWords[index].tooltip, xLoc, rowY, 80);
 
-                cordX += 40;
+                rowY += 40;
             }
         }
 
@@ -637,16 +634,9 @@ namespace PWordPrompt
         /// </summary>
         private void AddInputAndValues()
         {
-            FMOperations SelectedOps = app.ActiveDocument.SelectedOperations;
-            IFMOperation FMOperation = null;
-            if (SelectedOps.Count > 0)
-            {
-                FMOperation = (IFMOperation)SelectedOps.Item(1);
-            }
-
-            int cordX = 70;
+            int rowY = 70;
             
-            int cordY = 405;
+            int valueX = 405;
 
             int index = 0;
 
@@ -660,10 +650,8 @@ namespace PWordPrompt
                 {
                     TextBox textbox = new TextBox();
                     textbox.TextChanged += PWordInput_ValueChanged;
-                    // The helper takes x first. cordY is the fixed column at 405 under the Value
-                    // header, and cordX is the row's vertical position, e.g. row 2 sits at 70 +
-                    // 2*40 = 150.
-                    AddInputAndValuesHelper(textbox, cordY, cordX, 260, 30, index);
+                    // Row 2 sits at 70 + 2*40 = 150.
+                    AddInputAndValuesHelper(textbox, valueX, rowY, 260, 30, index);
                     textbox.Text = PWords[index].value;
                     checkOverride(index);
                 }
@@ -671,7 +659,7 @@ namespace PWordPrompt
                 {
                     CheckBox ch = new CheckBox();
                     ch.CheckedChanged += PWordInput_ValueChanged;
-                    AddInputAndValuesHelper(ch, cordY, cordX, 260, 30, index);
+                    AddInputAndValuesHelper(ch, valueX, rowY, 260, 30, index);
 
                     // Only the stored string "1" shows as ticked. Null or any other value leaves
                     // the box clear.
@@ -699,7 +687,7 @@ namespace PWordPrompt
 
 
                     cmb.SelectedIndexChanged += PWordInput_ValueChanged;
-                    AddInputAndValuesHelper(cmb, cordY, cordX, 260, 30, index);
+                    AddInputAndValuesHelper(cmb, valueX, rowY, 260, 30, index);
                     // A value not in the option list gives -1, which leaves the box with no
                     // selection.
                     cmb.SelectedIndex = p1.inputParams.IndexOf(p1.value);
@@ -715,7 +703,7 @@ namespace PWordPrompt
 
           
               
-                cordX += 40;
+                rowY += 40;
                 index++;
             }
 
@@ -747,9 +735,9 @@ namespace PWordPrompt
         /// <summary>
         /// Draws the divider line
         /// </summary>
-        /// <param name="currentTab"></param>
+        /// <param name="row"></param>
         /// <param name="yLocation"></param>
-        private void drawHorizontalLine(int currentTab, int yLocation)
+        private void drawHorizontalLine(int row, int yLocation)
         {
             int newWidth = 650;
             // A 2-pixel-tall label with a Fixed3D border draws the divider line.
