@@ -53,8 +53,7 @@ namespace Autodesk.iLogic.Exec
             otherDomain.DoCallBack(appDomExecObj.CompileCodeHere);
 
             // The name of the compiled assembly is stored in the domain data.
-            string retAssemName = otherDomain.GetData("CurrentAssem").ToString();
-            return retAssemName;
+            return otherDomain.GetData("CurrentAssem").ToString();
         }
 
         // Execute code in an AppDomain.
@@ -87,7 +86,7 @@ namespace Autodesk.iLogic.Exec
 
             string msgHeader = HostInterface.CompileErrorDialogTitle(this.CodeName);
 
-            int firstErrCodeLine = 0;
+            int errorLinesStored = 0;
             errMsg.AppendLine(msgHeader).AppendLine();
             foreach (CompilerError compErr in results.Errors)
             {
@@ -125,10 +124,10 @@ namespace Autodesk.iLogic.Exec
                 if (errList != null)
                     errList.AddErrorMessage(userErrLine, compErr.Column, compErr.IsWarning, compErr.ErrorNumber, compErr.ErrorText);
                 // Only the first real error is stored under "ErrorLine"; warnings never set it.
-                if (firstErrCodeLine == 0 && !compErr.IsWarning)
+                if (errorLinesStored == 0 && !compErr.IsWarning)
                 {
                     curDomain.SetData("ErrorLine", userErrLine);
-                    firstErrCodeLine++;
+                    errorLinesStored++;
                 }
             }
             if (HostInterface.ShowCompilerErrors)

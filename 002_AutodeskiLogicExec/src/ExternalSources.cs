@@ -53,12 +53,12 @@ namespace Autodesk.iLogic.Exec
         {
             // The number is the inner extension, for example "rule.3.vb" gives 3 and "rule.vb"
             // gives 0. A part that is not a number throws FormatException.
-            string verNumText = Path.GetExtension(Path.GetFileNameWithoutExtension(fileName));
-            if (string.IsNullOrEmpty(verNumText))
+            string fileNumText = Path.GetExtension(Path.GetFileNameWithoutExtension(fileName));
+            if (string.IsNullOrEmpty(fileNumText))
                 return 0;
-            if (verNumText[0] == '.')
-                verNumText = verNumText.Substring(1);
-            return int.Parse(verNumText, CultureInfo.InvariantCulture);
+            if (fileNumText[0] == '.')
+                fileNumText = fileNumText.Substring(1);
+            return int.Parse(fileNumText, CultureInfo.InvariantCulture);
         }
 
         /// <summary>
@@ -79,13 +79,13 @@ namespace Autodesk.iLogic.Exec
                 sourceType = RuleSourceType.ExternalFile;
                 return externSourceFiles[fileNum - 1];
             }
-            int numVbRuleSources = externSourceFiles.Count;
-            if (fileNum >= 1 + numVbRuleSources && fileNum <= numVbRuleSources + externRuleNames.Count)
+            int numExternFiles = externSourceFiles.Count;
+            if (fileNum >= 1 + numExternFiles && fileNum <= numExternFiles + externRuleNames.Count)
             {
                 sourceType = RuleSourceType.VbExternal;
 
                 // Index must be in range [1, NUMRULES].
-                return externRuleNames[fileNum - 1 - numVbRuleSources];
+                return externRuleNames[fileNum - 1 - numExternFiles];
             }
             return string.Empty;
         }

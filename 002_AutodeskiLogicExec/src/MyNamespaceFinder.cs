@@ -11,10 +11,9 @@ namespace Autodesk.iLogic.Exec
         {
             foreach (string chunk in code)
             {
-                bool result = UsesMy(chunk);
-                if (result)
+                if (UsesMy(chunk))
                 {
-                    return result;
+                    return true;
                 }
             }
             return false;

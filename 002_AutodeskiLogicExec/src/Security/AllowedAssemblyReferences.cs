@@ -26,7 +26,7 @@ namespace Autodesk.iLogic.Exec.Security
                 assemblyNames[filter.AssemblyName] = null;
             }
 
-            int totalLoadedAssemblies = assemblyNames.Count;
+            int totalAllowedNames = assemblyNames.Count;
             int numberAssignedDirectlyOrViaChildren = 0;
 
             foreach (Assembly loadedAssembly in AppDomain.CurrentDomain.GetAssemblies())
@@ -56,12 +56,12 @@ namespace Autodesk.iLogic.Exec.Security
                                 assemblyNames[referencedAssemblyName.Name] = referencedAssemblyName;
                                 numberAssignedDirectlyOrViaChildren++;
 
-                                if (numberAssignedDirectlyOrViaChildren == totalLoadedAssemblies)
+                                if (numberAssignedDirectlyOrViaChildren == totalAllowedNames)
                                     break;
                             }
                         }
 
-                        if (numberAssignedDirectlyOrViaChildren == totalLoadedAssemblies)
+                        if (numberAssignedDirectlyOrViaChildren == totalAllowedNames)
                             break;
                     }
                 }
@@ -73,13 +73,13 @@ namespace Autodesk.iLogic.Exec.Security
                     assemblyNames[assemblyName.Name] = assemblyName;
                     numberAssignedDirectlyOrViaChildren++;
 
-                    if (numberAssignedDirectlyOrViaChildren == totalLoadedAssemblies)
+                    if (numberAssignedDirectlyOrViaChildren == totalAllowedNames)
                         break;
                 }
             }
 
             // A name left as null stays rejected, because IsAllowed treats null as not allowed.
-            if (numberAssignedDirectlyOrViaChildren < totalLoadedAssemblies)
+            if (numberAssignedDirectlyOrViaChildren < totalAllowedNames)
             {
                 Trace.WriteLine("Warning: didn't find all referenced assemblies");
             }

@@ -190,7 +190,7 @@ namespace Autodesk.iLogic.Exec.Security
         private static void CheckCalls(MethodDefinition method, HashSet<string> checkedCalls, HashSet<string> forbiddenCalls, HashSet<string> otherForbiddenItems)
         {
             DynamicCallState dynamicCall = null;
-            HashSet<string> allowedDynamicCalls = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+            HashSet<string> listedDynamicCalls = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
             bool hasForbiddenDynamicCalls = false;
 
             // Native calls are reported by method name alone. They have no body to scan.
@@ -251,7 +251,7 @@ namespace Autodesk.iLogic.Exec.Security
                             // has appeared as a literal. Every listed name collected in this
                             // method, including ones seen later, is then reported when the method
                             // ends.
-                            if (allowedDynamicCalls.Count > 0 && (IsVBLateCall(methodCall) || IsVBLateGet(methodCall)))
+                            if (listedDynamicCalls.Count > 0 && (IsVBLateCall(methodCall) || IsVBLateGet(methodCall)))
                             {
                                 // This was a dynamic call, we cannot tell if the dynamic member is forbidden or not.  So if there are any
                                 // forbidden dynamic calls used, it will be safer to forbid all of them.
@@ -272,7 +272,7 @@ namespace Autodesk.iLogic.Exec.Security
                     {
                         // Gathered as candidates and reported only if the method also makes a late
                         // call. The stored name carries its owner prefix.
-                        allowedDynamicCalls.Add(_unsafeDynamicMembers.GetMethodFullName(name));
+                        listedDynamicCalls.Add(_unsafeDynamicMembers.GetMethodFullName(name));
                     }
                 }
                 if (dynamicCall != null)
@@ -284,7 +284,7 @@ namespace Autodesk.iLogic.Exec.Security
 
             if (hasForbiddenDynamicCalls)
             {
-                otherForbiddenItems.UnionWith(allowedDynamicCalls);
+                otherForbiddenItems.UnionWith(listedDynamicCalls);
             }
         }
 
@@ -604,11 +604,10 @@ namespace Autodesk.iLogic.Exec.Security
             var resolver = new DefaultAssemblyResolver();
             string folder = Path.GetDirectoryName(typeof(Interfaces.IRulesHost).Assembly.Location);
             resolver.AddSearchDirectory(folder);
-            var readerParameters = new ReaderParameters()
+            return new ReaderParameters()
             {
                 AssemblyResolver = resolver,
             };
-            return readerParameters;
         }
     }
 }

@@ -62,11 +62,11 @@ namespace Autodesk.iLogic.Exec.Security
         /// </summary>
         private static string GetFullName(Dictionary<string, string> dict, string name)
         {
-            string namePart;
+            string prefix;
 
-            if (dict.TryGetValue(name, out namePart))
+            if (dict.TryGetValue(name, out prefix))
             {
-                return namePart + "." + name;
+                return prefix + "." + name;
             }
             return name;
         }

@@ -43,13 +43,12 @@ namespace Autodesk.iLogic.UiBuilderCore.Data
 		/// </summary>
 		public double PixelValueInUnits(int pixels, double emValue, double dipToPixels)
 		{
-			double pixelValue = (double)pixels;
 			switch (Units)
 			{
 				case UiDimensionUnits.EMs:
-					return pixelValue / emValue;
+					return pixels / emValue;
 				default:
-					return pixelValue / dipToPixels;
+					return pixels / dipToPixels;
 			}
 		}
 	}

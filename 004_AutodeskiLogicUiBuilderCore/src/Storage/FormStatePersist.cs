@@ -77,8 +77,7 @@ namespace Autodesk.iLogic.UiBuilderCore.Storage
 				{
 					// No encoding is given, so the bytes are XmlSerializer's default UTF-8 output.
 					ser.Serialize(ms, this);
-					byte[] bytes = ms.ToArray();
-					return bytes;
+					return ms.ToArray();
 				}
 			}
 			catch (InvalidOperationException)

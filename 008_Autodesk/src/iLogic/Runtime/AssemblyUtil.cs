@@ -69,9 +69,9 @@ namespace Autodesk.iLogic.Runtime
                 {
                     // For a part occurrence the cast yields null and the loop throws; the catch
                     // below turns that, and any other failure, into "not found" for this branch.
-                    foreach (ComponentOccurrence opo in (compOcc.Definition as AssemblyComponentDefinition).Occurrences)
+                    foreach (ComponentOccurrence subOccurrence in (compOcc.Definition as AssemblyComponentDefinition).Occurrences)
                     {
-                        ret = FindComponentOccurrenceB(opo, compoName);
+                        ret = FindComponentOccurrenceB(subOccurrence, compoName);
                         if (ret != null)
                         {
                             return ret;

@@ -19,7 +19,7 @@ namespace Autodesk.iLogic.Runtime
 		private InventorServerObject m_app;
 		private string m_resourceFileName = null;
 		private const string CallingObjectName = "ThisDrawing";
-		private readonly string m_failedInitDoc = null;
+		private readonly string m_failedInitDocName = null;
 
 		/// <summary>
 		/// Create a representation of a drawing document.
@@ -55,7 +55,7 @@ namespace Autodesk.iLogic.Runtime
 			}
 			else
 			{
-				m_failedInitDoc = doc.DisplayName;
+				m_failedInitDocName = doc.DisplayName;
 			}
 		}
 
@@ -177,9 +177,9 @@ namespace Autodesk.iLogic.Runtime
 		{
 			// A non-empty name here means construction was given a non-drawing, and the document
 			// field is then null.
-			if (!string.IsNullOrEmpty(m_failedInitDoc))
+			if (!string.IsNullOrEmpty(m_failedInitDocName))
 			{
-				throw new ArgumentException(string.Format(CultureInfo.CurrentCulture, ExceptionMsgs.DocumentIsNotADrawing, CallingObjectName, m_failedInitDoc));
+				throw new ArgumentException(string.Format(CultureInfo.CurrentCulture, ExceptionMsgs.DocumentIsNotADrawing, CallingObjectName, m_failedInitDocName));
 			}
 		}
 		#endregion

@@ -329,8 +329,7 @@ namespace Autodesk.iLogic.Runtime
 		/// <returns>True for the cases we have activated the sheet, false if the sheet was already in active state</returns>
 		internal bool ActivateSheetIfRequired()
 		{
-			Sheet activeSheet = m_doc.ActiveSheet;
-			if (m_sheet == activeSheet)
+			if (m_sheet == m_doc.ActiveSheet)
 			{
 				return false;
 			}

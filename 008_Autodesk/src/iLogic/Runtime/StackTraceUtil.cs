@@ -10,7 +10,7 @@ namespace Autodesk.iLogic.Runtime
 		}
 
 		/// <summary>
-		/// Returns true when any frame from index reads up to the outermost one has a void method
+		/// Returns true when any frame from index firstFrame up to the outermost one has a void method
 		/// whose parameter list matches the document parameter-change handler signature.
 		/// </summary>
 		public static bool RunningUnderParameterChange()
@@ -18,19 +18,19 @@ namespace Autodesk.iLogic.Runtime
 			// Passing false skips file and line info, so building the trace stays cheaper.
 			StackTrace trace = new StackTrace(false);
 			int count = trace.FrameCount;
-			int reads = 6;
+			int firstFrame = 6;
 			// Skips up to six innermost frames, but never past count - 6 and never below zero;
 			// with 10 frames the scan starts at 4, with 3 frames at 0.
-			if (reads > count - 6)
+			if (firstFrame > count - 6)
 			{
-				reads = count - 6;
+				firstFrame = count - 6;
 			}
-			if (reads < 0)
+			if (firstFrame < 0)
 			{
-				reads = 0;
+				firstFrame = 0;
 			}
 			bool result = false;
-			for (int k = reads; k < count; ++k)
+			for (int k = firstFrame; k < count; ++k)
 			{
 				string frameString = trace.GetFrame(k).GetMethod().ToString();
 				// typical frameString value: "Void <document_Changed>b__16(Inventor._Document, Inventor.Parameter, Inventor.EventTimingEnum, Inventor.NameValueMap, Inventor.HandlingCodeEnum ByRef)"
