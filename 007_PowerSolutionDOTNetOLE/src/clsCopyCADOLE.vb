@@ -137,14 +137,13 @@ Public Class clsCopyCADOLE
                     Execute("GUI ON", "SPLITTER TABBROWSER WIDTH 100", "SPLITTER TABEXPLORE")
                 End If
             Catch
-                ' fix for PC902069 CUSTSPEC2
+                ' Errors from the GUI commands are ignored.
             End Try
         End Set
 
     End Property
 
     Public Shared Sub CloseOLEConnections()
-        ' Added for Pc520041
         CCAD = Nothing
 
     End Sub

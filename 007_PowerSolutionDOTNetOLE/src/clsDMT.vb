@@ -478,7 +478,7 @@ Public Class clsDMT
             Dim IGUIB As Integer
             Dim I As Integer
             Dim J As Integer
-            Dim TryAgain As Boolean
+            Dim HeaderEndFound As Boolean
             Dim HeaderSize As Integer
             Dim ascii As System.Text.ASCIIEncoding
             Dim NodesProcessed As Integer
@@ -500,12 +500,12 @@ Public Class clsDMT
 
 
             'get the size of the header
-            TryAgain = False
+            HeaderEndFound = False
             ' The header is a text string ended by a null byte. Each Read returns one
             ' character, which is one byte for an ASCII header. The scan stops at the null or
             ' after 256 characters. HeaderSize counts the null too, so re-reading HeaderSize
             ' bytes leaves the stream at the version field.
-            Do Until TryAgain = True
+            Do Until HeaderEndFound = True
 
                 'get next byte value
                 iY = BR.Read()
@@ -518,7 +518,7 @@ Public Class clsDMT
                 If iY = 0 Then
                     'end of string found
                     HeaderSize = HeaderSize + 1
-                    TryAgain = True
+                    HeaderEndFound = True
 
                 Else
                     'add step
@@ -526,7 +526,7 @@ Public Class clsDMT
 
                     'make sure that we don't jump out of the string
                     If HeaderSize = 256 Then
-                        TryAgain = True
+                        HeaderEndFound = True
                     End If
 
                 End If
@@ -929,7 +929,7 @@ Public Class clsDMT
     ''' Convert.ToUInt16 throws OverflowException for values below 0 or above 65535. The writer
     ''' uses this only for blocks of at most 65536 nodes, whose indices fit.
     ''' </summary>
-    Private Sub WriteLongAsUInt16(ByRef BR As BinaryWriter, ByVal Value As Integer)
+    Private Sub WriteLongAsUInt16(ByRef BW As BinaryWriter, ByVal Value As Integer)
         'the purpose of this procedure is to ensure streams on Intel-based machine are
         'not 4 bytes when a 2 byte unsigned value was written, as it would be by
         'VB longs (which write a 4 byte data type)
@@ -938,7 +938,7 @@ Public Class clsDMT
         Dim UInt16Value As UInt16
 
         UInt16Value = Convert.ToUInt16(Value)
-        BR.Write(UInt16Value)
+        BW.Write(UInt16Value)
 
     End Sub
 
@@ -946,7 +946,7 @@ Public Class clsDMT
     ''' Convert.ToUInt32 throws OverflowException for negative values, so every count and index
     ''' written through here must be zero or more.
     ''' </summary>
-    Private Sub WriteLongAsUInt32(ByRef BR As BinaryWriter, ByVal Value As Integer)
+    Private Sub WriteLongAsUInt32(ByRef BW As BinaryWriter, ByVal Value As Integer)
         'provided to make the character and byte writes all the same,
         'and not be confusing at other points of the coding
 
@@ -954,7 +954,7 @@ Public Class clsDMT
         Dim UInt32Value As UInt32
 
         UInt32Value = Convert.ToUInt32(Value)
-        BR.Write(UInt32Value)
+        BW.Write(UInt32Value)
 
     End Sub
 
@@ -962,7 +962,7 @@ Public Class clsDMT
     ''' Convert.ToUInt16 throws for negative values, so the version written through here must be
     ''' between 0 and 32767.
     ''' </summary>
-    Private Sub WriteShortAsUInt16(ByRef BR As BinaryWriter, ByVal Value As Short)
+    Private Sub WriteShortAsUInt16(ByRef BW As BinaryWriter, ByVal Value As Short)
         'the purpose of this procedure is to ensure streams on Intel-based machine are
         'not 4 bytes when a 2 byte unsigned value was written, as it would be by
         'VB longs (which write a 4 byte data type)
@@ -971,7 +971,7 @@ Public Class clsDMT
         Dim UInt16Value As UInt16
 
         UInt16Value = Convert.ToUInt16(Value)
-        BR.Write(UInt16Value)
+        BW.Write(UInt16Value)
 
     End Sub
 

@@ -55,7 +55,7 @@ Public Class clsFileFunctions
         'Message them with the value to prevent crashing
         SendMessage(hWnd, BFFM_SETSELECTION, 1, m_CurrentDirectory)
       Case BFFM_SELCHANGED
-        Dim tPath As String = Space(260)
+        Dim tPath As String = Space(MAX_PATH)
         ret = SHGetPathFromIDList(lp, tPath)
         If ret = 1 Then SendMessage(hWnd, BFFM_SETSTATUSTEXT, 0, tPath)
     End Select

@@ -33,8 +33,8 @@ Public Class clsIniFile
     If mSep Is Nothing Then
       ' The separator is read once and cached for the process, so later culture changes are not
       ' seen.
-      Dim tRCW As System.Globalization.NumberFormatInfo = CType(System.Globalization.NumberFormatInfo.CurrentInfo.Clone, System.Globalization.NumberFormatInfo)
-      mSep = tRCW.NumberDecimalSeparator
+      Dim tNumberFormat As System.Globalization.NumberFormatInfo = CType(System.Globalization.NumberFormatInfo.CurrentInfo.Clone, System.Globalization.NumberFormatInfo)
+      mSep = tNumberFormat.NumberDecimalSeparator
     End If
   End Sub
 

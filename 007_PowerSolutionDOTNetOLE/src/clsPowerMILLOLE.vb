@@ -457,7 +457,7 @@ Public Class clsPowerMILLOLE
 
         '' Variable definitions
         Dim strToken() As String
-        Dim strCommand As String
+        Dim strSizeOutput As String
         Dim sngVals() As Double
         Dim i, intPos As Integer
 
@@ -470,24 +470,24 @@ Public Class clsPowerMILLOLE
         DialogsOff()
         '' Build up a command line call for the entity type
         Select Case EntityType
-            Case enumPowerMILLEntityType.pmToolpath : strCommand = ExecuteEx("SIZE TOOLPATH '" & Name & "'")
-            Case enumPowerMILLEntityType.pmBoundary : strCommand = ExecuteEx("SIZE BOUNDARY '" & Name & "'")
-            Case enumPowerMILLEntityType.pmPattern : strCommand = ExecuteEx("SIZE PATTERN '" & Name & "'")
+            Case enumPowerMILLEntityType.pmToolpath : strSizeOutput = ExecuteEx("SIZE TOOLPATH '" & Name & "'")
+            Case enumPowerMILLEntityType.pmBoundary : strSizeOutput = ExecuteEx("SIZE BOUNDARY '" & Name & "'")
+            Case enumPowerMILLEntityType.pmPattern : strSizeOutput = ExecuteEx("SIZE PATTERN '" & Name & "'")
             ' BLOCK and MODEL are sized as a whole, and Name is ignored for them.
-            Case enumPowerMILLEntityType.pmBlock : strCommand = ExecuteEx("SIZE BLOCK")
-            Case enumPowerMILLEntityType.pmFeatureSet : strCommand = ExecuteEx("SIZE FEATURESET '" & Name & "'")
-            Case enumPowerMILLEntityType.pmModel : strCommand = ExecuteEx("SIZE MODEL")
+            Case enumPowerMILLEntityType.pmBlock : strSizeOutput = ExecuteEx("SIZE BLOCK")
+            Case enumPowerMILLEntityType.pmFeatureSet : strSizeOutput = ExecuteEx("SIZE FEATURESET '" & Name & "'")
+            Case enumPowerMILLEntityType.pmModel : strSizeOutput = ExecuteEx("SIZE MODEL")
         End Select
         DialogsOn()
 
         '' Tokenise the result string into an array and variable array for resizing.
-        strCommand = strCommand.Replace(Chr(13) & Chr(10), " ")
-        strCommand = strCommand.Replace(Chr(9), " ")
-        strToken = strCommand.Split(New Char() {" "c})
+        strSizeOutput = strSizeOutput.Replace(Chr(13) & Chr(10), " ")
+        strSizeOutput = strSizeOutput.Replace(Chr(9), " ")
+        strToken = strSizeOutput.Split(New Char() {" "c})
         ' The array is sized by character count because a string can never hold more numeric
         ' tokens than characters; it is trimmed to the count actually found, and an output with no
         ' numbers leaves it empty.
-        ReDim sngVals(0 To strCommand.Length - 1)
+        ReDim sngVals(0 To strSizeOutput.Length - 1)
 
         '' Pick out the values from the string array
         For i = 0 To strToken.Length - 1

@@ -273,14 +273,14 @@ Public Class CopyCADOLE
 
         Dim i As Integer
         Dim iStart As Integer, iEnd As Integer
-        Dim sModels() As String
-        ReDim sModels(-1)
+        Dim sWorkplanes() As String
+        ReDim sWorkplanes(-1)
         Dim iCount As Integer = 0
         Dim iActive As Integer
 
         sResult = ExecuteAndReturnCMDLine("PRINT ENTITY WORKPLANE")
 
-        'Add the modelnames into our string array to return 
+        'Add the workplane names into our string array to return 
         If (Not sResult Is Nothing) Then
 
             sResult = sResult.Replace(vbTab, "")
@@ -292,8 +292,8 @@ Public Class CopyCADOLE
                 If (iStart >= 0) Then
                     iEnd = sDetails(i).LastIndexOf("'")
                     If (iEnd > iStart) Then
-                        ReDim Preserve sModels(iCount)
-                        sModels(iCount) = sDetails(i).Substring(iStart + 1, iEnd - iStart - 1)
+                        ReDim Preserve sWorkplanes(iCount)
+                        sWorkplanes(iCount) = sDetails(i).Substring(iStart + 1, iEnd - iStart - 1)
                         'Check for a * symbol which indicates active
                         iActive = sDetails(i).IndexOf("*")
                         iCount += 1
@@ -302,7 +302,7 @@ Public Class CopyCADOLE
             Next i
         End If
 
-        Return sModels
+        Return sWorkplanes
 
     End Function
 
@@ -320,8 +320,8 @@ Public Class CopyCADOLE
 
         Dim i As Integer
         Dim iStart As Integer, iEnd As Integer
-        Dim sModels() As String
-        ReDim sModels(-1)
+        Dim sViews() As String
+        ReDim sViews(-1)
         Dim iCount As Integer = 0
 
         Dim iActive As Integer
@@ -330,7 +330,7 @@ Public Class CopyCADOLE
         sResult = ExecuteAndReturnCMDLine("PRINT ENTITY VIEW")
 
 
-        'Add the modelnames into our string array to return 
+        'Add the view names into our string array to return 
         If (Not sResult Is Nothing) Then
             sResult = sResult.Replace(vbTab, "")
             sResult = sResult.Replace(vbCrLf, vbLf)
@@ -345,9 +345,9 @@ Public Class CopyCADOLE
 
 
                     If (iEnd > iStart) Then
-                        ReDim Preserve sModels(iCount)
+                        ReDim Preserve sViews(iCount)
 
-                        sModels(iCount) = sDetails(i).Substring(iStart + 1, iEnd - iStart - 1)
+                        sViews(iCount) = sDetails(i).Substring(iStart + 1, iEnd - iStart - 1)
                         iActive = sDetails(i).IndexOf("*")
                         iCount += 1
                     End If
@@ -355,7 +355,7 @@ Public Class CopyCADOLE
             Next i
         End If
 
-        Return sModels
+        Return sViews
     End Function
 
     ''' <summary>

@@ -390,21 +390,21 @@ Public Class PowerSHAPEOLE
     '------------------------------------------------------------------
     Public Shared Sub CloseAllModels()
 
-        Dim FileName As String
+        Dim ModelName As String
         Dim LoopCnt As Integer
 
         SetDialogMode(False)
 
         ' An empty name means no model is selected, which ends the loop.
-        FileName = Evaluate("MODEL.SELECTED")
+        ModelName = Evaluate("MODEL.SELECTED")
 
-        While FileName <> ""
+        While ModelName <> ""
             Execute("FILE CLOSE SELECTED YES")
 
-            FileName = Evaluate("MODEL.SELECTED")      'Get next model name
+            ModelName = Evaluate("MODEL.SELECTED")      'Get next model name
             LoopCnt += 1
             ' At most 51 close commands are sent before giving up.
-            If LoopCnt > 50 Then FileName = ""  'ESCAPE INFINITE LOOP IN THEORY
+            If LoopCnt > 50 Then ModelName = ""  'ESCAPE INFINITE LOOP IN THEORY
         End While
         SetDialogMode(True)
 

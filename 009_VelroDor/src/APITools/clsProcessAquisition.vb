@@ -201,8 +201,8 @@ Namespace APITools
             If mProdProcess IsNot Nothing Then
                 If mProdProcess.HasExited = False Then
                     ' SWP_NOACTIVATE keeps resizing from taking focus away from the host;
-                    ' hwndInsertAfter 0 puts the window on top.
-                    SetWindowPos(mProdProcess.MainWindowHandle.ToInt32, 0, 0, 0,
+                    ' HWND_TOP puts the window on top.
+                    SetWindowPos(mProdProcess.MainWindowHandle.ToInt32, HWND_TOP, 0, 0,
                                   CInt(mParent.Width), CInt(mParent.Height), SWP_NOACTIVATE)
                 End If
             End If
@@ -215,7 +215,7 @@ Namespace APITools
                     ' clipped. For example, a 400x300 parent with TopOffset 20 and the other
                     ' offsets 0 places the window at (0,-20), sized 400x320, which hides its top
                     ' 20 pixels.
-                    SetWindowPos(mProdProcess.MainWindowHandle.ToInt32, 0, 0 - LeftOffset, 0 - TopOffset,
+                    SetWindowPos(mProdProcess.MainWindowHandle.ToInt32, HWND_TOP, 0 - LeftOffset, 0 - TopOffset,
                                   CInt(mParent.Width + LeftOffset + RightOffset), CInt(mParent.Height + TopOffset + BottomOffset), SWP_NOACTIVATE)
                 End If
             End If

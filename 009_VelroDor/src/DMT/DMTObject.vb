@@ -109,10 +109,10 @@ Partial Public Class DMTObject
             Dim M As Short = 0
             ReDim mBlock(mTOTBLK - 1)
 
-            Dim HaveNrls As Boolean
+            Dim NodeSizeIsSingle As Boolean
             ' File flag bit 0 set means node values are stored as 4-byte Singles. Clear means
             ' 8-byte Doubles.
-            If (mFileFlags And 1) > 0 Then HaveNrls = True Else HaveNrls = False
+            If (mFileFlags And 1) > 0 Then NodeSizeIsSingle = True Else NodeSizeIsSingle = False
 
             For Loop1 As Integer = 0 To mTOTBLK - 1
                 mBlock(Loop1) = New clsTriangleBlock
@@ -136,7 +136,7 @@ Partial Public Class DMTObject
                 ' The file flag gives 4 or 8 bytes per value, and the block flag gives 6 or 3
                 ' values per node. Example: doubles with normals, 100 nodes and 50 triangles need
                 ' 100*48 + 50*6 + 2 = 5102 bytes.
-                Dim NodeBytes As Long = If(HaveNrls, 4L, 8L) * If(HaveBlkNrls, 6L, 3L)
+                Dim NodeBytes As Long = If(NodeSizeIsSingle, 4L, 8L) * If(HaveBlkNrls, 6L, 3L)
                 Dim TriBytes As Long = If(mBlock(Loop1).mNUMNOD <= 65536, 6L, 12L)
                 Dim BlockBytes As Long = CLng(mBlock(Loop1).mNUMNOD) * NodeBytes + _
                                          CLng(mBlock(Loop1).mNUMTRI) * TriBytes + 2L
@@ -151,7 +151,7 @@ Partial Public Class DMTObject
                 For K As Integer = 0 To mBlock(Loop1).NumberOfNodes - 1
                     If HaveBlkNrls Then
                         'The nodes contain normals.
-                        If HaveNrls Then
+                        If NodeSizeIsSingle Then
                             Dim L(5) As Single
                             Dim B4() As Byte = BR.ReadBytes(24)
                             For J = 0 To 5
@@ -168,7 +168,7 @@ Partial Public Class DMTObject
                         End If
                     Else
                         'The nodes do not contain normals.
-                        If HaveNrls Then
+                        If NodeSizeIsSingle Then
                             Dim L(2) As Single
                             Dim B4() As Byte = BR.ReadBytes(12)
                             For J = 0 To 2
@@ -738,14 +738,14 @@ Partial Public Class DMTObject
     ''' <summary>
     ''' Writes a long integer to the file as 16bit integer
     ''' </summary>
-    ''' <param name="BR"></param>
+    ''' <param name="BW"></param>
     ''' <param name="Value"></param>
     ''' <remarks></remarks>
-    Private Sub WriteLongAsUInt16(ByRef BR As IO.BinaryWriter, _
+    Private Sub WriteLongAsUInt16(ByRef BW As IO.BinaryWriter, _
                                                ByVal Value As Integer)
         ' Convert.ToUInt16 throws an OverflowException for negative values or values above 65535.
         Dim v As UInt16 = Convert.ToUInt16(Value)
-        BR.Write(v)
+        BW.Write(v)
     End Sub
 
 
@@ -753,28 +753,28 @@ Partial Public Class DMTObject
     ''' <summary>
     ''' Writes a long integer to the file as 32bit integer
     ''' </summary>
-    ''' <param name="BR"></param>
+    ''' <param name="BW"></param>
     ''' <param name="Value"></param>
     ''' <remarks></remarks>
-    Private Sub WriteLongAsUInt32(ByRef BR As IO.BinaryWriter, _
+    Private Sub WriteLongAsUInt32(ByRef BW As IO.BinaryWriter, _
                                    ByVal Value As Integer)
         ' Convert.ToUInt32 throws an OverflowException for negative values. Negative counts or
         ' flags cannot be written.
         Dim v As UInt32 = Convert.ToUInt32(Value)
-        BR.Write(v)
+        BW.Write(v)
     End Sub
 
     ''' <summary>
     ''' Writes a Short integer to the file as 16bit integer
     ''' </summary>
-    ''' <param name="BR"></param>
+    ''' <param name="BW"></param>
     ''' <param name="Value"></param>
     ''' <remarks></remarks>
-    Private Sub WriteShortAsUInt16(ByRef BR As IO.BinaryWriter, _
+    Private Sub WriteShortAsUInt16(ByRef BW As IO.BinaryWriter, _
                                    ByVal Value As Short)
         ' Negative Short values throw an OverflowException here.
         Dim v As UInt16 = Convert.ToUInt16(Value)
-        BR.Write(v)
+        BW.Write(v)
     End Sub
 
     ''' <summary>

@@ -921,16 +921,16 @@ Namespace GeometricEntities
 			Ints(0) = intersections(0)
 			IntsPts(0) = intersectingPoint(0)
 			For loop1 As Integer = 1 To intersectingPoint.Length - 1
-				Dim isNew As Boolean = False
+				Dim isDuplicate As Boolean = False
 				For loop2 As Integer = 0 To IntsPts.Length - 1
 					' A hit within 1e-6 of one already kept is dropped. A vertex on the line that
 					' also shows up as a segment hit therefore counts only once.
 					If (intersectingPoint(loop1) - IntsPts(loop2)).Len < 0.000001 Then
-						isNew = True
+						isDuplicate = True
 						Exit For
 					End If
 				Next
-				If Not isNew Then
+				If Not isDuplicate Then
 					ReDim Preserve Ints(Ints.Length)
 					ReDim Preserve IntsPts(IntsPts.Length)
 					Ints(Ints.Length - 1) = intersections(loop1)
