@@ -139,23 +139,23 @@ namespace DalvoVel
             FMSetups setups = SSUtil.fc.ActiveDocument.Setups;
             List<Setup> setupDictList = this.dictionaries.GetSetupsDictionaryList();
             // Starts at -1 so the first enabled setup maps to dictionary entry 0.
-            int setupCount = -1;
+            int enabledSetupIndex = -1;
             for (int i=0; i < setups.Count; i++)
             {
                 // Document collections are 1-based, hence i + 1.
                 if (setups.Item(i + 1).Enabled)
                 {
-                    setupCount++;
-                    Dictionary<string, string> setupDict = setupDictList[setupCount].mappings;
+                    enabledSetupIndex++;
+                    Dictionary<string, string> setupDict = setupDictList[enabledSetupIndex].mappings;
                     string newSetup = string.Copy(setupLoop);
                     foreach (KeyValuePair<string, string> kv in setupDict)
                     {
                         newSetup = Regex.Replace(newSetup, kv.Key, kv.Value);
                     }
-                    // i is the position among all setups and picks the document setup; setupCount
+                    // i is the position among all setups and picks the document setup; enabledSetupIndex
                     // counts enabled setups only and picks the dictionary entry, so the two differ
                     // once a setup is disabled.
-                    ReplaceOperationTags(ref newSetup, i, setupCount);
+                    ReplaceOperationTags(ref newSetup, i, enabledSetupIndex);
                     newSetupLoop = newSetupLoop + newSetup;
                 }
             }
@@ -177,7 +177,7 @@ namespace DalvoVel
 
             List<Setup> setupDictList = this.dictionaries.GetSetupsDictionaryList();
 
-            int featureOrderIndex = 0;
+            int operationIndex = 0;
 
             FMFeatures features = SSUtil.fc.ActiveDocument.Setups.Item(FcSetupIndex + 1).Features;
 
@@ -188,10 +188,10 @@ namespace DalvoVel
                 {
                     setupDictList[setupIndex].operations.Add(new Operation());
                     // An empty Operation is appended for every operation visited, and the
-                    // dictionary read is the one at featureOrderIndex, so the index counts
+                    // dictionary read is the one at operationIndex, so the index counts
                     // operations across all features of the setup, not per feature.
-                    Dictionary<string, string> operationDict = setupDictList[setupIndex].operations[featureOrderIndex].mappings;
-                    featureOrderIndex++;
+                    Dictionary<string, string> operationDict = setupDictList[setupIndex].operations[operationIndex].mappings;
+                    operationIndex++;
 
                     string newOperation = string.Copy(operationLoop);
                     foreach (KeyValuePair<string,string> kv in operationDict)

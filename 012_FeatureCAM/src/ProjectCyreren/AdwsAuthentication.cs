@@ -40,8 +40,8 @@ namespace ProjectCyreren
     {
       // The native call returns a pointer that is read as an ANSI string; get_token takes the
       // scope list as one space-separated string.
-      IntPtr bstrptr = get_token(OAUTH2_SCOPES);
-      string token = Marshal.PtrToStringAnsi(bstrptr);
+      IntPtr tokenPtr = get_token(OAUTH2_SCOPES);
+      string token = Marshal.PtrToStringAnsi(tokenPtr);
       return token;
     }
   }

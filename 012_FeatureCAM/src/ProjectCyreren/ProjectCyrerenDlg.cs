@@ -116,7 +116,7 @@ using FeatureCAM;
             setup.TotalMachineTime(out num_hrs, out num_mins, out num_secs, out num_ms);
             // The time is kept in whole minutes and seconds are dropped. For example, 1 h 25 min
             // 40 s gives 85.
-            setup_data.Time = ((int)num_hrs) * 60 + (int)num_mins; //projectrowe doesn't expect sub min accuracy
+            setup_data.Time = num_hrs * 60 + num_mins; //projectrowe doesn't expect sub min accuracy
         }
 
         private void GetPartData()
@@ -200,32 +200,32 @@ using FeatureCAM;
         {
             FeatureCAM.IFMSetups setups = ((FeatureCAM.FMDocument)fc.ActiveDocument).Setups;
             int setup_cnt = setups.Count;
-            FeatureCAM.IFMSetup all_disabled = null;
+            FeatureCAM.IFMSetup setup = null;
             if (create_images)
             {
                 for (int i = 0; i < setup_cnt; i++)
                 {
-                    all_disabled = setups.Item(i + 1);
-                    GenerateSetupImage(all_disabled, true);
+                    setup = setups.Item(i + 1);
+                    GenerateSetupImage(setup, true);
                 }
             }
             if (create_images) DalvoVel.SSUtil.SaveDocumentImage();
             DalvoVel.SSUtil.SetupSheetHTML(full_template);
             for (int i = 0; i < setup_cnt; i++)
             {
-                all_disabled = setups.Item(i + 1);
-                GenerateSetupSheetData(all_disabled);
+                setup = setups.Item(i + 1);
+                GenerateSetupSheetData(setup);
                 // all_setups[i] must be the same setup as document item i + 1. Its time is re-read
                 // while it is the only enabled setup.
-                UpdateTime(all_setups[i], all_disabled);
+                UpdateTime(all_setups[i], setup);
             }
             // Afterwards every setup is left enabled and the first one active, whatever Enabled
             // flags were shown at load.
             for (int i = 0; i < setup_cnt; i++)
             {
-                all_disabled = setups.Item(i + 1);
-                all_disabled.Enabled = true;
-                if (i == 0) all_disabled.Activate();
+                setup = setups.Item(i + 1);
+                setup.Enabled = true;
+                if (i == 0) setup.Activate();
             }
         }
 

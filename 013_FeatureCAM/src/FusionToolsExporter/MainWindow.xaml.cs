@@ -52,7 +52,7 @@ namespace FusionToolsExporter
             string FileUnits = "inches";
             string TaperedType = "";
             string FusionType = "";
-            string IndexMode = "";
+            string OutputFilePath = "";
             bool NotFirst = false;
             FMGeoms pieces = null;
             FMGeoms pieces2 = null;
@@ -109,13 +109,13 @@ namespace FusionToolsExporter
 
             if (ExportLocal.IsChecked == true)
             {
-                IndexMode = OutputPath.Text;
+                OutputFilePath = OutputPath.Text;
             }
             else
             {
                 // Colons and slashes from the current date and time are replaced because they are
                 // not allowed in Windows file names.
-                IndexMode = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Autodesk\\CAM360\\libraries\\Local\\" + Crib.Name + " - " + DateTime.Now.ToString().Replace(":", "-").Replace("/", "-") + ".json";
+                OutputFilePath = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Autodesk\\CAM360\\libraries\\Local\\" + Crib.Name + " - " + DateTime.Now.ToString().Replace(":", "-").Replace("/", "-") + ".json";
             }
 
             Lines.Clear();
@@ -853,7 +853,7 @@ namespace FusionToolsExporter
             Lines.Add("}");
 
             // StreamWriter replaces any existing file at this path.
-            using (StreamWriter outputFile = new StreamWriter(IndexMode))
+            using (StreamWriter outputFile = new StreamWriter(OutputFilePath))
             {
                 foreach (string line in Lines)
                     outputFile.WriteLine(line);
