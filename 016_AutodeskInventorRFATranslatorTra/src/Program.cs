@@ -81,8 +81,8 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
                         RevitTemplateManager templateManager = new RevitTemplateManager(app, language, invData.InventorDisplayUnit);
                         // Settings
                         RevitExportSettings createSettings = invData.ExportSettings;
-                        Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators.IDocumentCreator createFactory = null;
-                        Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators.IDocumentExporter exportFactory = null;
+                        Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators.IDocumentCreator documentCreator = null;
+                        Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators.IDocumentExporter documentExporter = null;
                         // Usually the same object as createSettings; only the derived-substitute
                         // IFC path replaces it with RFA settings for the creator.
                         RevitExportSettings executeSettings = createSettings;
@@ -97,43 +97,43 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
                                 RFAExportSettings.RFAExportMethod rfaExportMethod = (createSettings as RFAExportSettings).ExportMethod;
                                 if (rfaExportMethod == RFAExportSettings.RFAExportMethod.DraftDerivedSubstitutedRFA)
                                 {
-                                    createFactory = new DerivedSubstituteRFADocuemntCreator(app, templateManager, logWriter);
-                                    exportFactory = new RFADocumentExporter(app);
+                                    documentCreator = new DerivedSubstituteRFADocuemntCreator(app, templateManager, logWriter);
+                                    documentExporter = new RFADocumentExporter(app);
                                 }
                                 else
                                 {
-                                    createFactory = new RFADocumentCreator(app, templateManager, logWriter);
-                                    exportFactory = new RFADocumentExporter(app);
+                                    documentCreator = new RFADocumentCreator(app, templateManager, logWriter);
+                                    documentExporter = new RFADocumentExporter(app);
                                 }
                                 break;
                             case RevitExportSettings.RevitFileFormatType.RevitFormat_IFC:
                                 IFCExportSettings.IFCExportMethod ifcExportMethod = (createSettings as IFCExportSettings).ExportMethod;
                                 if (ifcExportMethod == IFCExportSettings.IFCExportMethod.CustomDerivedSubstitutedIFC)
                                 {
-                                    createFactory = new DerivedSubstituteRFADocuemntCreator(app, templateManager, logWriter);
+                                    documentCreator = new DerivedSubstituteRFADocuemntCreator(app, templateManager, logWriter);
                                     DerivedSubstituteIFCExportSettings ifcSettings = createSettings as DerivedSubstituteIFCExportSettings;
                                     // The creator expects RFA settings, so the IFC settings' data
                                     // and template name are copied into an RFA settings object.
                                     // The exporter still receives the original IFC settings.
                                     executeSettings = new DerivedSubstituteRFAExportSettings {Data = ifcSettings.Data, CustomFamilyTemplateFilenname = ifcSettings.CustomFamilyTemplateFilenname};
-                                    exportFactory = new IFCDocumentExporter(new FamilyToRVTAdapter(app, templateManager, logWriter));
+                                    documentExporter = new IFCDocumentExporter(new FamilyToRVTAdapter(app, templateManager, logWriter));
                                 }
                                 else
                                 {
-                                    createFactory = new JALRANIXDocumentCreator(app, logWriter);
-                                    exportFactory = new IFCDocumentExporter(new FamilyToRVTAdapter(app, templateManager, logWriter));
+                                    documentCreator = new JALRANIXDocumentCreator(app, logWriter);
+                                    documentExporter = new IFCDocumentExporter(new FamilyToRVTAdapter(app, templateManager, logWriter));
                                 }
                                 break;
                             default:
-                                createFactory = new RFADocumentCreator(app, templateManager, logWriter);
-                                exportFactory = new RFADocumentExporter(app);
+                                documentCreator = new RFADocumentCreator(app, templateManager, logWriter);
+                                documentExporter = new RFADocumentExporter(app);
                                 break;
                         }
 
-                        Document revitDoc = createFactory.Create(executeSettings);
+                        Document revitDoc = documentCreator.Create(executeSettings);
                         // The exporter receives the original settings and alone decides the status
                         // reported back.
-                        exportFactory.Export(revitDoc, createSettings, out runningStatus);
+                        documentExporter.Export(revitDoc, createSettings, out runningStatus);
                     }
                 }
                 catch (Exception)

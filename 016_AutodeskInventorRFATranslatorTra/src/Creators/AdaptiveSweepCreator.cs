@@ -88,14 +88,14 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                         // All loops of one profile go into a single reference array, giving one
                         // profile per sweep form.
                         referenceArrayArray.Append(referenceArray);
-                        var adaptiveCurtainWall = _revitObjectFactory.NewSweepForm(pathReference, referenceArrayArray, isSolid);
-                        revitCombinableElementArray.Append(adaptiveCurtainWall);
+                        var sweepForm = _revitObjectFactory.NewSweepForm(pathReference, referenceArrayArray, isSolid);
+                        revitCombinableElementArray.Append(sweepForm);
                         
                         // Only solid forms are hidden when the feature is invisible; void forms
                         // are left untouched.
                         if (isSolid && !sweep.Visible)
                         {
-                            _revitObjectFactory.SetElementInvisible(adaptiveCurtainWall);
+                            _revitObjectFactory.SetElementInvisible(sweepForm);
                         }
                         
                         _profileReferenceCreator.Create(sweep.Profiles.ElementAt(profileCounter), profileCurves, dimensioningView);

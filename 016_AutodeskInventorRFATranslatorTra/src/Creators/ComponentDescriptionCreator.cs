@@ -111,10 +111,10 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                     RevitAPI.BuiltInParameter builtInParameter;
                     // True when the key maps to a built-in parameter; that built-in one is then
                     // looked up and reused.
-                    bool needToCreateNew = _propertyNameToBuiltInParameterMap.TryGetValue(pair.Key, out builtInParameter);
+                    bool isBuiltInParameter = _propertyNameToBuiltInParameterMap.TryGetValue(pair.Key, out builtInParameter);
                     RevitAPI.FamilyParameter familyParameter = null;
 
-                    if(needToCreateNew)
+                    if(isBuiltInParameter)
                     {
                         familyParameter = familyMgr.get_Parameter(builtInParameter);
                     }

@@ -28,11 +28,11 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 		{
 			if (size > 0.0)
 			{
-				size = Math.Min(size, 0.01);
+				size = Math.Min(size, MaxSize);
 			}
 			else
 			{
-				size = 0.01;
+				size = MaxSize;
 			}
 			// Direction and point are given in local coordinates and are mapped to world space
 			// before the cylinder is built; the direction is normalized after mapping, in case the
@@ -40,7 +40,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 			XYZ worldDirection = transform.OfVector(direction);
 			worldDirection.Normalize();
 			XYZ origin = transform.OfPoint(point);
-			Extrusion solid = CreateCylinder(size, -0.01, worldDirection, origin);
+			Extrusion solid = CreateCylinder(size, -ExtrusionHeight, worldDirection, origin);
 			return FindBestFace(solid, worldDirection);
 		}
 

@@ -31,7 +31,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
             {
                 throw new ApplicationException("Wrong export settings.");
             }
-            DerivedSubstituteData papart = settings.Data;
+            DerivedSubstituteData substituteData = settings.Data;
 
             string templateFilename = settings.CustomFamilyTemplateFilenname;
             // An empty or missing custom template falls back to the generic model template.
@@ -56,13 +56,13 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 
             RevitUtils revitUtils = new RevitUtils(revitFamilyDoc);
 
-            IDerivedSubstituteFamilyCreatorFactory creatorFactory = new DerivedSubstituteFamilyCreatorFactory(revitFamilyDoc, _application, papart.ElementManager, revitElementManager, revitObjectFactory, revitUtils, _logWriter, failuresProcessor);
+            IDerivedSubstituteFamilyCreatorFactory creatorFactory = new DerivedSubstituteFamilyCreatorFactory(revitFamilyDoc, _application, substituteData.ElementManager, revitElementManager, revitObjectFactory, revitUtils, _logWriter, failuresProcessor);
 
             var familyTypeTransaction = revitObjectFactory.NewTransaction("Create family parameters");
             familyTypeTransaction.Start();
-            familyMgr.NewType(papart.SingleFamilyType);
+            familyMgr.NewType(substituteData.SingleFamilyType);
 
-            CreateParameters(familyMgr, creatorFactory.GetFamilyParameterCreator(), papart.Parameters, _logWriter);
+            CreateParameters(familyMgr, creatorFactory.GetFamilyParameterCreator(), substituteData.Parameters, _logWriter);
             try
             {
                 revitObjectFactory.CommitTransaction(familyTypeTransaction, familyTypeTransaction.GetName());
@@ -74,23 +74,23 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
             // The identity-style default matrix is used when there is no component description to
             // give an orientation.
             Matrix matrix = new Matrix();
-            if (papart.BimComponentDescription != null)
+            if (substituteData.BimComponentDescription != null)
             {
-                matrix = papart.BimComponentDescription.Orientation;
+                matrix = substituteData.BimComponentDescription.Orientation;
             }
             Transform transform = creatorFactory.GetMatrixCreator().Create(matrix);
             // The geometry is imported after the parameter transaction is committed, with the
             // orientation transform applied.
-            creatorFactory.GetGeometriesCreator().Create(papart.CADFilePath, revitFamilyDoc, transform, true);
+            creatorFactory.GetGeometriesCreator().Create(substituteData.CADFilePath, revitFamilyDoc, transform, true);
 
             IConnectorCreator connectorCreator = creatorFactory.GetConnectorCreator();
             IConnectorLinkCreator connectorLinkCreator = creatorFactory.GetConnectorLinkCreator();
-            CreateConnectors(connectorCreator, papart.Connectors, connectorLinkCreator, papart.ConnectorLinks);
+            CreateConnectors(connectorCreator, substituteData.Connectors, connectorLinkCreator, substituteData.ConnectorLinks);
 
-            if (papart.BimComponentDescription != null)
+            if (substituteData.BimComponentDescription != null)
             {
                 IComponentDescriptionCreator componentDescriptionCreator = creatorFactory.GetComponentDescriptionCreator();
-                componentDescriptionCreator.Create(papart.BimComponentDescription, familyMgr);
+                componentDescriptionCreator.Create(substituteData.BimComponentDescription, familyMgr);
             }
             return revitFamilyDoc;
         }

@@ -59,7 +59,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
             {
                 return null;
             }
-            else // Fix for HSM-125 - Handle the case where planar faces may be split
+            else // Handle the case where planar faces may be split
             {
                 // One planar face can be split into several Revit faces. This overload returns
                 // only the first, while CreateMultiple returns them all.

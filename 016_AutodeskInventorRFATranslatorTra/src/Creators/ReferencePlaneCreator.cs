@@ -156,9 +156,9 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
             }
             try
             {
-                XYZ plane0 = _xyzCreator.Create(plane.RootPoint);
-                XYZ plane1 = _xyzCreator.Create(p1);
-                XYZ plane2 = _xyzCreator.Create(p2);
+                XYZ rootPoint = _xyzCreator.Create(plane.RootPoint);
+                XYZ point1 = _xyzCreator.Create(p1);
+                XYZ point2 = _xyzCreator.Create(p2);
                 XYZ planeNormal = _xyzCreator.Create(plane.Normal);
                 View view = _revitViewUtil.GetDimensioningViewByCutDirection(planeNormal);
 
@@ -166,7 +166,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                 // When no view matches the normal, null is returned and nothing is created.
                 if (view != null)
                 {
-                    revitReferencePlane = _revitObjectFactory.NewReferencePlaneByPoints(plane0, plane1, plane2, planeNormal, view);
+                    revitReferencePlane = _revitObjectFactory.NewReferencePlaneByPoints(rootPoint, point1, point2, planeNormal, view);
                 }
                 return revitReferencePlane;
             }

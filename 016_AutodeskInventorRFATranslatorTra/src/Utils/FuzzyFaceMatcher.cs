@@ -66,7 +66,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
                 revitOuterLoopCurves.AddRange(revitOuterLoopGeneration);
             }
 
-            var revitFaceMatchedMap = new List<Revit.Face>();
+            var matchedRevitFaces = new List<Revit.Face>();
 
             var revitFaceMatchedLossCountMap = new Dictionary<int, List<Revit.Face>>();
             foreach (var revitFace in revitCandidateFaces)
@@ -81,7 +81,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
                     // If the matched percentage > 55%, accept the face.
                     if ((matchedEdgeCount * 1.0 / revitFaceEdgeCount) > 0.55)
                     {
-                        revitFaceMatchedMap.Add(revitFace);
+                        matchedRevitFaces.Add(revitFace);
                     }
                     else
                     {
@@ -105,7 +105,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
             // If no best match found, then choose the one with highest matched edge count.
             // To avoid incorrect match, require the count of faces with highest
             // matched edge count is lower than specified.
-            if ((revitFaceMatchedMap.Count == 0) && (revitFaceMatchedLossCountMap.Count > 0))
+            if ((matchedRevitFaces.Count == 0) && (revitFaceMatchedLossCountMap.Count > 0))
             {
                 // The fallback runs only when no face passed the threshold. It keeps the group
                 // with the highest matched-edge count.
@@ -114,17 +114,17 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
                 // returned.
                 if (revitFacesOfHigestMatchedEdgeCount.Count <= 2)
                 {
-                    revitFaceMatchedMap.AddRange(revitFacesOfHigestMatchedEdgeCount);
+                    matchedRevitFaces.AddRange(revitFacesOfHigestMatchedEdgeCount);
                 }
             }
 
-            if (revitFaceMatchedMap.Count < 1)
+            if (matchedRevitFaces.Count < 1)
             {
                 // The method returns null, not an empty sequence, when nothing is accepted.
                 return null;
             }
 
-            return revitFaceMatchedMap;
+            return matchedRevitFaces;
         }
 
         private bool MatchWithOuterLoop(IEnumerable<Revit.Curve> revitOuterLoopCurves, Revit.Face revitFace, out int revitFaceEdgeCount, out int matchedEdgeCount)

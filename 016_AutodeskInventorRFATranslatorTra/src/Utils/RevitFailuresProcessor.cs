@@ -30,7 +30,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
         {
             IList<FailureMessageAccessor> failures = failuresAccessor.GetFailureMessages();
             bool bLimitReached = false;
-            bool iFailingElements = false;
+            bool hasFailingElements = false;
             IRevitFailuresLogger logger = null;
             // With no active logger, failures are still used to pick the result but nothing is
             // logged.
@@ -48,7 +48,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
                 }
                 if (failure.GetFailingElementIds().Count > 0)  // if there is failingelementId associated with the failure
                 {
-                    iFailingElements = true;
+                    hasFailingElements = true;
                 }
                 ErrorDefinitions.ErrorCode error = failure.GetSeverity() == FailureSeverity.Warning ? ErrorDefinitions.ErrorCode.E_REVIT_WARNING : ErrorDefinitions.ErrorCode.E_REVIT_ERROR;
                 if (logger != null)
@@ -62,7 +62,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
                 failuresAccessor.DeleteAllWarnings();
                 return FailureProcessingResult.ProceedWithCommit;
             }
-            else if (iFailingElements) // roll back when there is failingelementId 
+            else if (hasFailingElements) // roll back when there is failingelementId 
             {
                 return FailureProcessingResult.ProceedWithRollBack;
             }

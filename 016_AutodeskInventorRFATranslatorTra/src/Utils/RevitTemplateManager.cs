@@ -158,7 +158,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 				RevitTemplateManager.GetDisplayUnitStringForFamilyTemplate(invDisplayUnit, preferredLanguage),
 				familyTemplateFileNameBody,
 				RevitTemplateManager.GetRevitLanguageCode(preferredLanguage),
-				"rft"
+				FamilyTemplateFileName_Ext
 			});
 			string fileName = stringBuilder.ToString();
 			return Path.Combine(application.FamilyTemplatePath, fileName);
@@ -178,7 +178,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 				projectTemplateFileNameBody,
 				RevitTemplateManager.GetDisplayUnitStringForProjectTemplate(invDisplayUnit, preferredLanguage),
 				RevitTemplateManager.GetRevitLanguageCode(preferredLanguage),
-				"rte"
+				ProjectTemplateFileName_Ext
 			});
 			string fileName = stringBuilder.ToString();
 			return Path.Combine(templateDirectory, fileName);

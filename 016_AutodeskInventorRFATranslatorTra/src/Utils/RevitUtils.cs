@@ -58,11 +58,11 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 			{
 				// Collects only the curves visible in this view, so each 3D view hides its own
 				// reference lines.
-				FilteredElementCollector curveCollector = new FilteredElementCollector(this._revitDocument, ((Element)view).Id);
+				FilteredElementCollector curveCollector = new FilteredElementCollector(this._revitDocument, view.Id);
 				curveCollector.OfClass(typeof(CurveElement));
 				// Non-model curves become null from the cast and are skipped by the
 				// IsReferenceLine filter.
-				ICollection<ElementId> elements = Enumerable.ToArray<ElementId>(Enumerable.Select<ModelCurve, ElementId>(Enumerable.Where<ModelCurve>(Enumerable.Select<Element, ModelCurve>(curveCollector.ToElements(), (Element curve) => curve as ModelCurve), (ModelCurve curve) => curve != null && curve.IsReferenceLine), (ModelCurve curve) => ((Element)curve).Id));
+				ICollection<ElementId> elements = Enumerable.ToArray<ElementId>(Enumerable.Select<ModelCurve, ElementId>(Enumerable.Where<ModelCurve>(Enumerable.Select<Element, ModelCurve>(curveCollector.ToElements(), (Element curve) => curve as ModelCurve), (ModelCurve curve) => curve != null && curve.IsReferenceLine), (ModelCurve curve) => curve.Id));
 				try
 				{
 					// A failure in one view is swallowed so the remaining 3D views are still
@@ -110,8 +110,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 			// overload below throws for the null result.
 			if (null == element || null == familyParam)
 			{
-				ArgumentNullException ex = new ArgumentNullException("Associate Element parameter argument is NULL.");
-				throw ex;
+				throw new ArgumentNullException("Associate Element parameter argument is NULL.");
 			}
 			Parameter parameter = element.get_Parameter(builtInParam);
 			this.AssociateElementParameterToFamilyParameter(parameter, familyParam);
@@ -122,8 +121,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 		{
 			if (null == param || null == familyParam)
 			{
-				ArgumentNullException ex = new ArgumentNullException("Associate Element parameter argument is NULL.");
-				throw ex;
+				throw new ArgumentNullException("Associate Element parameter argument is NULL.");
 			}
 			Transaction transaction = new Transaction(this._revitDocument, "AssociateElementParameterToFamilyParameter");
 			transaction.Start();
@@ -145,17 +143,15 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 			// returned only after a successful commit.
 			if (null == param || ElementId.InvalidElementId == value)
 			{
-				ArgumentNullException ex = new ArgumentNullException("invalid arguments.");
-				throw ex;
+				throw new ArgumentNullException("invalid arguments.");
 			}
 			Transaction transaction = new Transaction(this._revitDocument, "SetParameterValue");
 			transaction.Start();
 			bool result;
 			try
 			{
-				bool flag = param.Set(value);
+				result = param.Set(value);
 				this.CommitTransaction(transaction);
-				result = flag;
 			}
 			catch (Autodesk.Revit.Exceptions.ApplicationException)
 			{
@@ -209,22 +205,19 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 			IEnumerable<View> planOrElevationViews = Enumerable.Where<View>(views, (View view) => (view.ViewType == ViewType.Elevation || view.ViewType == ViewType.FloorPlan) && checker.Invoke(view, revitDirection));
 			if (Enumerable.Count<View>(planOrElevationViews) > 0)
 			{
-				View result = Enumerable.First<View>(planOrElevationViews);
-				return result;
+				return Enumerable.First<View>(planOrElevationViews);
 			}
 			IEnumerable<View> sectionViews = Enumerable.Take<View>(Enumerable.Where<View>(views, (View view) => view.ViewType == ViewType.Section && checker.Invoke(view, revitDirection)), 1);
 			if (Enumerable.Count<View>(sectionViews) > 0)
 			{
-				View result = Enumerable.First<View>(sectionViews);
-				return result;
+				return Enumerable.First<View>(sectionViews);
 			}
 			try
 			{
 				// The checker's method name decides whether the new section faces along the
 				// direction. Renaming NormalIsCollinearWithDirection would silently switch it to
 				// the perpendicular case.
-				View result = this.CreateSectionView(revitDirection, "NormalIsCollinearWithDirection" == checker.Method.Name);
-				return result;
+				return this.CreateSectionView(revitDirection, "NormalIsCollinearWithDirection" == checker.Method.Name);
 			}
 			catch (ApplicationException)
 			{
@@ -235,8 +228,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 			IEnumerable<View> threeDViews = Enumerable.Where<View>(views, (View view) => ViewType.ThreeD == view.ViewType);
 			if (Enumerable.Count<View>(threeDViews) > 0)
 			{
-				View result = Enumerable.First<View>(threeDViews);
-				return result;
+				return Enumerable.First<View>(threeDViews);
 			}
 			throw new ApplicationException("RevitUtils.GetViewByCondition");
 		}
@@ -283,7 +275,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Utils
 			ViewSection result;
 			try
 			{
-				result = ViewSection.CreateSection(this._revitDocument, ((Element)Enumerable.First<ViewFamilyType>(sectionViewFamilyTypes)).Id, sectionBox);
+				result = ViewSection.CreateSection(this._revitDocument, Enumerable.First<ViewFamilyType>(sectionViewFamilyTypes).Id, sectionBox);
 				this.CommitTransaction(transaction);
 			}
 			catch (Autodesk.Revit.Exceptions.ApplicationException)
