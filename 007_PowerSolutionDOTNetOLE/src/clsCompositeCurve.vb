@@ -114,6 +114,7 @@ Public Class clsCompositeCurve
         ' A closed curve sends one point fewer than mNumPoints, which leaves out the repeat added
         ' on load.
         RetVal = clsPowerSHAPEOLE.DOCOLE.SetCompCurvePointData(mCurveName, 1, IIf(IsClosed = False, mNumPoints, mNumPoints - 1), IIf(mUsingWorld = True, 1, 0), PointObject(2), PointObject(3), PointObject(4), PointObject(5), PointObject(6), PointObject(7), PointObject(8), PointObject(9), PointObject(10))
+        If RetVal <> 0 Then Throw New Exception("Unable to apply composite curve changes.")
     End Sub
     Private Sub SetCoordinateObjectFromArray(Optional ByVal FreeDir As Boolean = False, Optional ByVal FreeMag As Boolean = False)
         Dim CoordinateObject As Object
@@ -131,19 +132,19 @@ Public Class clsCompositeCurve
             CoordinateObject(3)(i + 1, 2) = mDirBefore(i).Y
             CoordinateObject(3)(i + 1, 3) = mDirBefore(i).Z
             CoordinateObject(4)(i + 1) = mMagBefore(i)
-            ' Every free flag is overwritten with FreeDir or FreeMag. ApplyChanges passes neither,
-            ' so all flags are sent as False whatever the free-flag properties were set to.
-            mDirBeforeFree(i) = FreeDir
+            ' A free flag is forced on only when FreeDir or FreeMag is passed. ApplyChanges passes
+            ' neither, so each flag is sent as the free-flag properties set it.
+            mDirBeforeFree(i) = mDirBeforeFree(i) Or FreeDir
             CoordinateObject(5)(i + 1) = mDirBeforeFree(i)
-            mMagBeforeFree(i) = FreeMag
+            mMagBeforeFree(i) = mMagBeforeFree(i) Or FreeMag
             CoordinateObject(6)(i + 1) = mMagBeforeFree(i)
             CoordinateObject(7)(i + 1, 1) = mDirAfter(i).X
             CoordinateObject(7)(i + 1, 2) = mDirAfter(i).Y
             CoordinateObject(7)(i + 1, 3) = mDirAfter(i).Z
             CoordinateObject(8)(i + 1) = mMagAfter(i)
-            mDirAfterFree(i) = FreeDir
+            mDirAfterFree(i) = mDirAfterFree(i) Or FreeDir
             CoordinateObject(9)(i + 1) = mDirAfterFree(i)
-            mMagAfterFree(i) = FreeMag
+            mMagAfterFree(i) = mMagAfterFree(i) Or FreeMag
             CoordinateObject(10)(i + 1) = mMagAfterFree(i)
         Next
     End Sub
