@@ -58,12 +58,17 @@ Public Class clsCopyCADOLE
         Execute("DCP DCPDEBUG UNTRACE COMMAND DCPDEBUG ACCEPT QUIT")
 
         DialogsOff()
-        Execute("ADVANCEDOPTS WINDOWS STATUSDUP ON")
-        ' If this call throws, STATUSDUP and dialogs stay off and the nesting level stays raised.
-        CCAD.DoCommandEx(Command, strReturn)
-        Execute("ADVANCEDOPTS WINDOWS STATUSDUP OFF")
-
-        DialogsOn()
+        Try
+            Execute("ADVANCEDOPTS WINDOWS STATUSDUP ON")
+            ' If this call throws, STATUSDUP, the dialogs and the nesting level are still restored.
+            CCAD.DoCommandEx(Command, strReturn)
+        Finally
+            Try
+                Execute("ADVANCEDOPTS WINDOWS STATUSDUP OFF")
+            Finally
+                DialogsOn()
+            End Try
+        End Try
 
         Return strReturn
     End Function
