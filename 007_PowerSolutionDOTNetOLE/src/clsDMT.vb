@@ -1120,7 +1120,7 @@ Public Class clsDMT
             mHeaderString = mHeaderString & vbNullChar
 
             'write the string to file
-            BW.Write(mHeaderString)
+            BW.Write(System.Text.Encoding.ASCII.GetBytes(mHeaderString))
 
             'write DMT file version number (2 bytes)
             EDGSCA = 1000
