@@ -274,7 +274,7 @@ Public Class clsEntityType
 
     Public Sub DeleteEntity()
         'This sub will delete an entire entity.
-        On Error Resume Next
+        On Error GoTo 0
         ' Nothing happens when there is no connection to the application.
         If Not clsPowerSHAPEOLE.IsPSConnected() Then Exit Sub
         If entType = enum_EntityType.Pcurve Then
