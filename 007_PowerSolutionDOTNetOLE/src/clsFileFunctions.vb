@@ -88,6 +88,7 @@ Public Class clsFileFunctions
     If pidl Then
       selectedFolder = Space(MAX_PATH)
       SHGetPathFromIDList(pidl, selectedFolder)
+      System.Runtime.InteropServices.Marshal.FreeCoTaskMem(New IntPtr(pidl))
       selectedFolder = Left(selectedFolder, InStr(selectedFolder, Microsoft.VisualBasic.Chr(0)) - 1)
       Return selectedFolder
     Else : Return ""
