@@ -102,8 +102,8 @@ Public Class clsIniFile
     Catch
     End Try
 
-    ' The result reflects only whether the file exists afterwards, not the value of Res.
-    Return System.IO.File.Exists(Filename)
+    ' The result reflects whether the write succeeded and the file exists afterwards.
+    Return Res <> 0 AndAlso System.IO.File.Exists(Filename)
   End Function
 
   Public Shared Function GetIniValue( _
