@@ -49,7 +49,7 @@ Public Class clsPowerMILLInstance
 
         ' MakeVisible has no effect for DoNotConnect, and PMILL stays Nothing in that case.
         If Startup <> StartupOptions.DoNotConnect Then
-            If MakeVisible Then
+            If MakeVisible AndAlso Me.IsConnected Then
                 Me.Visible = True
             End If
         End If
@@ -289,9 +289,13 @@ Public Class clsPowerMILLInstance
         Call Me.DialogsOff()
 
         Dim sIDName As String = clsPowerMILLOLE.GetEntityIDName(EntityType)
-        Dim sResults As String = Me.ExecuteEx("PRINT ENTITY PARAMETERS " & sIDName _
-        & " '" & Name & "'")
-        Call Me.DialogsOn()
+        Dim sResults As String
+        Try
+            sResults = Me.ExecuteEx("PRINT ENTITY PARAMETERS " & sIDName _
+            & " '" & Name & "'")
+        Finally
+            Call Me.DialogsOn()
+        End Try
 
         '' If any error exists, it will return null
         If sResults.Length < 50 Then
@@ -456,24 +460,27 @@ Public Class clsPowerMILLInstance
 
         Call Me.DialogsOff()
 
-        ''Size entity
-        Select Case EntityType
-            ' Block and model sizing ignore Name.
-            Case clsPowerMILLOLE.enumPowerMILLEntityType.pmToolpath
-                sTemps = Me.ExecuteEx("SIZE TOOLPATH '" & Name & "'")
-            Case clsPowerMILLOLE.enumPowerMILLEntityType.pmBoundary
-                sTemps = Me.ExecuteEx("SIZE BOUNDARY '" & Name & "'")
-            Case clsPowerMILLOLE.enumPowerMILLEntityType.pmPattern
-                sTemps = Me.ExecuteEx("SIZE PATTERN '" & Name & "'")
-            Case clsPowerMILLOLE.enumPowerMILLEntityType.pmBlock
-                sTemps = Me.ExecuteEx("SIZE BLOCK")
-            Case clsPowerMILLOLE.enumPowerMILLEntityType.pmFeatureSet
-                sTemps = Me.ExecuteEx("SIZE FEATURESET '" & Name & "'")
-            Case clsPowerMILLOLE.enumPowerMILLEntityType.pmModel
-                sTemps = Me.ExecuteEx("SIZE MODEL")
-        End Select
+        Try
+            ''Size entity
+            Select Case EntityType
+                ' Block and model sizing ignore Name.
+                Case clsPowerMILLOLE.enumPowerMILLEntityType.pmToolpath
+                    sTemps = Me.ExecuteEx("SIZE TOOLPATH '" & Name & "'")
+                Case clsPowerMILLOLE.enumPowerMILLEntityType.pmBoundary
+                    sTemps = Me.ExecuteEx("SIZE BOUNDARY '" & Name & "'")
+                Case clsPowerMILLOLE.enumPowerMILLEntityType.pmPattern
+                    sTemps = Me.ExecuteEx("SIZE PATTERN '" & Name & "'")
+                Case clsPowerMILLOLE.enumPowerMILLEntityType.pmBlock
+                    sTemps = Me.ExecuteEx("SIZE BLOCK")
+                Case clsPowerMILLOLE.enumPowerMILLEntityType.pmFeatureSet
+                    sTemps = Me.ExecuteEx("SIZE FEATURESET '" & Name & "'")
+                Case clsPowerMILLOLE.enumPowerMILLEntityType.pmModel
+                    sTemps = Me.ExecuteEx("SIZE MODEL")
+            End Select
 
-        Call Me.DialogsOn()
+        Finally
+            Call Me.DialogsOn()
+        End Try
 
 
         ''Replace CRLF with spaces
