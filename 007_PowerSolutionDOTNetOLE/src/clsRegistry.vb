@@ -5,18 +5,20 @@ Imports Microsoft.Win32
 Public Class clsRegistry
 
     Public Shared Function ReadRegistry(ByVal ParentKey As RegistryKey, ByVal SubKey As String, ByVal ValueName As String) As Object
-        Dim CurKey As RegistryKey
+        Dim CurKey As RegistryKey = Nothing
         Dim RetValue As Object
         Try
             ' Any failure, including a missing key or value or a lack of access, comes back as
             ' Nothing rather than an exception.
-            CurKey = ParentKey.OpenSubKey(SubKey, True)
+            CurKey = ParentKey.OpenSubKey(SubKey, False)
             If CurKey Is Nothing Then
                 Throw New Exception("The registry key doesn't exist")
             End If
             RetValue = CurKey.GetValue(ValueName)
         Catch
             RetValue = Nothing
+        Finally
+            If CurKey IsNot Nothing Then CurKey.Close()
         End Try
 
         'Return the registry setting
@@ -35,7 +37,7 @@ Public Class clsRegistry
     End Function
 
     Public Shared Function WriteRegistry(ByVal ParentKey As RegistryKey, ByVal SubKey As String, ByVal ValueName As String, ByVal Value As Object) As Boolean
-        Dim CurKey As RegistryKey
+        Dim CurKey As RegistryKey = Nothing
 
         Try
             ' A missing key is created, so the first write for a setting succeeds; any
@@ -48,6 +50,8 @@ Public Class clsRegistry
         Catch
             'We have had an error
             Return False
+        Finally
+            If CurKey IsNot Nothing Then CurKey.Close()
         End Try
 
 
