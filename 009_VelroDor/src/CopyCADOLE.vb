@@ -187,17 +187,18 @@ Public Class CopyCADOLE
         'Turn off dialogs and resume it
         Execute("DCP DCPDEBUG UNTRACE COMMAND DCPDEBUG ACCEPT QUIT")
         DialogsOff()
-
-        'Then turn on statusdup so we can see the output in the command line
-        Execute("ADVANCEDOPTS WINDOWS STATUSDUP ON")
         Dim sResult As String = ""
+        Try
+            'Then turn on statusdup so we can see the output in the command line
+            Execute("ADVANCEDOPTS WINDOWS STATUSDUP ON")
 
-        'Execute the command that we want the results from 
-        sResult = ExecuteEx(Command)
-
-        'Then turn off statusdup to restore the original status
-        Execute("ADVANCEDOPTS WINDOWS STATUSDUP OFF")
-        DialogsOn()
+            'Execute the command that we want the results from 
+            sResult = ExecuteEx(Command)
+        Finally
+            'Then turn off statusdup to restore the original status
+            Execute("ADVANCEDOPTS WINDOWS STATUSDUP OFF")
+            DialogsOn()
+        End Try
 
 
         Return (sResult)
@@ -369,11 +370,13 @@ Public Class CopyCADOLE
         'Turn model dialogs off
         DialogsOff()
 
-        'Delete the model
-        Execute("MODEL EDIT DELETE """ & Modelname & """ YES")
-
-        'Turn model dialogs back on
-        DialogsOn()
+        Try
+            'Delete the model
+            Execute("MODEL EDIT DELETE """ & Modelname & """ YES")
+        Finally
+            'Turn model dialogs back on
+            DialogsOn()
+        End Try
 
     End Sub
 
@@ -643,11 +646,14 @@ Public Class CopyCADOLE
         Dim sModelName As String
 
         DialogsOff()
-        Execute("INFO TASK PRINT")
-        Execute("INFO PRINT MODEL")
+        Try
+            Execute("INFO TASK PRINT")
+            Execute("INFO PRINT MODEL")
 
-        strCommandLine = ExecuteEx("INFO APPLY")
-        DialogsOn()
+            strCommandLine = ExecuteEx("INFO APPLY")
+        Finally
+            DialogsOn()
+        End Try
 
         strCommandLine = strCommandLine.Replace(vbTab, "")
         strCommandLine = strCommandLine.Replace(vbCrLf, vbLf)
@@ -679,8 +685,11 @@ Public Class CopyCADOLE
         Dim ExecuteResult As String
 
         DialogsOff()
-        ExecuteResult = ExecuteAndReturnCMDLine("MODEL SELECT """ & Modelname & """")
-        DialogsOn()
+        Try
+            ExecuteResult = ExecuteAndReturnCMDLine("MODEL SELECT """ & Modelname & """")
+        Finally
+            DialogsOn()
+        End Try
 
         'This seems a little strange but the only way to make sure
         'a model has been selected is to try and get the active 
@@ -1048,7 +1057,7 @@ Public Class CopyCADOLE
             ' deletes it even when a later step fails.
             tmpModelName = CreateModelFromPointCloud(Points)
 
-            Execute("SURFACE ERROR REFMODEL " & Model)
+            Execute("SURFACE ERROR REFMODEL """ & Model & """")
             Execute("SURFOPTS REFERROR OFF")
             Execute("SURFOPTS ERROR ON")
             ' A nominal error of 0 makes each reported value the plain gap between point and

@@ -7,7 +7,7 @@
 // (named after the file), SAVE MODEL '<name>' DMT|ASCII '<file>' writes its DMT file or its points,
 // PRINT ENTITY MODEL lists the models with "*" before the active one, MODEL SELECT "<name>" makes it
 // active, MODEL EDIT DELETE "<name>" YES deletes it, INFO APPLY answers the active model's name,
-// counts and extents. Surface errors: SURFACE ERROR REFMODEL <name>, SURFOPTS NOMINALERR <value>,
+// counts and extents. Surface errors: SURFACE ERROR REFMODEL "<name>", SURFOPTS NOMINALERR <value>,
 // then SURFACE ERROR RECALC gives each point of the active model its distance to the nearest
 // triangle of that model, positive on the side its normal points to, less the nominal, and
 // SAVE ERRORS '<file>' writes them as "Point: <i> <x y z> <error>" lines.
@@ -82,7 +82,7 @@ namespace PowerSolutionStandIn
             else if (verb == "INFO" && w.Length == 2 && w[1].ToUpperInvariant() == "APPLY")
                 return Models.TryGetValue(ActiveModel, out model) ? Info(ActiveModel, model) : "No model is active";
             else if (verb == "SURFACE" && w.Length > 3 && w[2].ToUpperInvariant() == "REFMODEL")
-                ReferenceModel = string.Join(" ", w, 3, w.Length - 3);
+                ReferenceModel = string.Join(" ", w, 3, w.Length - 3).Trim('"');
             else if (verb == "SURFOPTS" && w.Length == 3 && w[1].ToUpperInvariant() == "NOMINALERR")
                 NominalError = double.Parse(w[2], Inv);
             else if (verb == "SURFACE" && w.Length == 3 && w[2].ToUpperInvariant() == "RECALC")
