@@ -509,6 +509,11 @@ Partial Public Class DMTObject
         mMaxY *= Factor
         mMinZ *= Factor
         mMaxZ *= Factor
+        If Factor < 0 Then
+            Dim T As Double = mMinX : mMinX = mMaxX : mMaxX = T
+            T = mMinY : mMinY = mMaxY : mMaxY = T
+            T = mMinZ : mMinZ = mMaxZ : mMaxZ = T
+        End If
     End Sub
 
     ''' <summary>
@@ -625,13 +630,16 @@ Partial Public Class DMTObject
     ''' <param name="Offset"></param>
     ''' <remarks></remarks>
     Public Sub Move(ByVal Offset As Vector)
-        ' The stored limits are left as they were. ZoneDMTFile and the zone lookups read those
+        ' The stored limits move with the nodes. ZoneDMTFile and the zone lookups read those
         ' limits.
         For Loop1 As Integer = 0 To mBlock.Length - 1
             For Loop2 As Integer = 0 To mBlock(Loop1).mNode.Length - 1
                 mBlock(Loop1).Node(Loop2).XYZ += Offset
             Next
         Next
+        mMinX += Offset.I : mMaxX += Offset.I
+        mMinY += Offset.J : mMaxY += Offset.J
+        mMinZ += Offset.K : mMaxZ += Offset.K
     End Sub
 
     ''' <summary>
@@ -672,12 +680,13 @@ Partial Public Class DMTObject
     ''' <param name="Angle">The angle through which to rotate the model in radians</param>
     ''' <remarks></remarks>
     Public Sub RotateAboutZAxis(ByVal Origin As Point, ByVal Angle As Double)
-        ' The stored limits are left as they were, like in Move.
+        ' The stored limits are recalculated once the nodes are rotated.
         For Loop1 As Integer = 0 To mBlock.Length - 1
             For Loop2 As Integer = 0 To mBlock(Loop1).mNode.Length - 1
                 mBlock(Loop1).Node(Loop2).XYZ = mBlock(Loop1).Node(Loop2).XYZ.RotateAboutPoint(Origin, Angle)
             Next
         Next
+        RecalculateLimits()
     End Sub
 
     ''' <summary>
@@ -846,6 +855,7 @@ Partial Public Class DMTObject
                 ' RM is a squared distance, compared with squared corner distances. Before any hit
                 ' it is 8.1E+199, still a finite Double, so the first triangle always gets tested.
                 Dim RM As Double = Md * Md
+                Dim PrevMd As Double = Md
 
                 'If the node is within this range then project the point into the workplane defined
                 'by the triangle.
@@ -951,10 +961,12 @@ Partial Public Class DMTObject
 
                 'Store the sign of the distance.  This can be determined by 
                 'the Z value of P1 when projecting onto the workplane. 
-                If P1.Z >= 0.0 Then
-                    Pn = 1
-                Else
-                    Pn = -1
+                If Md < PrevMd OrElse Pn = 0 Then
+                    If P1.Z >= 0.0 Then
+                        Pn = 1
+                    Else
+                        Pn = -1
+                    End If
                 End If
             Next
         Next
@@ -1242,7 +1254,7 @@ Partial Public Class DMTObject
             Dim cz1 As Double = CType(object1, TriListDrawingObject).CZ
             Dim cz2 As Double = CType(object2, TriListDrawingObject).CZ
             ' Sorts by CZ in ascending order.
-            If cz1 < cz2 Then Return -1 Else Return 1
+            Return cz1.CompareTo(cz2)
         End Function
     End Class
 
