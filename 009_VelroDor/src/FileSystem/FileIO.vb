@@ -51,7 +51,7 @@ Public Class FileIO
     Public Sub RecreateFile(ByVal Index As Integer, ByVal Filename As String)
       ' Index must be within FileList. The path is split into folder and name, and the name is
       ' passed as an override.
-      FileList(Index).Create(System.IO.Path.GetDirectoryName(Filename), System.IO.Path.GetFileName(Filename))
+      FileList(Index).Create(System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(Filename)), System.IO.Path.GetFileName(Filename))
     End Sub
 
     <Serializable()> Public Class FileData
@@ -107,10 +107,10 @@ Public Class FileIO
               Throw New System.Exception("The file name is not valid.")
             End If
             Dim fileInfo As FileInfo = New FileInfo(My.Computer.FileSystem.CombinePath(Folder, Filename))
-            fileStream = fileInfo.OpenWrite
+            fileStream = fileInfo.Open(FileMode.Create, FileAccess.Write)
           Else
             Dim fileInfo As FileInfo = New FileInfo(My.Computer.FileSystem.CombinePath(Folder, OverrideFilename))
-            fileStream = fileInfo.OpenWrite
+            fileStream = fileInfo.Open(FileMode.Create, FileAccess.Write)
           End If
           writer = New BinaryWriter(fileStream)
           writer.Write(Data)
