@@ -55,6 +55,7 @@ Namespace GeometricEntities
             Dim L2 = mI * mI + mJ * mJ
             Try
                 Dim L = Math.Sqrt(L2)
+                If L = 0 Then Throw New DivideByZeroException()
                 Normalize = New Vector2D(mI / L, mJ / L)
             Catch ex As Exception
                 Throw New Exception("Zero length vector cannot be converted to unit vector.")
@@ -356,6 +357,9 @@ Namespace GeometricEntities
             End Get
             Set(ByVal value As Double)
                 mRad = value
+                mStartPoint = mCentre + New Vector(mStartAngle, mRad)
+                mEndPoint = mCentre + New Vector(mStartAngle + mSpanAngle, mRad)
+                mMidPoint = mCentre + New Vector(mStartAngle + mSpanAngle / 2, mRad)
             End Set
         End Property
 
