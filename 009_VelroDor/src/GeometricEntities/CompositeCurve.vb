@@ -90,7 +90,7 @@ Partial Public Class CompositeCurve
 
             ' The buffer is read only after the writer's Using block ends, so the writer has been
             ' flushed and closed first.
-            serBufferArray = serStream.GetBuffer
+            serBufferArray = serStream.ToArray
 
         End Using
 
