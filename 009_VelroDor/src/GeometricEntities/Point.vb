@@ -97,12 +97,12 @@ Namespace GeometricEntities
 #Region " Output to Powershape "
     Public Overrides Function ToString() As String
         ' Up to six decimals with trailing zeros dropped, e.g. (1.5, 0, -2.1234567) gives "ABS 1.5
-        ' 0 -2.123457". Formatting follows the current culture, so its decimal separator appears
-        ' in the text.
-        Return "ABS " & pX.ToString("0.######") & " " & pY.ToString("0.######") & " " & pZ.ToString("0.######")
+        ' 0 -2.123457". Formatting uses the invariant culture, so the decimal separator is always
+        ' a point.
+        Return "ABS " & pX.ToString("0.######", System.Globalization.CultureInfo.InvariantCulture) & " " & pY.ToString("0.######", System.Globalization.CultureInfo.InvariantCulture) & " " & pZ.ToString("0.######", System.Globalization.CultureInfo.InvariantCulture)
     End Function
     Public Function ToStringRelative() As String
-        Return pX.ToString("0.######") & " " & pY.ToString("0.######") & " " & pZ.ToString("0.######")
+        Return pX.ToString("0.######", System.Globalization.CultureInfo.InvariantCulture) & " " & pY.ToString("0.######", System.Globalization.CultureInfo.InvariantCulture) & " " & pZ.ToString("0.######", System.Globalization.CultureInfo.InvariantCulture)
     End Function
 #End Region
 
