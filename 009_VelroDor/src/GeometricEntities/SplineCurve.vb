@@ -165,7 +165,7 @@ Namespace GeometricEntities
                     ' toward the straighter side. When both bends are near zero the extra weight
                     ' keeps the sum from being the zero vector. Bends 0 and 0.01 give exp(-2),
                     ' about 0.135, and above roughly 0.1 the weight is negligible.
-                    If (lDirPrev < 0.000001) And (lDirNext < 0.5) Then
+                    If (lDirPrev < 0.5) And (lDirNext < 0.5) Then
                         lWeight = System.Math.Exp(-200 * (lDirNext + lDirPrev))
                         lDirCurve = lPrevTanBefore * (lDirNext + lWeight) + lNextTanAfter * (lDirPrev + lWeight)
                     Else
