@@ -82,6 +82,9 @@ Namespace GeometricEntities
             lLen2 = mI * mI + mJ * mJ + mK * mK
 
             Try
+                If lLen2 = 0 Then
+                    Throw New System.Exception("Zero length vector cannot be converted to unit vector.")
+                End If
                 Dim lLen As Double = Math.Sqrt(lLen2)
                 Return New Vector(mI / lLen, mJ / lLen, mK / lLen)
             Catch ex As System.Exception
