@@ -293,29 +293,34 @@ Public Class PowerMILLInstance
         strSizeResult = ""
         DialogsOff()
 
-        Select Case EntityType
-            Case PowerMILLOLE.enumPowerMILLEntityType.pmToolpath
-                strSizeResult = ExecuteEx("SIZE TOOLPATH '" + Name + "'")
-            Case PowerMILLOLE.enumPowerMILLEntityType.pmBoundary
-                strSizeResult = ExecuteEx("SIZE BOUNDARY '" + Name + "'")
-            Case PowerMILLOLE.enumPowerMILLEntityType.pmPattern
-                strSizeResult = ExecuteEx("SIZE PATTERN '" + Name + "'")
-            Case PowerMILLOLE.enumPowerMILLEntityType.pmBlock
-                strSizeResult = ExecuteEx("SIZE BLOCK")
-            Case PowerMILLOLE.enumPowerMILLEntityType.pmFeatureSet
-                strSizeResult = ExecuteEx("SIZE FEATURESET '" + Name + "'")
-            Case PowerMILLOLE.enumPowerMILLEntityType.pmModel
-                If Name = "" Then
-                    strSizeResult = ExecuteEx("SIZE MODEL")
-                Else
-                    strSizeResult = ExecuteEx("SIZE MODEL '" + Name + "'")
-                    ' Drops the text before the first line feed so numbers in that line are not
-                    ' read as sizes. A response with no line feed makes Substring throw.
-                    strSizeResult = strSizeResult.Substring(strSizeResult.IndexOf(ControlChars.Lf))
-                End If
-        End Select
+        Try
+            Select Case EntityType
+                Case PowerMILLOLE.enumPowerMILLEntityType.pmToolpath
+                    strSizeResult = ExecuteEx("SIZE TOOLPATH '" + Name + "'")
+                Case PowerMILLOLE.enumPowerMILLEntityType.pmBoundary
+                    strSizeResult = ExecuteEx("SIZE BOUNDARY '" + Name + "'")
+                Case PowerMILLOLE.enumPowerMILLEntityType.pmPattern
+                    strSizeResult = ExecuteEx("SIZE PATTERN '" + Name + "'")
+                Case PowerMILLOLE.enumPowerMILLEntityType.pmBlock
+                    strSizeResult = ExecuteEx("SIZE BLOCK")
+                Case PowerMILLOLE.enumPowerMILLEntityType.pmFeatureSet
+                    strSizeResult = ExecuteEx("SIZE FEATURESET '" + Name + "'")
+                Case PowerMILLOLE.enumPowerMILLEntityType.pmModel
+                    If Name = "" Then
+                        strSizeResult = ExecuteEx("SIZE MODEL")
+                    Else
+                        strSizeResult = ExecuteEx("SIZE MODEL '" + Name + "'")
+                        ' Drops the text before the first line feed so numbers in that line are not
+                        ' read as sizes. A response with no line feed is kept whole.
+                        If strSizeResult.IndexOf(ControlChars.Lf) >= 0 Then
+                            strSizeResult = strSizeResult.Substring(strSizeResult.IndexOf(ControlChars.Lf))
+                        End If
+                    End If
+            End Select
 
-        DialogsOn()
+        Finally
+            DialogsOn()
+        End Try
 
         strSizeResult = strSizeResult.Replace(vbCrLf, " ")
         strSizeResult = strSizeResult.Replace(vbTab, " ")
@@ -351,17 +356,20 @@ Public Class PowerMILLInstance
     Public Sub SelectContourInPattern(ByVal Pattern As String, ByVal Contour As Integer, Optional ByVal ClearSelectionFirst As Boolean = True)
         Dim ErrResult As String
         DialogsOff()
-        Execute("DRAW PATTERN '" + Pattern + "'")
-        If ClearSelectionFirst = True Then
-            Execute("EDIT PATTERN '" + Pattern + "' DESELECT ALL")
-        End If
+        Try
+            Execute("DRAW PATTERN '" + Pattern + "'")
+            If ClearSelectionFirst = True Then
+                Execute("EDIT PATTERN '" + Pattern + "' DESELECT ALL")
+            End If
 
-        If Contour > -1 Then
-            ErrResult = ExecuteEx("EDIT PATTERN '" + Pattern + "' SELECT " + Contour.ToString)
-        Else
-            ErrResult = ExecuteEx("EDIT PATTERN '" + Pattern + "' SELECT ALL")
-        End If
-        DialogsOn()
+            If Contour > -1 Then
+                ErrResult = ExecuteEx("EDIT PATTERN '" + Pattern + "' SELECT " + Contour.ToString)
+            Else
+                ErrResult = ExecuteEx("EDIT PATTERN '" + Pattern + "' SELECT ALL")
+            End If
+        Finally
+            DialogsOn()
+        End Try
 
         ' Any text returned by the select command is treated as failure.
         If ErrResult <> "" Then
@@ -373,17 +381,20 @@ Public Class PowerMILLInstance
     Public Sub SelectContourInBoundary(ByVal Boundary As String, ByVal Contour As Integer, Optional ByVal ClearSelectionFirst As Boolean = True)
         Dim ErrResult As String
         DialogsOff()
-        Execute("DRAW BOUNDARY '" + Boundary + "'")
-        If ClearSelectionFirst = True Then
-            Execute("EDIT BOUNDARY '" + Boundary + "' DESELECT ALL")
-        End If
+        Try
+            Execute("DRAW BOUNDARY '" + Boundary + "'")
+            If ClearSelectionFirst = True Then
+                Execute("EDIT BOUNDARY '" + Boundary + "' DESELECT ALL")
+            End If
 
-        If Contour > -1 Then
-            ErrResult = ExecuteEx("EDIT BOUNDARY '" + Boundary + "' SELECT " + Contour.ToString)
-        Else
-            ErrResult = ExecuteEx("EDIT BOUNDARY '" + Boundary + "' SELECT ALL")
-        End If
-        DialogsOn()
+            If Contour > -1 Then
+                ErrResult = ExecuteEx("EDIT BOUNDARY '" + Boundary + "' SELECT " + Contour.ToString)
+            Else
+                ErrResult = ExecuteEx("EDIT BOUNDARY '" + Boundary + "' SELECT ALL")
+            End If
+        Finally
+            DialogsOn()
+        End Try
 
         If ErrResult <> "" Then
             Throw New PowerMILLException("Error selecting boundary contour")
@@ -401,8 +412,11 @@ Public Class PowerMILLInstance
         ReDim ResultsArray(-1)
         SelectContourInBoundary(BoundaryName, Contour, True)
         DialogsOff()
-        Results = ExecuteEx("SIZE BOUNDARY '" + BoundaryName + "' SELECTED")
-        DialogsOn()
+        Try
+            Results = ExecuteEx("SIZE BOUNDARY '" + BoundaryName + "' SELECTED")
+        Finally
+            DialogsOn()
+        End Try
 
         ResultsArray = MathLib.StringHandling.FindAllSeperateDoublesInString(Results)
         If ResultsArray Is Nothing Then
@@ -429,8 +443,11 @@ Public Class PowerMILLInstance
         ReDim ResultsArray(-1)
         SelectContourInPattern(PatternName, Contour, True)
         DialogsOff()
-        Results = ExecuteEx("SIZE PATTERN '" + PatternName + "' SELECTED")
-        DialogsOn()
+        Try
+            Results = ExecuteEx("SIZE PATTERN '" + PatternName + "' SELECTED")
+        Finally
+            DialogsOn()
+        End Try
 
         ResultsArray = MathLib.StringHandling.FindAllSeperateDoublesInString(Results)
         If ResultsArray Is Nothing Then
