@@ -375,7 +375,7 @@ Public Class PowerSHAPEOLE
         ' The created list is cleared first so CREATED.NUMBER counts only what this import
         ' created; "YES" and "DISMISS" answer the steps that follow the import.
         Execute("PRINT CREATED.CLEARLIST", _
-                "FILE IMPORT '" & Filename & "'", _
+                "FILE IMPORT """ & Filename & """", _
                 "YES", _
                 "DISMISS")
         If Evaluate("CREATED.NUMBER") > 0 Then
