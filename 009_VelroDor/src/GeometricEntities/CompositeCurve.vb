@@ -150,13 +150,14 @@ Partial Public Class CompositeCurve
                                                                    tempCoordObj(4), tempCoordObj(5), tempCoordObj(6), _
                                                                    tempCoordObj(7), tempCoordObj(8), tempCoordObj(9), _
                                                                    tempCoordObj(10))
+        If objReturn <> 0 Then Throw New Exception("Unable to apply composite curve changes.")
 
     End Sub
 
     ''' <summary>
     ''' Copies the arrays into mPointObject, with entry i going to slot i + 1 and directions filling
-    ''' columns 1 to 3. Both pairs of free flag arrays are overwritten with freeDir and freeMag for
-    ''' every point sent.
+    ''' columns 1 to 3. A free flag is forced on only when freeDir or freeMag is passed; ApplyChanges
+    ''' passes neither, so each flag is sent as its property set it.
     ''' </summary>
     Private Sub SetCoordinateObjectFromArray(Optional ByVal freeDir As Boolean = False, Optional ByVal freeMag As Boolean = False)
 
@@ -178,17 +179,17 @@ Partial Public Class CompositeCurve
             tempCoordObj(3)(i + 1, 2) = mDirBefore(i).J
             tempCoordObj(3)(i + 1, 3) = mDirBefore(i).K
             tempCoordObj(4)(i + 1) = mMagBefore(i)
-            mDirBeforeFree(i) = freeDir
+            mDirBeforeFree(i) = mDirBeforeFree(i) Or freeDir
             tempCoordObj(5)(i + 1) = mDirBeforeFree(i)
-            mMagBeforeFree(i) = freeMag
+            mMagBeforeFree(i) = mMagBeforeFree(i) Or freeMag
             tempCoordObj(6)(i + 1) = mMagBeforeFree(i)
             tempCoordObj(7)(i + 1, 1) = mDirAfter(i).I
             tempCoordObj(7)(i + 1, 2) = mDirAfter(i).J
             tempCoordObj(7)(i + 1, 3) = mDirAfter(i).K
             tempCoordObj(8)(i + 1) = mMagAfter(i)
-            mDirAfterFree(i) = freeDir
+            mDirAfterFree(i) = mDirAfterFree(i) Or freeDir
             tempCoordObj(9)(i + 1) = mDirAfterFree(i)
-            mMagAfterFree(i) = freeMag
+            mMagAfterFree(i) = mMagAfterFree(i) Or freeMag
             tempCoordObj(10)(i + 1) = mMagAfterFree(i)
         Next
 
