@@ -412,9 +412,7 @@ Partial Public Class DMTObject
             mHeaderString = "PowerSolutionDOTNetOLE v1.2 " & Date.Now.ToShortDateString
             If mHeaderString.Length > 256 Then mHeaderString = mHeaderString.Substring(0, 256)
             mHeaderString = mHeaderString + Chr(0)
-            ' BinaryWriter.Write(String) puts a length prefix before the characters. Read counts
-            ' that byte as the first header character, up to the zero terminator.
-            W.Write(mHeaderString)
+            W.Write(System.Text.Encoding.ASCII.GetBytes(mHeaderString))
 
             'Version
             Dim Version As Short = 1000
@@ -714,6 +712,7 @@ Partial Public Class DMTObject
                 End If
             Next
         Next
+        RecalculateLimits()
     End Sub
 
     ''' <summary>
@@ -741,6 +740,7 @@ Partial Public Class DMTObject
                 End If
             Next
         Next
+        RecalculateLimits()
     End Sub
 
 
