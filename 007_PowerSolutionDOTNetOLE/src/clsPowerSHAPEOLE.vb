@@ -718,7 +718,7 @@ Public Class clsPowerSHAPEOLE
 
         'make sure we're not counting the wrong models in created -  might delete something you want.
         Execute("PRINT CREATED.CLEARLIST")
-        Execute("FILE IMPORT '" & Filename & "'", "DISMISS")
+        Execute("FILE IMPORT """ & Filename & """", "DISMISS")
         ' A True result means at least one entity was created. An import that ran but produced
         ' nothing returns False.
         If Evaluate("CREATED.NUMBER") > 0 Then

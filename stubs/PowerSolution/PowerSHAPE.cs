@@ -12,7 +12,7 @@
 //   CONVERT WIREFRAME (text becomes its closed outline), CONVERT COMPCURVE (one composite curve
 //   through the selection's key points, which becomes the selection), TEXT HEIGHT <h>, STRING|LET <var> = <value>,
 //   UNIT LENGTH mm|inches, DIALOG ON|OFF, PRINT CREATED.CLEARLIST,
-//   FILE OPEN IFNONE, FILE OPEN NAME <file>, FILE IMPORT '<file>', FILE CLOSE SELECTED YES,
+//   FILE OPEN IFNONE, FILE OPEN NAME <file>, FILE IMPORT "<file>", FILE CLOSE SELECTED YES,
 //   FILE SAVEAS SAVEASPATH <file> (a model file holds the commands that rebuild the model),
 //   NESTINGEX SHEET <width> <height>, NESTINGEX PART 'closed curve' (nests the curve's area on the last sheet).
 // Levels 0-999: each entity has one (its Level, 0 unless set), and a level is shown or not.
