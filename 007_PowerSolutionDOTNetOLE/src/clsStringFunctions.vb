@@ -45,9 +45,9 @@ Public Class clsStringFunctions
                     Dim StringToInsert As String
                     Try
                         Dim Value As Double = CType(Parameters(ParameterIndex), Double)
-                        ' Up to six decimals with trailing zeros dropped, using the current
-                        ' culture's separator: 2.0 gives "2", 1.23456789 gives "1.234568".
-                        StringToInsert = Value.ToString("0.######")        'Default format to 6 dp
+                        ' Up to six decimals with trailing zeros dropped, always with a point:
+                        ' 2.0 gives "2", 1.23456789 gives "1.234568".
+                        StringToInsert = Value.ToString("0.######", System.Globalization.CultureInfo.InvariantCulture)        'Default format to 6 dp
                     Catch e As Exception
                         'The item is not a double
                         StringToInsert = "%i"
