@@ -331,8 +331,12 @@ Public Class clsPowerMILLOLE
         DialogsOff()
 
         Dim strType As String = GetEntityIDName(EntityType)
-        Dim strInfo As String = ExecuteEx("PRINT ENTITY PARAMETERS " & strType & " '" & Name & "'")
-        DialogsOn()
+        Dim strInfo As String
+        Try
+            strInfo = ExecuteEx("PRINT ENTITY PARAMETERS " & strType & " '" & Name & "'")
+        Finally
+            DialogsOn()
+        End Try
 
         '' Only have info if entity present in PM
         If strInfo.Length < 50 Then Return Nothing
@@ -468,17 +472,20 @@ Public Class clsPowerMILLOLE
         End If
 
         DialogsOff()
-        '' Build up a command line call for the entity type
-        Select Case EntityType
-            Case enumPowerMILLEntityType.pmToolpath : strSizeOutput = ExecuteEx("SIZE TOOLPATH '" & Name & "'")
-            Case enumPowerMILLEntityType.pmBoundary : strSizeOutput = ExecuteEx("SIZE BOUNDARY '" & Name & "'")
-            Case enumPowerMILLEntityType.pmPattern : strSizeOutput = ExecuteEx("SIZE PATTERN '" & Name & "'")
-            ' BLOCK and MODEL are sized as a whole, and Name is ignored for them.
-            Case enumPowerMILLEntityType.pmBlock : strSizeOutput = ExecuteEx("SIZE BLOCK")
-            Case enumPowerMILLEntityType.pmFeatureSet : strSizeOutput = ExecuteEx("SIZE FEATURESET '" & Name & "'")
-            Case enumPowerMILLEntityType.pmModel : strSizeOutput = ExecuteEx("SIZE MODEL")
-        End Select
-        DialogsOn()
+        Try
+            '' Build up a command line call for the entity type
+            Select Case EntityType
+                Case enumPowerMILLEntityType.pmToolpath : strSizeOutput = ExecuteEx("SIZE TOOLPATH '" & Name & "'")
+                Case enumPowerMILLEntityType.pmBoundary : strSizeOutput = ExecuteEx("SIZE BOUNDARY '" & Name & "'")
+                Case enumPowerMILLEntityType.pmPattern : strSizeOutput = ExecuteEx("SIZE PATTERN '" & Name & "'")
+                ' BLOCK and MODEL are sized as a whole, and Name is ignored for them.
+                Case enumPowerMILLEntityType.pmBlock : strSizeOutput = ExecuteEx("SIZE BLOCK")
+                Case enumPowerMILLEntityType.pmFeatureSet : strSizeOutput = ExecuteEx("SIZE FEATURESET '" & Name & "'")
+                Case enumPowerMILLEntityType.pmModel : strSizeOutput = ExecuteEx("SIZE MODEL")
+            End Select
+        Finally
+            DialogsOn()
+        End Try
 
         '' Tokenise the result string into an array and variable array for resizing.
         strSizeOutput = strSizeOutput.Replace(Chr(13) & Chr(10), " ")
