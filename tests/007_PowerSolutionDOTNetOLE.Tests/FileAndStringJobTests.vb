@@ -13,6 +13,8 @@ Public Class FileAndStringJobTests
         Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".dmt")
         Try
             dmt.WriteDMTFile(file)
+            ' The file opens with the header text itself, with no length byte before it.
+            Assert.StartsWith("PowerSolutionDOTNetOLE v1.2 ", Text.Encoding.ASCII.GetString(IO.File.ReadAllBytes(file)))
             Dim back As New clsDMT(file)
             Assert.Equal(1, CInt(back.NumberOfBlocks))
             Assert.Equal(4, back.TotalNumberOfNodes)

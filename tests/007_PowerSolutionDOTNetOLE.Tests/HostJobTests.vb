@@ -111,9 +111,11 @@ Public Class HostJobTests
         Assert.Equal(5.0, curve.GetCoordinateAtParameter(1.5).X, 9)
         Assert.Equal(1.0, curve.GetParameterAfterDir(2.5).Y, 9)
         curve(2) = New clsPoint3D(10, 20, 0)
+        curve.KeyPointAfterDirectionFree(0) = True
         curve.ApplyChanges()
         Dim again As New clsCompositeCurve("CC")
         Assert.Equal(20.0, again(2).Y)
+        Assert.True(again.KeyPointAfterDirectionFree(0))
 
         Dim square As New clsCompositeCurve("Square")
         Assert.True(square.IsCurveClosed())

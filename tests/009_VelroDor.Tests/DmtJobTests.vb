@@ -15,6 +15,8 @@ Public Class DmtJobTests
         Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".dmt")
         Try
             dmt.WriteDMTFile(file)
+            ' The file opens with the header text itself, with no length byte before it.
+            Assert.StartsWith("PowerSolutionDOTNetOLE v1.2 ", Text.Encoding.ASCII.GetString(IO.File.ReadAllBytes(file)))
             Dim back As New DMTObject(file)
             Assert.Equal(4, back.TotalNumberOfNodes)
             Assert.Equal(2, back.TotalNumberOfTriangles)
@@ -27,6 +29,9 @@ Public Class DmtJobTests
             back.ZoneDMTFile(1)
             Assert.Equal(9.0, back.ProjectPoint(New Point(3, 4, 100)).Z, 6)
             Assert.True(back.ProjectPoint(New Point(30, 4, 100)).Invalid)
+            ' Moved along X, the model is found where it now lies.
+            back.Move(New Vector(20, 0, 0))
+            Assert.Equal(9.0, back.ProjectPoint(New Point(23, 4, 100)).Z, 6)
         Finally
             IO.File.Delete(file)
         End Try
