@@ -117,35 +117,32 @@ Public Class clsCompositeCurve
         If RetVal <> 0 Then Throw New Exception("Unable to apply composite curve changes.")
     End Sub
     Private Sub SetCoordinateObjectFromArray(Optional ByVal FreeDir As Boolean = False, Optional ByVal FreeMag As Boolean = False)
-        Dim CoordinateObject As Object
         Dim i As Integer
-        ' Arrays are references, so writing through CoordinateObject fills the same arrays held in
-        ' PointObject. ApplyChanges then sends those arrays.
-        CoordinateObject = PointObject
+        ' The arrays are written in place in PointObject, which ApplyChanges then sends.
         ' A closed curve stops before the repeated point, because the model stores only the real
         ' key points.
         For i = 0 To CInt(IIf(IsClosed = False, mNumPoints - 1, mNumPoints - 2))
-            CoordinateObject(2)(i + 1, 1) = mPoints(i).X
-            CoordinateObject(2)(i + 1, 2) = mPoints(i).Y
-            CoordinateObject(2)(i + 1, 3) = mPoints(i).Z
-            CoordinateObject(3)(i + 1, 1) = mDirBefore(i).X
-            CoordinateObject(3)(i + 1, 2) = mDirBefore(i).Y
-            CoordinateObject(3)(i + 1, 3) = mDirBefore(i).Z
-            CoordinateObject(4)(i + 1) = mMagBefore(i)
+            PointObject(2)(i + 1, 1) = mPoints(i).X
+            PointObject(2)(i + 1, 2) = mPoints(i).Y
+            PointObject(2)(i + 1, 3) = mPoints(i).Z
+            PointObject(3)(i + 1, 1) = mDirBefore(i).X
+            PointObject(3)(i + 1, 2) = mDirBefore(i).Y
+            PointObject(3)(i + 1, 3) = mDirBefore(i).Z
+            PointObject(4)(i + 1) = mMagBefore(i)
             ' A free flag is forced on only when FreeDir or FreeMag is passed. ApplyChanges passes
             ' neither, so each flag is sent as the free-flag properties set it.
             mDirBeforeFree(i) = mDirBeforeFree(i) Or FreeDir
-            CoordinateObject(5)(i + 1) = mDirBeforeFree(i)
+            PointObject(5)(i + 1) = mDirBeforeFree(i)
             mMagBeforeFree(i) = mMagBeforeFree(i) Or FreeMag
-            CoordinateObject(6)(i + 1) = mMagBeforeFree(i)
-            CoordinateObject(7)(i + 1, 1) = mDirAfter(i).X
-            CoordinateObject(7)(i + 1, 2) = mDirAfter(i).Y
-            CoordinateObject(7)(i + 1, 3) = mDirAfter(i).Z
-            CoordinateObject(8)(i + 1) = mMagAfter(i)
+            PointObject(6)(i + 1) = mMagBeforeFree(i)
+            PointObject(7)(i + 1, 1) = mDirAfter(i).X
+            PointObject(7)(i + 1, 2) = mDirAfter(i).Y
+            PointObject(7)(i + 1, 3) = mDirAfter(i).Z
+            PointObject(8)(i + 1) = mMagAfter(i)
             mDirAfterFree(i) = mDirAfterFree(i) Or FreeDir
-            CoordinateObject(9)(i + 1) = mDirAfterFree(i)
+            PointObject(9)(i + 1) = mDirAfterFree(i)
             mMagAfterFree(i) = mMagAfterFree(i) Or FreeMag
-            CoordinateObject(10)(i + 1) = mMagAfterFree(i)
+            PointObject(10)(i + 1) = mMagAfterFree(i)
         Next
     End Sub
     Public Function GetCoordinateAtParameter(ByVal Param As Double) As clsPoint3D

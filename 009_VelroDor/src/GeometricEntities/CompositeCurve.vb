@@ -142,14 +142,13 @@ Partial Public Class CompositeCurve
 
         PowerSHAPEOLE.Execute({"SELECT CLEARLIST"})
         SetCoordinateObjectFromArray()
-        Dim tempCoordObj As Object = mPointObject
         ' A closed curve sends one point fewer, which drops the duplicate closing point. For
         ' example, 5 stored entries send 4.
         Dim objReturn As Integer = PowerSHAPEOLE.DOCOLE.SetCompCurvePointData(CurveName, 1, IIf(Not mIsClosed, mNumPoints, mNumPoints - 1), _
-                                                                   IIf(UsingWorld, 1, 0), tempCoordObj(2), tempCoordObj(3), _
-                                                                   tempCoordObj(4), tempCoordObj(5), tempCoordObj(6), _
-                                                                   tempCoordObj(7), tempCoordObj(8), tempCoordObj(9), _
-                                                                   tempCoordObj(10))
+                                                                   IIf(UsingWorld, 1, 0), mPointObject(2), mPointObject(3), _
+                                                                   mPointObject(4), mPointObject(5), mPointObject(6), _
+                                                                   mPointObject(7), mPointObject(8), mPointObject(9), _
+                                                                   mPointObject(10))
         If objReturn <> 0 Then Throw New Exception("Unable to apply composite curve changes.")
 
     End Sub
@@ -161,7 +160,6 @@ Partial Public Class CompositeCurve
     ''' </summary>
     Private Sub SetCoordinateObjectFromArray(Optional ByVal freeDir As Boolean = False, Optional ByVal freeMag As Boolean = False)
 
-        Dim tempCoordObj As Object = mPointObject
         Dim endCentreElem As Integer
 
         ' The duplicate closing entry of a closed curve is not copied.
@@ -172,25 +170,25 @@ Partial Public Class CompositeCurve
         End If
 
         For i As Integer = 0 To endCentreElem
-            tempCoordObj(2)(i + 1, 1) = mPoints(i).X
-            tempCoordObj(2)(i + 1, 2) = mPoints(i).Y
-            tempCoordObj(2)(i + 1, 3) = mPoints(i).Z
-            tempCoordObj(3)(i + 1, 1) = mDirBefore(i).I
-            tempCoordObj(3)(i + 1, 2) = mDirBefore(i).J
-            tempCoordObj(3)(i + 1, 3) = mDirBefore(i).K
-            tempCoordObj(4)(i + 1) = mMagBefore(i)
+            mPointObject(2)(i + 1, 1) = mPoints(i).X
+            mPointObject(2)(i + 1, 2) = mPoints(i).Y
+            mPointObject(2)(i + 1, 3) = mPoints(i).Z
+            mPointObject(3)(i + 1, 1) = mDirBefore(i).I
+            mPointObject(3)(i + 1, 2) = mDirBefore(i).J
+            mPointObject(3)(i + 1, 3) = mDirBefore(i).K
+            mPointObject(4)(i + 1) = mMagBefore(i)
             mDirBeforeFree(i) = mDirBeforeFree(i) Or freeDir
-            tempCoordObj(5)(i + 1) = mDirBeforeFree(i)
+            mPointObject(5)(i + 1) = mDirBeforeFree(i)
             mMagBeforeFree(i) = mMagBeforeFree(i) Or freeMag
-            tempCoordObj(6)(i + 1) = mMagBeforeFree(i)
-            tempCoordObj(7)(i + 1, 1) = mDirAfter(i).I
-            tempCoordObj(7)(i + 1, 2) = mDirAfter(i).J
-            tempCoordObj(7)(i + 1, 3) = mDirAfter(i).K
-            tempCoordObj(8)(i + 1) = mMagAfter(i)
+            mPointObject(6)(i + 1) = mMagBeforeFree(i)
+            mPointObject(7)(i + 1, 1) = mDirAfter(i).I
+            mPointObject(7)(i + 1, 2) = mDirAfter(i).J
+            mPointObject(7)(i + 1, 3) = mDirAfter(i).K
+            mPointObject(8)(i + 1) = mMagAfter(i)
             mDirAfterFree(i) = mDirAfterFree(i) Or freeDir
-            tempCoordObj(9)(i + 1) = mDirAfterFree(i)
+            mPointObject(9)(i + 1) = mDirAfterFree(i)
             mMagAfterFree(i) = mMagAfterFree(i) Or freeMag
-            tempCoordObj(10)(i + 1) = mMagAfterFree(i)
+            mPointObject(10)(i + 1) = mMagAfterFree(i)
         Next
 
     End Sub
