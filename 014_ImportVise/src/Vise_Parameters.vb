@@ -38,11 +38,12 @@ Public Class Vise_Parameters
         ObjectStream = CreateObject("Scripting.FileSystemObject").CreateTextFile(Startup_Path & "\Vises_Temp.ini", True)
         Flag = False
         Do While Not VisesINIFile = ""
-            ' Only the first entry named Vises.ini is processed, then the scan stops.
-            If VisesINIFile = "Vises.ini" Then
+            ' Only the first entry named Vises.ini, in any letter case, is processed, then the scan
+            ' stops.
+            If UCase(VisesINIFile) = "VISES.INI" Then
                 FileOpen(1, Startup_Path & "\Vises.ini", OpenMode.Input)
                 Do While Not EOF(1)
-                    Input(1, Row)
+                    Row = LineInput(1)
                     ' Every section header is written here exactly once; later branches skip rows
                     ' starting with "[" so headers are not duplicated.
                     If Row = "[" & Form1.Vises_Names.Text & "]" Then

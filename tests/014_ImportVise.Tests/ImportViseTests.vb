@@ -100,6 +100,8 @@ Public Class ImportViseTests
     Public Sub I3_Parameters_OK_rewrites_only_the_chosen_vises_section()
         Dim F = Main_Form()
         F.Vises_Names.SelectedIndex = 1
+        ' A line holding a comma and quotes stays whole.
+        File.AppendAllText(Ini, "Jaws=soft, ""aluminium""" & vbLf)
         Dim Before = File.ReadAllLines(Ini)
         Dim P As New Vise_Parameters()
         P.Show()
