@@ -137,6 +137,19 @@ namespace PWordPrompt.Tests
                 picker => Windows.PickFile(picker, Windows.SampleConfig),
                 dialog => Windows.Click(dialog, "Cancel"));
             Assert.Equal(Windows.SampleConfig, File.ReadAllText(Windows.RecentConfig));
+
+            // On first use (nothing remembered), a newer configuration chosen inside the first
+            // dialog is the one remembered.
+            var other = Path.Combine(Path.GetTempPath(), System.Guid.NewGuid().ToString("N") + ".txt");
+            File.WriteAllText(other, "Spindle Warmup\t7\t\tWarm the spindle first.\tcheckbox\n");
+            File.Delete(Windows.RecentConfig);
+            Windows.Run(() => host.CallFunction(addin, "MachiningAttributesPWordPrompt"),
+                picker => Windows.PickFile(picker, Windows.SampleConfig),
+                dialog => ((PWordPromptDialog)dialog).newConfigButton.PerformClick(),
+                picker => Windows.PickFile(picker, other),
+                dialog => Windows.Click(dialog, "Cancel"));
+            Assert.Equal(other, File.ReadAllText(Windows.RecentConfig));
+            File.Delete(other);
         }
     }
 }

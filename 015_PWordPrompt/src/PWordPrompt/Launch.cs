@@ -100,15 +100,15 @@ namespace PWordPrompt
                 openFileDialog1.Filter = "Text Files (*.txt)|*.txt";
                 if (openFileDialog1.ShowDialog() == DialogResult.OK)
                 {
-                    // ShowDialog inside openNewPrompt blocks, so the path is saved only after the
-                    // dialog closes. It is saved even when no dialog opened because nothing was
-                    // selected.
-                    openNewPrompt(openFileDialog1.FileName);
-
+                    // The path is saved before openNewPrompt, whose ShowDialog blocks, so a newer
+                    // configuration chosen inside the dialog is not overwritten afterwards. It is
+                    // saved even when no dialog opens because nothing was selected.
                     // file doesn't exist
                     FileInfo fileInfo = new FileInfo(recentConfigPath);
                     fileInfo.Directory.Create(); // If the directory already exists, this method does nothing.
                     File.WriteAllText(fileInfo.FullName, openFileDialog1.FileName);
+
+                    openNewPrompt(openFileDialog1.FileName);
                 }
             }
         }
@@ -127,11 +127,11 @@ namespace PWordPrompt
                 prompt.Close();
                 prompt?.Dispose();
                 prompt = null;
-                openNewPrompt(openFileDialog1.FileName);
 
                 FileInfo fileInfo = new FileInfo(recentConfigPath);
                 fileInfo.Directory.Create(); // If the directory already exists, this method does nothing.
                 File.WriteAllText(fileInfo.FullName, openFileDialog1.FileName);
+                openNewPrompt(openFileDialog1.FileName);
             }
         }
 
