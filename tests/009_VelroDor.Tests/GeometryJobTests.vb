@@ -36,6 +36,10 @@ Public Class GeometryJobTests
         Dim offset As PolyLine = corner.Offset(1, New Point(0, 0, 0), New Point(10, 10, 0))
         Near(0, -1, 0, offset(0))
         Near(11, 10, 0, offset(2))
+        ' Given from the far end, each distance still belongs to its own point.
+        Dim taper As PolyLine = corner.Offset(2, 1, New Point(10, 10, 0), New Point(0, 0, 0))
+        Near(0, -1, 0, taper(0))
+        Near(12, 10, 0, taper(2))
 
         Dim across As New PolyLine(New Point2D() {New Point2D(-5, 5), New Point2D(5, 5), New Point2D(15, 5), New Point2D(20, 5)})
         Dim inside As PolyLine = across.TrimToBox(0, 10, 0, 10)

@@ -580,11 +580,12 @@ Namespace GeometricEntities
 			index1 = Me.GetNearestPointIDX2D(startPoint)
 			index2 = Me.GetNearestPointIDX2D(endPoint)
 
-			' Go to the version above 
+			' Go to the version above. With the points in reverse order, the distances swap with
+			' them, so each distance stays at its own point.
 			Dim firstIndex As Integer = Math.Min(index1, index2)
 			Dim secondIndex As Integer = Math.Max(index1, index2)
 
-			Dim offsetLine As PolyLine = Offset(startDistance, endDistance, firstIndex, secondIndex)
+			Dim offsetLine As PolyLine = Offset(If(index1 <= index2, startDistance, endDistance), If(index1 <= index2, endDistance, startDistance), firstIndex, secondIndex)
 			' Repointing happens only for a positive count. The default of -1 keeps the raw offset
 			' points.
 			If numPts > 0 Then
