@@ -78,6 +78,23 @@ namespace Autodesk.Inventor.RFATranslator.Translate.Tests
         }
 
         [Fact]
+        public void T1_ASweepWhoseSketchFailsIsReportedAndTheRestOfTheFamilyIsMade()
+        {
+            var job = (NativeFeaturesRFAExportSettings)InvokerExample.Job(File("sweep.rfa"), null);
+            var m = job.InventorPart.ElementManager;
+            var origin = new Point { X = 0, Y = 0, Z = 0 };
+            var sketch = m.Add(new Sketch { Id = 20, Plane = new Plane { Normal = new Vector { X = 0, Y = 0, Z = 1 }, RootPoint = origin } });
+            // An arc through three points on one line cannot be made.
+            var arc = new Arc { StartPoint = origin, PointOnCurve = new Point { X = 1, Y = 0, Z = 0 }, EndPoint = new Point { X = 2, Y = 0, Z = 0 } };
+            sketch.ReferenceEntities.Add(m.Add(new SketchEntity { Id = 22, ParentSketchId = 20, Geometry = arc }));
+            job.InventorPart.Features.Add(m.Add(new Sweep { Id = 21, SketchId = 20 }));
+            string[] rfa = Family(job, new RFADocumentCreator(app, Templates, log));
+
+            Assert.Contains(log.GetErrorLists(), e => e.ElementId == 21);
+            Assert.Contains(rfa, l => l.StartsWith("Extrusion "));
+        }
+
+        [Fact]
         public void T2_DerivedSubstituteFamilyImportsTheDwgAtItsPlace()
         {
             string[] rfa = Family(InvokerExample.Job(File("valve.rfa"), File("valve.dwg", "drawing")), new DerivedSubstituteRFADocuemntCreator(app, Templates, log));

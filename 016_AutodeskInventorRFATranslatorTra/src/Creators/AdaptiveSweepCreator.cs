@@ -106,7 +106,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
                     // combined.
                     return _revitObjectFactory.CombineElements(revitCombinableElementArray);
                 }
-                catch (SketchPlaneCreatorException ex)
+                catch (SketchCreatorException ex)
                 {
                     throw new SweepCreatorException("SweepCreator failed to create sketch plane", ex,
                         ErrorCode.kSweepCreatorFailure);

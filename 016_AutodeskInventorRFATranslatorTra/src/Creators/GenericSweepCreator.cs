@@ -81,9 +81,9 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer.Creators
 
                     return _revitObjectFactory.CombineElements(sweepContainer);
                 }
-                catch (SketchPlaneCreatorException sketchPlaneCreatorException)
+                catch (SketchCreatorException sketchCreatorException)
                 {
-                    throw new SweepCreatorException("SweepCreator failed to create sketch plane", sketchPlaneCreatorException, ErrorDefinition.ErrorCode.SweepCreatorFailed);
+                    throw new SweepCreatorException("SweepCreator failed to create sketch plane", sketchCreatorException, ErrorDefinition.ErrorCode.SweepCreatorFailed);
                 }
                 catch (ProfileReferenceCreatorException profileReferenceCreatorException)
                 {
