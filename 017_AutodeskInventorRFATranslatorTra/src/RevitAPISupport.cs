@@ -71,7 +71,7 @@ namespace Autodesk.Inventor.RFATranslator.Translate.RevitServer
                 { "apparent_load_phaseC", BuiltInParameter.RBS_ELEC_APPARENT_LOAD_PHASEC },
                 { "circuit_namning", BuiltInParameter.RBS_ELEC_CIRCUIT_NAMING },
                 { "voltage", BuiltInParameter.RBS_ELEC_CIRCUIT_VOLTAGE_PARAM },
-                { "wattage", BuiltInParameter.RBS_ELEC_CIRCUIT_WIRE_SIZE_PARAM },
+                { "wattage", BuiltInParameter.SPACE_ELEC_LIGHTING_WATTAGE },
                 { "vent_connection", BuiltInParameter.RBS_FIXTURE_VENT_CONNECTION_POINT_SIZE_PARAM },
                 { "waste_connection", BuiltInParameter.RBS_FIXTURE_WASTE_CONNECTION_POINT_SIZE_PARAM },
                 { "cw_connection", BuiltInParameter.RBS_FIXTURE_CW_CONNECTION_POINT_SIZE_PARAM },
