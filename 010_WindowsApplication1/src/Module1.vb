@@ -94,9 +94,9 @@ Module Module1
         Dim Status As String
         Dim Size As Double
         Dim Occupied_Space As Double
-        ' Skip the first word, read the sheet size, skip two words, then read the occupied space.
-        ' For "x 1000 a b 250 ..." this gives 250 / 1000 * 100 = "25%". Each number must be
-        ' followed by a space, or CDbl gets an empty string and throws.
+        ' Skip the first word, read the sheet size, skip it and one word more, then read the
+        ' occupied space. For "x 1000 a 250 ..." this gives 250 / 1000 * 100 = "25%". Each number
+        ' must be followed by a space, or CDbl gets an empty string and throws.
         Status = Mid(Sheets_Usage(1), InStr(Sheets_Usage(1), " ") + 1)
         Size = CDbl(Mid(Status, 1, InStr(Status, " ")))
         Status = Mid(Status, InStr(Status, " ") + 1)
